@@ -23,6 +23,8 @@ namespace Evmetix.Live.InkConverter
   public enum ConversionOptions {
     NoOptions = 0,
     IgnoreUtilityPidgets = 1,
+    NoPenletIdStrokes = 2,
+    StfToPgc11and2to1 = 4,
   }
 
   /// <summary>

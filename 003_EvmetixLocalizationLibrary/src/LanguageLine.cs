@@ -55,7 +55,7 @@ namespace Evmetix.LocalizationLibrary
             const char symbol1 = '#';
             const char symbol2 = '/';
             // Lines starting with '#' are comments.
-            return (_rawString.Length > 0 && _rawString[0] == symbol1 || _rawString.Length > 1 && _rawString[0] == symbol2 && _rawString[0] == symbol2);
+            return (_rawString.Length > 0 && _rawString[0] == symbol1 || _rawString.Length > 1 && _rawString[0] == symbol2 && _rawString[1] == symbol2);
         }
 
         public bool IsEmpty()

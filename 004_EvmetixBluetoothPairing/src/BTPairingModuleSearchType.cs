@@ -4,6 +4,10 @@ namespace Evmetix.Bluetooth.Pairing
 	{
 		PEN_ONLY = 1,
 		ALL = 2,
+		/// <summary>
+		/// Every device in range, as ALL.
+		/// </summary>
+		BTPMST_IN_RANGE = ALL,
 
 		//The values 4-64 correspond to the BT-pen-types and can be OR's to combine
 		//Ex: To only search for LivePen 2 and LivePen 3C use 4|16

@@ -52,5 +52,10 @@ namespace Evmetix.Bluetooth.Pairing
 		/// </summary>
 		[Description( "The pin code specified is incorrect." )]
 		WRONG_PIN = 8,
+		/// <summary>
+		/// The pen accepted the pairing request and waits to finish the pairing on its side.
+		/// </summary>
+		[Description( "The device waits for pairing." )]
+		EVMETIX_BT_LIBRARY_UNEXPECTED_BATTRANS_RESULT_WAIFORPAIR = 9,
 	};
 }

@@ -290,9 +290,7 @@ namespace CommonLogging
                         logDirect.Create();
                     }
                }
-               // OpenOrCreate without seeking to the end writes the start line over the first
-               // bytes of an existing file instead of appending it.
-               logFileWriter = new StreamWriter(_configuredFile.Open(FileMode.OpenOrCreate, FileAccess.Write), Encoding.UTF8);
+               logFileWriter = new StreamWriter(_configuredFile.Open(FileMode.Append, FileAccess.Write), Encoding.UTF8);
             }
             catch (Exception ex)
             {

@@ -14,6 +14,10 @@ namespace Evmetix.nApdApi
 		[Description("No error. Function call succeeded.")]
 		APD_API_OK = 0,
 		/// <summary>
+		/// The same code as APD_API_OK.
+		/// </summary>
+		APD_SUCCESS = APD_API_OK,
+		/// <summary>
 		/// Function call failed.
 		/// </summary>
 		[Description("Function call failed.")]

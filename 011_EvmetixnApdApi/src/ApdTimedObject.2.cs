@@ -5,7 +5,7 @@ namespace Evmetix.nApdApi
 	/// <summary>
 	/// Defines a common interface for all time medaed objects
 	/// </summary>
-	public interface ApdTimedObject
+	public partial interface ApdTimedObject
 	{
 		/// <summary>
 		/// The estimated start time of the corresponding object

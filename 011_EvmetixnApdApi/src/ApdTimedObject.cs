@@ -5,7 +5,7 @@ namespace Evmetix.nApdApi
     /// <summary>
     /// Marker interface only; it declares no members.
     /// </summary>
-    interface ApdTimedObject
+    partial interface ApdTimedObject
     {
     }
 
