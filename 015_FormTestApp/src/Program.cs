@@ -40,7 +40,8 @@ namespace FormTestApp
             string pathGS = Application.StartupPath + "\\";
             // %02d is filled by Ghostscript with the page number, so page 3 becomes
             // fondo\Pag03.png. The fondo folder is relative to the working directory.
-            rutaDestino = @"fondo\Pag%02d.png";
+            // Path.Combine gives the platform's separator: Mono's argument parsing drops a bare backslash.
+            rutaDestino = Path.Combine("fondo", "Pag%02d.png");
             // Double quotes are stripped because the name is wrapped in quotes on the Ghostscript
             // command line; a quote inside it would end the argument early. A null name becomes an
             // empty argument.
