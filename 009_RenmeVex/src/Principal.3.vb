@@ -246,9 +246,10 @@ Partial Public Class Principal
         ' Setting Path to a missing folder throws ArgumentException. The catch then creates the
         ' listening folder and pgcSplitter\, and if that fails the process ends.
         Try
-            FSWSplit.Path = My.Settings.RutaEscucha
-            FSW.Path = PathAplicacion + "pgcSplitter\"
-            FSWGetstrokes.Path = PathAplicacion
+            ' The watchers take the path with the system's separator (Mono's watchers do not map "\").
+            FSWSplit.Path = My.Settings.RutaEscucha.Replace("\", IO.Path.DirectorySeparatorChar)
+            FSW.Path = (PathAplicacion + "pgcSplitter\").Replace("\", IO.Path.DirectorySeparatorChar)
+            FSWGetstrokes.Path = PathAplicacion.Replace("\", IO.Path.DirectorySeparatorChar)
 
         Catch
             Try

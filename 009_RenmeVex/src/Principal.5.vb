@@ -28,7 +28,7 @@ Partial Public Class Principal
                 EscribirLogFicheros(FileName, "ANTES ANOTOUTILITY")
                 Dim PgcFile1 As EvmetixUtility.File
                 Dim id As New Guid("4A1BAAB4-326C-40B2-A26E-BDB906657FD5")
-                PgcFile1 = Activator.CreateInstance(Type.GetTypeFromCLSID(id))
+                PgcFile1 = CreateObject("EvmetixUtility.File")
 
                 EscribirLogFicheros(FileName, "ANTES DE PGCREADFILE")
 
@@ -37,7 +37,7 @@ Partial Public Class Principal
 
                 Dim PgcSplitter As PgcSplitter
                 id = New Guid("9A595E61-CB17-4453-9011-26D3F1C713B9")
-                PgcSplitter = Activator.CreateInstance(Type.GetTypeFromCLSID(id))
+                PgcSplitter = CreateObject("EvmetixUtility.PgcSplitter")
                 Dim FileInfoOriginal As New System.IO.FileInfo(FileName)
 
                 Dim srr As Array
@@ -86,7 +86,7 @@ Partial Public Class Principal
 
                             Dim PgcFile3 As EvmetixUtility.File
                             Dim id3 As New Guid("4A1BAAB4-326C-40B2-A26E-BDB906657FD5")
-                            PgcFile3 = Activator.CreateInstance(Type.GetTypeFromCLSID(id3))
+                            PgcFile3 = CreateObject("EvmetixUtility.File")
                             Dim id1 As Guid = Guid.NewGuid()
                             Dim suid As String = id1.ToString().ToUpper()
                             ' The original name must have at least 14 characters, or Substring
@@ -121,7 +121,7 @@ Partial Public Class Principal
                         copiar = PgcSplitter.Save(l.ToArray)
                         Dim PgcFile2pgc As EvmetixUtility.File
                         Dim id2 As New Guid("4A1BAAB4-326C-40B2-A26E-BDB906657FD5")
-                        PgcFile2pgc = Activator.CreateInstance(Type.GetTypeFromCLSID(id2))
+                        PgcFile2pgc = CreateObject("EvmetixUtility.File")
                         Dim id1 As Guid = Guid.NewGuid()
                         Dim suid As String = id1.ToString().ToUpper()
                         PgcFile2pgc.Write(My.Settings.RutaEscucha & "BOOKS-" & suid & ".pgc", copiar)
@@ -175,7 +175,7 @@ Partial Public Class Principal
 
         Dim pgcfileoriginal As EvmetixUtility.File
         Dim id As New Guid("4A1BAAB4-326C-40B2-A26E-BDB906657FD5")
-        pgcfileoriginal = Activator.CreateInstance(Type.GetTypeFromCLSID(id))
+        pgcfileoriginal = CreateObject("EvmetixUtility.File")
 
         'copiamos los pads a la carpeta de evmetix para poder sacar los .pgc a partir del .stf
         copiarPADs2Evmetix()
@@ -189,7 +189,7 @@ Partial Public Class Principal
             Dim pgcsplitterEx As PgcSplitterEx
 
             id = New Guid("EE53A711-6D1F-4AF4-8D8B-0D3F4CD02030")
-            pgcsplitterEx = Activator.CreateInstance(Type.GetTypeFromCLSID(id))
+            pgcsplitterEx = CreateObject("EvmetixUtility.PgcSplitterEx")
             EscribirLogFicheros(FileName, "PGC LEIDO")
             Dim results_PgcSplitterEx As Object() = CType(pgcsplitterEx.Insert(v), Object())
 
@@ -584,7 +584,7 @@ Partial Public Class Principal
         dgv.Refresh()
 
     End Sub
-    Public Function AcceptAllCertifications() As Boolean
+    Public Function ValidateServerCertificate() As Boolean
         Return True
     End Function
 

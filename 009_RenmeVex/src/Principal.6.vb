@@ -6,12 +6,7 @@ Imports System.IO
 Partial Public Class Principal
     Inherits System.Windows.Forms.Form
 
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SendMessage")> _
-    Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-    End Function
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="ReleaseCapture")> _
-    Private Shared Function ReleaseCapture() As Integer
-    End Function
+    ' SendMessage and ReleaseCapture are declared once, in Principal.vb.
 
     Private Sub productor()
         Try

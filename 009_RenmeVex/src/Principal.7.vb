@@ -52,7 +52,7 @@ Partial Public Class Principal
         End If
         ' FileSystemWatcher.Path needs an existing directory, so the listen path box must hold one
         ' when this runs.
-        FSWSplit.Path = txtRutaEscucha.Text
+        FSWSplit.Path = txtRutaEscucha.Text.Replace("\", IO.Path.DirectorySeparatorChar)
         My.Settings.URL = txtUrlEnvio.Text
         My.Settings.IDPuesto = txtIDPuesto.Text
         My.Settings.URLImpresion = txtURLImpresion.Text

@@ -33,7 +33,7 @@ Partial Public Class Principal
             lblProgreso.Text = ""
             lblProgreso.Visible = False
             WebBrowser1.Visible = True
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
             stadoimpresion = True
         Else
             mostrarTextoWEB("Recibiendo fichero..")

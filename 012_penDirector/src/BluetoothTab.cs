@@ -178,7 +178,7 @@ namespace penDirector
 			{
 				switch (args.Event)
 				{
-					case SheetPageNotifyArgs.SheetPageEvent.SheetPageDeactive:
+					case SheetPageNotifyArgs.SheetPageEvent.SheetPageNotify:
 						RefreshList();
 						break;
 

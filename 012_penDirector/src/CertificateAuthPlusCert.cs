@@ -1,7 +1,7 @@
 using System.Drawing;
 using System.Windows.Forms;
 using penDirector;
-using penDirectorApp;
+using static penDirector.penDirectorApp;
 using penDirectorLogic;
 using Evmetix.Live.PenAccess.Client;
 using MelnoRel;
@@ -38,14 +38,14 @@ namespace penDirector
             _certCtrl = new CertificateCert();
             
             // Move the cert control down so that the auth control is on top
-            _certCtrl.Top += _authCtrl.Size.Height;
+            _certCtrl.Top += _authCtrl.GetControls().Size.Height;
 
             // Create wrapper control and add the other controls
             _control = new System.Windows.Forms.UserControl();
             // The wrapper's height is the sum of both controls and its width is the auth
             // control's. A certificate control wider than the auth control would be clipped.
-            _control.Size = new Size(_authCtrl.Size.Width, _authCtrl.Size.Height) + new Size(0, _certCtrl.Size.Height);
-            _control.Controls.Add(_authCtrl);
+            _control.Size = new Size(_authCtrl.GetControls().Size.Width, _authCtrl.GetControls().Size.Height) + new Size(0, _certCtrl.Size.Height);
+            _control.Controls.Add(_authCtrl.GetControls());
             // The certificate control's Top was shifted before it was added, so it sits directly
             // under the auth control. The shift assumes the auth control itself stays at the top
             // of the wrapper.

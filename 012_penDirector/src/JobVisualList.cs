@@ -62,11 +62,11 @@ namespace penDirector
         /// </summary>
         public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
         {
-            InterupResult returnValue = InterupResult.Default;
+            InterupResult returnValue = InterupResult.NotApplicable;
             foreach (IJobVisual tempNestedObject in _nestedVisualizators)
             {
                 InterupResult tempNestedReulet = tempNestedObject.JobInterrupt(reason, failingObject);
-                if (tempNestedReulet != InterupResult.Default)
+                if (tempNestedReulet != InterupResult.NotApplicable)
                 {
                     returnValue = tempNestedReulet;
                 }

@@ -366,7 +366,7 @@ namespace penDirector
             /// <returns>Pen title</returns>
             public override string GetPenTitle()
             {
-                return Utils.FormatPenIdPlusPenOwner(_penSerial, _penOwner);
+                return penDirectorLogic.Utils.FormatPenIdPlusPenOwner(_penSerial, _penOwner);
             }
 
             /// <summary>
@@ -1194,9 +1194,9 @@ namespace penDirector
                                     shipmentMode.BatteryLevel = penDirectorApp.LocalizationManager.GetString("IDS_NA");
                                 }
                                 (_pen as IPenProperties).SetProperty(PropertyID.ShipmentMode, true);
-                                // SUCCESSFUL is set only after the pen has accepted ShipmentMode.
-                                shipmentMode.Common.Status = StatusType.SUCCESSFUL;
-                                shipmentMode.Common.Connection = Utils.GetPenConnectionType(_pen);
+                                // SUCCESS is set only after the pen has accepted ShipmentMode.
+                                shipmentMode.Common.Status = StatusType.SUCCESS;
+                                shipmentMode.Common.Connection = penDirectorLogic.Utils.GetPenConnectionType(_pen);
                             }
                         }
                         catch (Exception ex)

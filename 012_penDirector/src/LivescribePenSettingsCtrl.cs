@@ -467,7 +467,7 @@ namespace penDirector
 
 			public override string GetPenTitle()
 			{
-				return Utils.FormatPenIdPlusPenOwner(_penSerial, _penOwner);
+				return penDirectorLogic.Utils.FormatPenIdPlusPenOwner(_penSerial, _penOwner);
 			}
 
 			public override void BindUserControls(IPagesSheet sheet)
@@ -577,7 +577,7 @@ namespace penDirector
 				}
 				else
 				{
-					offInterval = Utils.GetDefaultAutoPowerOffInMs();
+					offInterval = penDirectorLogic.Utils.GetDefaultAutoPowerOffInMs();
 					_UIValues.Autopower = offInterval;
 				}
 			}

@@ -13,6 +13,7 @@ using Evmetix.Live.PenAccess.Client;
 using Evmetix.LocalizationLibrary;
 using Evmetix.Live.PenAccess.Common;
 using MelnoRel;
+using PenManager = penDirectorLogic.PenManager;
 
 namespace penDirector
 {
@@ -199,7 +200,7 @@ namespace penDirector
                         {
                             this.penDirectorSysTray.Text = tooltipText;
                         }
-                        catch (ArgumentOutOfRangeException)
+                        catch (ArgumentException)
                         {
                             try
                             {
@@ -339,6 +340,12 @@ namespace penDirector
 
             System.Type t = typeof(NotifyIcon);
             const BindingFlags Flags = BindingFlags.Instance | BindingFlags.NonPublic;
+            if (t.GetField("text", Flags) == null || t.GetField("added", Flags) == null)
+            {
+                // Mono's NotifyIcon has neither field; its public setter takes up to 63 characters.
+                icon.Text = text.Length > 63 ? text.Substring(0, 60) + "..." : text;
+                return;
+            }
             t.GetField("text", Flags).SetValue(icon, text);
             // The private "added" field is true only while the icon is in the tray. Before that,
             // only the stored field is set, and the shell picks the text up when the icon is
@@ -912,10 +919,11 @@ namespace penDirector
         /// <param name="e">A<see cref="T:System.EventArgs"/> describing the event.</param>
         private void penDirectorSysTray_Click(object sender, EventArgs e)
         {
-            // NotifyIcon raises Click with MouseEventArgs. Menu texts are refreshed on
-            // right-click, just before the menu opens, so a language change shows there.
-            MouseEventArgs me = (MouseEventArgs)e;
-            if (me.Button == MouseButtons.Right)
+            // NotifyIcon raises Click with MouseEventArgs (Mono: EventArgs.Empty, the button unknown).
+            // Menu texts are refreshed on right-click, just before the menu opens, so a language
+            // change shows there.
+            MouseEventArgs me = e as MouseEventArgs;
+            if (me == null || me.Button == MouseButtons.Right)
             {
                 this.UpdateSystrayMenu();
             }
@@ -1205,8 +1213,8 @@ namespace penDirector
             /// </summary>
             public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
             {
-                InterupResult res = InterupResult.CANCEL;
-                if (reason == InterruptReason.PROLINK_KEY_NEEDED)
+                InterupResult res = InterupResult.Cancel;
+                if (reason == InterruptReason.NoLicense)
                 {
                     IPen pen = failingObject as IPen;
                     bool progressDlgVisible = false;
@@ -1261,7 +1269,7 @@ namespace penDirector
             {
                 // The pen settings tab is notified unless there was nothing to sync. Feedback
                 // processing always runs.
-                if ((transactionReport.Common.Status != StatusType.NO_SYNCABLE_DATA) &&
+                if ((transactionReport.Common.Status != StatusType.NODATA) &&
                     (_mainForm._pageSheet != null))
                 {
                     _mainForm._pageSheet.NotifyTab(
@@ -1303,7 +1311,7 @@ namespace penDirector
 
             public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
             {
-                return InterupResult.CANCEL;
+                return InterupResult.Cancel;
             }
         }
         #endregion
@@ -1313,8 +1321,8 @@ namespace penDirector
         /// </summary>
         private void penDirectorSysTray_DoubleClick(object sender, EventArgs e)
         {
-            MouseEventArgs me = (MouseEventArgs)e;
-            if (me.Button == MouseButtons.Left)
+            MouseEventArgs me = e as MouseEventArgs;
+            if (me == null || me.Button == MouseButtons.Left)
             {
                 this.StartSynchronizationForAllPens();
             }

@@ -36,7 +36,7 @@ namespace penDirector
             scanForDevices();
 
             EvmetixBanner banner = new EvmetixBanner(this,
-                                                 penDirectorSettings.Instance.GetProperty("PathToLogo") as String,
+                                                 (string)penDirectorSettings.Instance.GetProperty("PathToLogo"),
                                                  Properties.Resources.Evmetix_penDirector_banner_408x36);
             banner.Apply();
         }

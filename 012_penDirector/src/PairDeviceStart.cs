@@ -6,6 +6,7 @@ using Evmetix.Live.PenAccess.Client;
 using Evmetix.Live.PenAccess.Common;
 using Evmetix.Bluetooth.Pairing;
 using CommonLogging;
+using PenManager = penDirectorLogic.PenManager;
 
 namespace penDirector
 {
@@ -37,7 +38,7 @@ namespace penDirector
             
             InitializePosition();
             EvmetixBanner banner = new EvmetixBanner(this,
-                                                 penDirectorSettings.Instance.GetProperty("PathToLogo") as String,
+                                                 (string)penDirectorSettings.Instance.GetProperty("PathToLogo"),
                                                  Properties.Resources.Evmetix_penDirector_banner_408x36);
             banner.Apply();
         }

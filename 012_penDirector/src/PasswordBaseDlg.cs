@@ -3,6 +3,7 @@ using penDirectorLogic;
 using Evmetix.LocalizationLibrary;
 using Evmetix.Live.PenAccess.Client;
 using Evmetix.Live.PenAccess.Common;
+using PenManager = penDirectorLogic.PenManager;
 
 
 namespace penDirector

@@ -1,28 +1,11 @@
 using Evmetix.Live.PenAccess.Client;
 using Evmetix.Live.PenAccess.Client.Impl;
-using EvmetixBTPairingLibNET;
-using EvmetixBTPairingLibNETWrapper;
 using System.Runtime.CompilerServices;
 using System.Security.Cryptography.X509Certificates;
 using System.Windows.Forms;
 
 namespace penDirector
 {
-    enum PenType
-    {
-        usbPen = 0,
-        InteractivePen
-    }
-
-    enum UpdateInfoResult
-    {
-        Succes = 0,
-        InProgressError,
-        PenLocked,
-        OtherError
-
-    }
-
     /// <summary>
     /// Holds only a result value, in a form that looks like a completed task.
     /// </summary>

@@ -1,5 +1,5 @@
 using Evmetix.Live.PenAccess.Common;
-using penDirectorApp;
+using static penDirector.penDirectorApp;
 
 namespace penDirector
 {

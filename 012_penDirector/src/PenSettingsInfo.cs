@@ -11,6 +11,7 @@ namespace penDirector
         Succes,
         InProgressError,
         AlreadyLinkedError,
+        PenLocked,
         OtherError
     }
 

@@ -6,6 +6,7 @@ using CommonLogging;
 using Evmetix.LocalizationLibrary;
 using Evmetix.Live.PenAccess.Client;
 using Evmetix.Live.PenAccess.Common;
+using PenManager = penDirectorLogic.PenManager;
 
 
 namespace penDirector

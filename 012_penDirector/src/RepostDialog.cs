@@ -285,7 +285,7 @@ namespace penDirector
 
 		public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
 		{
-			return InterupResult.UNKNOWN;
+			return InterupResult.NotApplicable;
 		}
  
 		/// <summary>

@@ -111,16 +111,16 @@ namespace penDirector
                             string text = "";
                             switch (state.CurrentState)
                             {
-                                case JobStateEnum.DownloadingData:
+                                case JobStateEnum.DownloadingDataFromPen:
                                     text = _localizationManager.GetString("IDS_DOWNLOADING_DATA");
                                 break;
-                                case JobStateEnum.ProcessingConfig:
+                                case JobStateEnum.ProcessingConfiguration:
                                     text = String.Format(_localizationManager.GetString("IDS_PROCESSING_CONF"), state.StateParam);
                                 break;
-                                case JobStateEnum.NotifySubscribers:
+                                case JobStateEnum.NotifyingSubscribers:
                                     text = _localizationManager.GetString("IDS_NOTIFYING_SUBSCRIBERS");
                                 break;
-                                case JobStateEnum.Finishing:
+                                case JobStateEnum.Completing:
                                     text = _localizationManager.GetString("IDS_FINISHING_SYNC");
                                 break;
                             }
@@ -140,8 +140,8 @@ namespace penDirector
 
         public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
         {
-            // Interruptions are always answered with Ignore.
-            return InterupResult.Ignore; 
+            // Interruptions are always answered with IgnoreLicensedStrokes.
+            return InterupResult.IgnoreLicensedStrokes; 
         }
 
         public void JobCompleted(ITransaction transactionReport)
@@ -162,13 +162,13 @@ namespace penDirector
             // There is nothing to show until JobCompleted has stored a report.
             if (_lastTransactionReport == null) return;
             
-            // Any status other than Success, Info or Canceled is shown as failed.
+            // Any status other than SUCCESS, NODATA or CANCELED is shown as failed.
             string status = _localizationManager.GetString("IDS_STATUS_FAILED");
-            if (_lastTransactionReport.Common.Status == StatusType.Success)
+            if (_lastTransactionReport.Common.Status == StatusType.SUCCESS)
                 status = _localizationManager.GetString("IDS_TITLE_SUCCESSFUL");
-            else if (_lastTransactionReport.Common.Status == StatusType.Info)
+            else if (_lastTransactionReport.Common.Status == StatusType.NODATA)
                 status = _localizationManager.GetString("IDS_PEN_NODATA");
-            else if (_lastTransactionReport.Common.Status == StatusType.Canceled)
+            else if (_lastTransactionReport.Common.Status == StatusType.CANCELED)
                 status = _localizationManager.GetString("IDS_NA");
 
             statusLabel.Text = String.Format(_localizationManager.GetString("IDS_SYNC_SUMMARY"), status); 

@@ -3,6 +3,7 @@ using System.Windows.Forms;
 using penDirector.Properties;
 using Evmetix.Live.PenAccess.Client;
 using penDirectorLogic;
+using PenManager = penDirectorLogic.PenManager;
 
 namespace penDirector
 {

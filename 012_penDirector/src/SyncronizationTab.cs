@@ -4,6 +4,7 @@ using Evmetix.LocalizationLibrary;
 using Evmetix.Live.PenAccess.Client;
 using MelnoRel;
 using penDirectorLogic;
+using PenManager = penDirectorLogic.PenManager;
 
 namespace penDirector
 {
@@ -237,7 +238,7 @@ namespace penDirector
                     case SheetPageNotifyArgs.SheetPageEvent.SheetPageDestroy:
                         _localizationManager.ChangeLanguage -= localizationManager_ChangeLanguage;
                         break;
-                    case SheetPageNotifyArgs.SheetPageEvent.SheetPageShow:
+                    case SheetPageNotifyArgs.SheetPageEvent.SheetPageNotify:
                         // UnRegister to prevent spurious changes
                         this.onDemandRadio.CheckedChanged -= SyncronizationRadio_Click;
                         this.askMeWhenDockedRadio.CheckedChanged -= SyncronizationRadio_Click;

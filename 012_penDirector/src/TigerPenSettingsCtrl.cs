@@ -9,6 +9,7 @@ using Evmetix.Live.PenAccess.Client;
 using Evmetix.Live.PenAccess.Common;
 using Evmetix.LocalizationLibrary;
 using penDirectorLogic;
+using PenManager = penDirectorLogic.PenManager;
 
 
 namespace penDirector
@@ -220,7 +221,7 @@ namespace penDirector
             override public string GetPenTitle()
             {
                 // The title is built from _penSerial, not from the serial cached by GetPenSerial.
-                return Utils.FormatPenIdPlusPenOwner(this._penSerial, "Lorvolin Touch Pen");
+                return penDirectorLogic.Utils.FormatPenIdPlusPenOwner(this._penSerial, "Lorvolin Touch Pen");
             }
             #endregion
 
@@ -274,7 +275,7 @@ namespace penDirector
                 var localStroke = PenManager.Instance.LocalStrokes.GetLocalStrokes(this._cachedSerial);
                 if (localStroke != null)
                 {
-                    uint size = localStroke.StrokeSize;
+                    uint size = (uint)localStroke.StrokeSize;
                 }
 
             }
@@ -462,13 +463,13 @@ namespace penDirector
                                           }
                                           (_pen as Evmetix.Live.PenAccess.Client.IPenProperties).SetProperty(PropertyID.PROP_SHIPMENT_MODE, true);
 
-                                          ((ShipmentModeTransactionType)shipmentModeTrans).Common.Status = StatusType.ok;
+                                          ((ShipmentModeTransactionType)shipmentModeTrans).Common.Status = StatusType.SUCCESS;
                                       }
                                   }
                                   catch (Exception ex)
                                   {
                                       CommonLogging.FileLoggerImpl.Instance.error(String.Format("Failed to set shipment mode for pen {0}", _penSerial), ex);
-                                      ((ShipmentModeTransactionType)shipmentModeTrans).Common.Status = StatusType.fail;
+                                      ((ShipmentModeTransactionType)shipmentModeTrans).Common.Status = StatusType.FAILED;
                                   }
                                   // A transaction is written for both outcomes, carrying the ok or
                                   // fail status. With no pen none is created, so nothing is

@@ -5,6 +5,7 @@ using Evmetix.Live.PenAccess.Client;
 using Evmetix.Live.PenAccess.Common;
 using MelnoRel;
 using penDirectorLogic;
+using PenManager = penDirectorLogic.PenManager;
 
 namespace penDirector
 {
@@ -129,7 +130,7 @@ namespace penDirector
                     // and password "abc" give "P1:abc" before encryption. It is written only after
                     // Unlock returned without throwing.
                     byte[] arrEnc = penDirectorLogic.Utils.EncryptString(_penSerial + ":" + edtPassword.Text);
-                    penDirectorLogic.Utils.AddByteArrayToFile(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) + @"\Evmetix\penDirector\appdata.dat",arrEnc);
+                    Utils.AddByteArrayToFile(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) + @"\Evmetix\penDirector\appdata.dat",arrEnc);
                 }
             }
             catch (PenException penEx)

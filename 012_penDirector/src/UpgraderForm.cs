@@ -9,6 +9,7 @@ using Evmetix.Live.PenAccess.Client;
 using Evmetix.Live.PenAccess.Common;
 using CommonLogging;
 using System.Threading;
+using PenManager = penDirectorLogic.PenManager;
 
 namespace penDirector
 {
@@ -118,7 +119,7 @@ namespace penDirector
             _firmwarePath = filename;
             try
             {
-                _firmwareData = Utils.ReadFile(filename);
+                _firmwareData = penDirectorLogic.Utils.ReadFile(filename);
                 edtFirmware.Text = new FileInfo(filename).Name;
             }
             catch (Exception ex)
@@ -375,25 +376,25 @@ namespace penDirector
                 {
                     switch (t.Common.Status)
                     {
-                        case StatusType.OK:
+                        case StatusType.SUCCESS:
                             {
                                 ++_nmbSucceded;
                                 msg = _localizationManager.GetString("IDS_UPGRADER_ONE_PEN_SUCCESS");
                                 break;
                             }
-                        case StatusType.Error:
+                        case StatusType.FAILED:
                             {
                                 ++_nmbFailed;
                                 msg = _localizationManager.GetString("IDS_UPGRADER_ONE_PEN_FAILED");
                                 break;
                             }
-                        case StatusType.Cancelled:
+                        case StatusType.CANCELED:
                             {
                                 msg = _localizationManager.GetString("IDS_UPGRADER_ONE_PEN_ABORTED");
                                 ++_nmbCanceled;
                                 break;
                             }
-                        case StatusType.NoAction:
+                        case StatusType.NA:
                             {
                                 msg = _localizationManager.GetString("IDS_UPGRADER_ONE_PEN_SKIPPED");
                                 ++_nmbSkipped;

@@ -644,7 +644,7 @@ namespace penDirector
 			/// <returns>Pen title</returns>
 			public override string GetPenTitle()
 			{
-				return Utils.FormatPenIdPlusPenOwner(_penSerial, _penOwner);
+				return penDirectorLogic.Utils.FormatPenIdPlusPenOwner(_penSerial, _penOwner);
 			}
 			
 			#region User controls binding
@@ -857,7 +857,7 @@ namespace penDirector
 					}
 				}
 				else
-					defTimeInMs = Utils.GetDefaultAutoPowerOffInMs();
+					defTimeInMs = penDirectorLogic.Utils.GetDefaultAutoPowerOffInMs();
 
 				_UIValues.Autopower = defTimeInMs;
 			}

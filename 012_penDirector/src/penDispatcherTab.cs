@@ -209,7 +209,7 @@ namespace penDirector
             penDirectorConfiguration conf = item.Tag as penDirectorConfiguration;
             if (conf != null)
             {
-                if (conf.TransferData.Type == TransferProperties.TransferType.TRANSFER_TYPE_BLUETOOTH)
+                if (conf.TransferData.Type == TransferProperties.TransferType.adppPost)
                 {
                     // Only Bluetooth configurations have the status handler detached.
                     conf.StatusChaged -= UpdateStatusHandler;

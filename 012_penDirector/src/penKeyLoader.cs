@@ -10,9 +10,9 @@ using Evmetix.LocalizationLibrary;
 using Evmetix.LogInterface;
 using Evmetix.Live.PenAccess.Client;
 using Evmetix.Live.PenAccess.Common;
-using EvmetixBTPairingLibNetWrapper;
 
 using penDirectorLogic;
+using PenManager = penDirectorLogic.PenManager;
 
 namespace penDirector
 {
@@ -636,7 +636,7 @@ namespace penDirector
 
         public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
         {
-            return InterupResult.JOB_CONTINUE;
+            return InterupResult.NotApplicable;
         }
 
         public void JobCompleted(ITransaction transactionReport)

@@ -7,8 +7,6 @@ using CommonLogging;
 
 namespace penDirectorLogic
 {
-    public delegate void RadioDownDelegate();
-    public delegate void RadioUpDelegate();
 
     
     public class BluetoothManager

@@ -135,7 +135,7 @@ namespace penDirectorLogic
                 // This runs even for pens without IPenEncryption.
                 if (pages != null)
                 {
-                    pages.RemovePage(new PageAddress[] { new PageAddress("encrypted") });
+                    pages.RemovePage(new Evmetix.Live.PenAccess.Client.PageAddress[] { new Evmetix.Live.PenAccess.Client.PageAddress("encrypted") });
                 }
             }
             catch (Exception e)

@@ -148,7 +148,7 @@ namespace penDirectorLogic
 
       //if posting type is post (and no other posting telegram) and a poster was used,
       //  save pgc to file if needed
-      if (_configuration.TransferData.Type == TransferProperties.TransferType.post
+      if (_configuration.TransferData.Type == TransferProperties.TransferType.simplePost
         && _transactionReport.PGCPostStatus != StatusType.NA)
       {
         // If posting did not fail, or the global sync settings are set in a way 

@@ -11,7 +11,7 @@ namespace penDirectorLogic
         protected PgcReader _pgcReader;
 
         public InteractiveStrokesTask(penDirectorConfiguration conf, ILogger logger)
-            : base(conf, logger) { }
+            : base(conf, logger) { _fileType = "pgc"; }
 
         /// <summary>
         /// Nothing is added when both PGC statuses are still NA, so a task that did no creation or

@@ -230,7 +230,7 @@ namespace penDirectorLogic
                     {
                         // A pen that cannot be queued still counts as finished, otherwise the wait
                         // for the others would never end.
-                        transaction.Common.Status = _CancelUpdate ? StatusType.ABORTED : StatusType.FAILED;
+                        transaction.Common.Status = _CancelUpdate ? StatusType.CANCELED : StatusType.FAILED;
                         lock (_penUpgraders)
                         {
                             _NmbFinished++;
@@ -305,7 +305,7 @@ namespace penDirectorLogic
             catch(Exception e)
             {
                 // Any failure after Cancel is reported as ABORTED rather than FAILED.
-                transaction.Common.Status = This._CancelUpdate ? StatusType.ABORTED : StatusType.FAILED;
+                transaction.Common.Status = This._CancelUpdate ? StatusType.CANCELED : StatusType.FAILED;
                 FileLoggerImpl.Instance.error("Failed to upgrade pen.", e);
                 return;
             }

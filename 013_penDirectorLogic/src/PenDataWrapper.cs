@@ -109,6 +109,22 @@ namespace penDirectorLogic
 		}
 
 		/// <summary>
+		/// Addresses of the pages in the PGC data.
+		/// </summary>
+		public string[] GetPageAddresses()
+		{
+			return PagesToExtract();
+		}
+
+		/// <summary>
+		/// True when the PGC data holds at least one page.
+		/// </summary>
+		public bool HasStrokes()
+		{
+			return PagesToExtract().Length > 0;
+		}
+
+		/// <summary>
 		/// Extract pages with the given addresses.
 		/// </summary>
 		/// <param name="Addresses">Addresses of pages to extract.</param>

@@ -109,8 +109,8 @@ namespace penDirectorLogic
             {
                 _PafManager = new Evmetix.Live.PenAccess.Client.PenManager();
                 _PafVersion = Evmetix.Live.PenAccess.Client.PenManager.Version;
-                _PafManager.PenConnected += new PenConnectedDelegate(PenConnectedFunc);
-                _PafManager.PenDisconnected += new PenDisconnectedDelegate(PenDisconnectFunc);
+                _PafManager.PenConnected += PenConnectedFunc;
+                _PafManager.PenDisconnected += PenDisconnectFunc;
                 _PafManager.PenNotification += new PenNotificationDelegate(PenNotificationFunc);
 				_PafManager.MalfunctionedPenConnected += new MalfunctionedPenConnectedDelegate(MalfunctionedPenConnectedFunc);
 

@@ -53,7 +53,7 @@ namespace penDirectorLogic
                 _report.Pgc = new pgc();
                 _report.Pgc.FileName = _FilePath;
                 _report.Pgc.PGCCreationStatus = StatusType.NA;
-                _report.Pgc.Type = (Utils.IsEncrypted(_FilePath) ? PGCTypes.ENCRYPTED : PGCTypes.UNENCRYPTED);
+                _report.Pgc.Type = (Utils.IsEncrypted(_FilePath) ? PGCTypes.ENCRYPTED : PGCTypes.STANDARD);
 
                 // Determine the pen ID
                 byte[] data = Utils.ReadFile( _FilePath );

@@ -17,9 +17,9 @@ namespace penDirectorLogic
     internal class Pgc11StrokeData : IPenData
     {
         private MemoryStream _pgc11Stream;
-        private PageAddress[] _addresses;
+        private Evmetix.Live.PenAccess.Client.PageAddress[] _addresses;
 
-        public Pgc11StrokeData(byte[] data, PageAddress[] addresses)
+        public Pgc11StrokeData(byte[] data, Evmetix.Live.PenAccess.Client.PageAddress[] addresses)
         {
             _pgc11Stream = new MemoryStream(data);
             _addresses = addresses;
@@ -50,7 +50,7 @@ namespace penDirectorLogic
             throw new Exception("Method not supported!!!");
         }
 
-        public PageAddress[] GetPageAddresses()
+        public Evmetix.Live.PenAccess.Client.PageAddress[] GetPageAddresses()
         {
             return _addresses;
         }

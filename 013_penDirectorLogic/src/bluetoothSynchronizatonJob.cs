@@ -109,7 +109,7 @@ namespace penDirectorLogic
             // Empty pen data is recorded as NODATA and no task runs.
             if ( noStrokes )
             {
-                _transactionReport.Common.Status = Evmetix.Live.PenAccess.Common.StatusType.NODATA;
+                _transactionReport.Common.Status = StatusType.NODATA;
                 return;
             }
 
@@ -171,7 +171,7 @@ namespace penDirectorLogic
                         // One task failing marks the whole transaction FAILED but the remaining
                         // tasks still run.
                         _logger.error("Task execution failed", ex);
-                        _transactionReport.Common.Status = Evmetix.Live.PenAccess.Common.StatusType.FAILED;
+                        _transactionReport.Common.Status = StatusType.FAILED;
                     }
                     finally
                     {
@@ -191,7 +191,7 @@ namespace penDirectorLogic
             }
             catch ( Exception ex )
             {
-                _transactionReport.Common.Status = Evmetix.Live.PenAccess.Common.StatusType.FAILED;
+                _transactionReport.Common.Status = StatusType.FAILED;
                 _logger.error("Bluetooth synch failed", ex);
             }
         }

@@ -80,9 +80,9 @@ namespace penDirectorLogic
             // before this method or _adminPropertiesSource is null.
             if (!_adminPropertiesSource.GetElementValue("InstallDir", out installDir))
             {
-                // Falls back to the folder of the running assembly. CodeBase is a URI, so the
-                // directory name still starts with the "file:\" prefix that the next line strips.
-                installDir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
+                // Falls back to the folder of the running assembly. CodeBase is a URI, so its local
+                // path is taken; the next line strips a "file:\" prefix should one remain.
+                installDir = Path.GetDirectoryName(new Uri(Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath);
                 installDir = installDir.Replace("file:\\", "");
             }
             // InstallDir is added first because SyncOkSound further down is built from the same

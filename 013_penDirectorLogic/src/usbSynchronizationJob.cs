@@ -60,15 +60,15 @@ namespace penDirectorLogic
 		internal IPenData[] GetLivescribeStrokes(IPen pen)
 		{
 			List<IPenData> allStrokes = new List<IPenData>();
-			PageAddress[] pages = _pen.PenStrokesPages.GetPageList();
-			List<PageAddress> errorPages = new List<PageAddress>();
+			Evmetix.Live.PenAccess.Client.PageAddress[] pages = _pen.PenStrokesPages.GetPageList();
+			List<Evmetix.Live.PenAccess.Client.PageAddress> errorPages = new List<Evmetix.Live.PenAccess.Client.PageAddress>();
 			PenException licenseException = null;
 
-			foreach (PageAddress page in pages)
+			foreach (Evmetix.Live.PenAccess.Client.PageAddress page in pages)
 			{
 				try
 				{
-					allStrokes.AddRange(_pen.PenStrokesPages.GetStrokes(new PageAddress[] { page }));
+					allStrokes.AddRange(_pen.PenStrokesPages.GetStrokes(new Evmetix.Live.PenAccess.Client.PageAddress[] { page }));
 				}
 				catch (PenException exception)
 				{
@@ -188,7 +188,7 @@ namespace penDirectorLogic
 
 				if (localStrokes != null && localStrokes.HasStrokes)
 				{
-					allData.Add(new Pgc11StrokeData(localStrokes.RawData , new PageAddress[] { PageAddress.AllRegularAddress }));
+					allData.Add(new Pgc11StrokeData(localStrokes.RawData , new Evmetix.Live.PenAccess.Client.PageAddress[] { Evmetix.Live.PenAccess.Client.PageAddress.AllRegularAddress }));
 				}
 
 				// PROGRESS UPDATE, _currentProgressVal = 50% / 70%, 
@@ -293,7 +293,7 @@ namespace penDirectorLogic
 
 								try
 								{
-									StrokePages.RemovePage(new PageAddress[] { new PageAddress(page) });
+									StrokePages.RemovePage(new Evmetix.Live.PenAccess.Client.PageAddress[] { new Evmetix.Live.PenAccess.Client.PageAddress(page) });
 								}
 								catch (Exception ex)
 								{

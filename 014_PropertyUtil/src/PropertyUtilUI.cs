@@ -668,11 +668,13 @@ namespace PropertyUtil
         private void btnEnableLogs_Click(object sender, EventArgs e)
         {
             UpdateLogsConfiguration(true);
+            PropertyUtilHelpers.UpdateLogsConfiguration(this, true);
         }
 
         private void btnDisableLogs_Click(object sender, EventArgs e)
         {
             UpdateLogsConfiguration(false);
+            PropertyUtilHelpers.UpdateLogsConfiguration(this, false);
         }
     }
 }

@@ -1,0 +1,99 @@
+using System;
+using System.IO;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using Xunit;
+
+namespace penDirector.Tests
+{
+    /// <summary>
+    /// penDirector started once for the test run through penDirectorApp.Main (-dl), on its own UI
+    /// thread, with the pen store, settings and logs in a temp folder. Shut down through the tray's
+    /// Shutdown item. Test classes that need the running program use [Collection("penDirector")].
+    /// </summary>
+    public class AppFixture : IDisposable
+    {
+        public readonly string Root;
+        public readonly string Store;
+        private readonly Thread _ui;
+        public Exception MainError;
+
+        public AppFixture()
+        {
+            Root = Path.Combine(Path.GetTempPath(), "pdtests-" + Guid.NewGuid().ToString("N"));
+            Store = Path.Combine(Root, "store");
+            Directory.CreateDirectory(Store);
+            Environment.SetEnvironmentVariable("EVMETIX_PEN_STORE", Store);
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"));
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"));
+
+            _ui = new Thread(() =>
+            {
+                try { penDirectorApp.Main(new[] { "-dl" }); }
+                catch (Exception e) { MainError = e; }
+            });
+            _ui.SetApartmentState(ApartmentState.STA);
+            _ui.IsBackground = true;
+            _ui.Start();
+            WaitFor(() => Main != null && Main.IsHandleCreated, 30);
+        }
+
+        public MainForm Main { get { return penDirectorApp.MainForm; } }
+
+        /// <summary>Runs code on the program's UI thread.</summary>
+        public T OnUi<T>(Func<T> f)
+        {
+            return (T)Main.Invoke(f);
+        }
+
+        public void OnUi(Action a)
+        {
+            Main.Invoke(a);
+        }
+
+        public static T Field<T>(object o, string name)
+        {
+            return (T)o.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(o);
+        }
+
+        public static void WaitFor(Func<bool> cond, int seconds)
+        {
+            DateTime end = DateTime.Now.AddSeconds(seconds);
+            while (!cond())
+            {
+                if (DateTime.Now > end) throw new TimeoutException("condition not met in " + seconds + " s");
+                Thread.Sleep(100);
+            }
+        }
+
+        /// <summary>Docks an emulated pen: its folder in the pen store (see stubs/README.md).</summary>
+        public void DockPen(string serial, string properties, string strokes)
+        {
+            string dir = Path.Combine(Store, serial);
+            Directory.CreateDirectory(Path.Combine(dir, "objects"));
+            File.WriteAllText(Path.Combine(dir, "properties"), "serial=" + serial + "\n" + properties);
+            if (strokes != null) File.WriteAllText(Path.Combine(dir, "objects", "strokes.stf2"), strokes);
+            File.WriteAllText(Path.Combine(dir, "docked"), "usb");
+        }
+
+        public void Dispose()
+        {
+            if (Main != null && _ui.IsAlive)
+            {
+                try
+                {
+                    OnUi(() => Field<ToolStripMenuItem>(Main, "exitToolStripMenuItem").PerformClick());
+                }
+                catch (Exception) { }
+                _ui.Join(20000);
+            }
+            try { Directory.Delete(Root, true); } catch (Exception) { }
+        }
+    }
+
+    [CollectionDefinition("penDirector")]
+    public class AppCollection : ICollectionFixture<AppFixture>
+    {
+    }
+}
