@@ -75,7 +75,7 @@ namespace HttpReceiver
                 string fail = Path.Combine(_store, "FAIL");
                 if (File.Exists(fail))
                 {
-                    Answer(ctx, 500, "001" + ReadFirstLine(fail, "Receptor en modo fallo") + " (envío " + name + ")");
+                    Answer(ctx, 500, "001" + ReadFirstLine(fail, "Receptor en modo fallo") + " (envío " + id + ")");
                     return;
                 }
                 Answer(ctx, 200, Reply(ctx, id, body, parts));
@@ -93,6 +93,7 @@ namespace HttpReceiver
             var req = ctx.Request;
             string name = id.ToString("D6");
             string[] segs = req.Url.AbsolutePath.Trim('/').Split('/');
+            if (segs.Length >= 2 && (segs[0] == "reply" || segs[0] == "posts")) segs[1] = FileName(segs[1]);
             string value = req.QueryString["VALUE"];
 
             // Follow-up of an earlier post: /reply/<id>?ACTION=FILEATTACH|CONFIRM[&VALUE=YES|NO]
@@ -111,21 +112,21 @@ namespace HttpReceiver
                 return "001Envío " + segs[1] + " no confirmado";
             }
 
-            if (body.Length == 0) return "001Envío vacío (" + name + ")";
+            if (body.Length == 0) return "001Envío vacío (" + id + ")";
             if (req.QueryString["wacom"] == "1" && string.IsNullOrEmpty(req.QueryString["idpuesto"]))
-                return "001Falta idpuesto en el envío Wacom " + name;
+                return "001Falta idpuesto en el envío Wacom " + id;
 
             string mode = segs.Select(s => s.ToLowerInvariant()).FirstOrDefault(s => Modes.Contains(s));
             if (mode == null) mode = ReadFirstLine(Path.Combine(_store, "MODE"), "ok").Split(' ')[0].ToLowerInvariant();
-            string what = "envío " + name + " (" + body.Length + " bytes" +
+            string what = "envío " + id + " (" + body.Length + " bytes" +
                 (string.IsNullOrEmpty(req.Headers["IDPUESTO"]) ? "" : ", puesto " + req.Headers["IDPUESTO"]) + ")";
-            string back = _root + "reply/" + name;
+            string back = _root + "reply/" + id;
             switch (mode)
             {
                 case "fail":
                     return "001Rechazado por el receptor: " + what;
                 case "link":
-                    return "002" + _root + "posts/" + name;
+                    return "002" + _root + "posts/" + id;
                 case "message":
                     return "003Recibido " + what;
                 case "attach":
@@ -140,7 +141,7 @@ namespace HttpReceiver
                     ctx.Response.AddHeader("Router-Interaction-Instruction", "Confirma el " + what.Replace("í", "i") + "?");
                     return "000Pendiente de confirmación: " + what;
                 default:
-                    ctx.Response.AddHeader("Router-Commit-Message", "guardado " + name);
+                    ctx.Response.AddHeader("Router-Commit-Message", "guardado " + id);
                     return "000Recibido " + what;
             }
         }
@@ -148,6 +149,7 @@ namespace HttpReceiver
         static void Get(HttpListenerContext ctx)
         {
             string[] segs = ctx.Request.Url.AbsolutePath.Trim('/').Split('/');
+            if (segs.Length == 2) segs[1] = FileName(segs[1]);
             if (segs.Length == 2 && segs[0] == "posts" && File.Exists(Path.Combine(_store, segs[1] + ".body")))
             {
                 byte[] data = File.ReadAllBytes(Path.Combine(_store, segs[1] + ".body"));
@@ -195,6 +197,13 @@ namespace HttpReceiver
                 pos = next;
             }
             return saved;
+        }
+
+        // A post's number as written in the answers ("12") or as stored ("000012").
+        static string FileName(string number)
+        {
+            int n;
+            return int.TryParse(number, out n) ? n.ToString("D6") : number;
         }
 
         static int IndexOf(byte[] data, byte[] what, int from)

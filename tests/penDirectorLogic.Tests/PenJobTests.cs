@@ -49,6 +49,17 @@ namespace penDirectorLogic.Tests
             Assert.Contains(JobRouter.Instance.TransactionLog.GetMaxTransactionsMerged().Items.OfType<TransactionsPenDirectorTrans>(), t => t.id == report.id);
         }
 
+        /// <summary>A pen without strokes is not synchronized: the transaction says NODATA.</summary>
+        [Fact]
+        public void EmptyPenReportsNoData()
+        {
+            Env.Init();
+            Visual visual = new Visual();
+            PenManager.Instance.SynchronizePen(Env.DockPen("EMPTY-1", "type=UltimateSmallMem\n"), visual);
+            visual.Wait();
+            Assert.Equal(StatusType.NODATA, visual.Report.Common.Status);
+        }
+
         /// <summary>A locked pen that docks is unlocked with the password saved in appdata.dat.</summary>
         [Fact]
         public void SavedPasswordUnlocksDockedPen()
