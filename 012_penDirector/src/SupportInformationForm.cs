@@ -65,13 +65,15 @@ namespace penDirector
                 progress.Title = _localizationManager.GetString("ID_SUPINFO_EXPORTING");
                 Directory.CreateDirectory(_exportFolder);
 
-                FileInfo programLog = new FileInfo(penDirectorApp.LogFilePath);
+                // The settings give Windows paths; the separator is made the platform's so that
+                // Name is the file's own name.
+                FileInfo programLog = new FileInfo(penDirectorApp.LogFilePath.Replace('\\', Path.DirectorySeparatorChar));
                 if (programLog.Exists)
                 {
                     programLog.CopyTo(Path.Combine(_exportFolder, programLog.Name), true);
                 }
 
-                DirectoryInfo transactionLogs = new DirectoryInfo((string)penDirectorSettings.Instance.GetProperty("LogFileLocation"));
+                DirectoryInfo transactionLogs = new DirectoryInfo(((string)penDirectorSettings.Instance.GetProperty("LogFileLocation")).Replace('\\', Path.DirectorySeparatorChar));
                 if (transactionLogs.Exists)
                 {
                     foreach (FileInfo file in transactionLogs.GetFiles())

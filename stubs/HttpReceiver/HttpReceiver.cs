@@ -103,13 +103,13 @@ namespace HttpReceiver
                 if (!File.Exists(parent)) return "001No existe el envío " + segs[1];
                 if (req.QueryString["ACTION"] == "FILEATTACH")
                 {
-                    if (parts.Count == 0) return "001No se ha recibido ninguna foto para el envío " + segs[1];
+                    if (parts.Count == 0) return "001No se ha recibido ninguna foto para el envío " + segs[1].TrimStart('0');
                     File.AppendAllText(Path.Combine(_store, segs[1] + ".meta"), "Photo: " + name + " " + parts[0] + "\n");
-                    return "000Foto " + Path.GetFileName(parts[0]) + " (" + new FileInfo(parts[0]).Length + " bytes) unida al envío " + segs[1];
+                    return "000Foto " + Path.GetFileName(parts[0]) + " (" + new FileInfo(parts[0]).Length + " bytes) unida al envío " + segs[1].TrimStart('0');
                 }
                 File.AppendAllText(Path.Combine(_store, segs[1] + ".meta"), "Confirmation: " + value + "\n");
-                if (value == "YES") return "000Envío " + segs[1] + " confirmado (" + new FileInfo(parent).Length + " bytes)";
-                return "001Envío " + segs[1] + " no confirmado";
+                if (value == "YES") return "000Envío " + segs[1].TrimStart('0') + " confirmado (" + new FileInfo(parent).Length + " bytes)";
+                return "001Envío " + segs[1].TrimStart('0') + " no confirmado";
             }
 
             if (body.Length == 0) return "001Envío vacío (" + id + ")";

@@ -45,7 +45,9 @@ namespace penDirectorLogic.Tests
             ConfigurationManager.Instance.Initialize(FileLoggerImpl.Instance);
             JobRouter.Instance.StartJobProcessors(FileLoggerImpl.Instance);
             PenManager.Instance.Initialize(FileLoggerImpl.Instance);
-            AppDomain.CurrentDomain.ProcessExit += delegate { try { Directory.Delete(Root, true); } catch { } };
+            EventHandler clean = delegate { try { Directory.Delete(Root, true); } catch { } };
+            AppDomain.CurrentDomain.DomainUnload += clean;
+            AppDomain.CurrentDomain.ProcessExit += clean;
         }
 
         public static void Init() { }
