@@ -67,6 +67,7 @@ namespace penDirector.Tests
                 Ui.Answer(_fx, "OK");
                 _fx.OnUi(() => form.Close());
                 Assert.True(File.Exists(Path.Combine(folder, "penDirector_log.txt")));
+                Assert.True(File.Exists(Path.Combine(folder, "PenAccessFramework.log")));
             }
             finally
             {

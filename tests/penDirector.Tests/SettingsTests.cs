@@ -131,5 +131,71 @@ namespace penDirector.Tests
                 Ui.Close(_fx, sheet);
             }
         }
+
+        [Fact]
+        public void PinChangedOnTheUsbPenPanelIsWrittenToThePen()
+        {
+            string serial = "E2PIN" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string pen = Path.Combine(_fx.Store, serial);
+            _fx.DockPen(serial, "type=USB\npin=1234\n", null);
+            PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
+            try
+            {
+                ComboBox pens = _fx.OnUi(() => Ui.C<ComboBox>(sheet, "cmbCurrentPen"));
+                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.Cast<object>().Any(i => i.ToString().Contains(serial))), 20);
+                _fx.OnUi(() => pens.SelectedItem = pens.Items.Cast<object>().First(i => i.ToString().Contains(serial)));
+                Button change = _fx.OnUi(() => Ui.C<Button>(sheet, "btnChangePIN"));
+                AppFixture.WaitFor(() => _fx.OnUi(() => change.Enabled), 20);
+
+                Ui.Post(_fx, () => change.PerformClick());
+                ChangePinDlg dlg = Ui.Wait<ChangePinDlg>(_fx);
+                _fx.OnUi(() => Ui.C<TextBox>(dlg, "edtNewPin").Text = Ui.C<TextBox>(dlg, "edtConfirmPin").Text = "4321");
+                Ui.Post(_fx, () => Ui.C<Button>(dlg, "btnOK").PerformClick());
+                AppFixture.WaitFor(() => File.ReadAllText(Path.Combine(pen, "properties")).Contains("pin=4321"), 10);
+            }
+            finally
+            {
+                Ui.Close(_fx, sheet);
+                File.Delete(Path.Combine(pen, "docked"));
+                AppFixture.WaitFor(() => _fx.OnUi(() => !PenManager.Instance.IsAnyNonCorruptedSyncPenDocked()), 10);
+                Directory.Delete(pen, true);
+            }
+        }
+
+        [Fact]
+        public void PairedPenIsRenamedAndRemovedOnTheBluetoothTab()
+        {
+            string serial = "E2BT" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string pen = Path.Combine(_fx.Store, serial), paired = Path.Combine(_fx.Store, ".bluetooth-paired");
+            Directory.CreateDirectory(pen);
+            File.WriteAllText(Path.Combine(pen, "properties"), "serial=" + serial + "\nname=E2 pen\nbtaddress=00:11:22:E2:44:55\n");
+            File.AppendAllText(paired, "00:11:22:E2:44:55 " + serial + " E2 pen\n");
+            PagesSheet sheet = Ui.Open(_fx, "bluetoothToolStripMenuItem");
+            try
+            {
+                BluetoothTab tab = _fx.OnUi(() => (BluetoothTab)sheet.SelectedPage);
+                ListBox list = AppFixture.Field<ListBox>(tab, "m_pairedPensListBox");
+                _fx.OnUi(() => { tab.RefreshList(); list.SelectedItem = "E2 pen"; });
+
+                Ui.Post(_fx, () => AppFixture.Field<Button>(tab, "renameBtn").PerformClick());
+                RenameDevice dlg = Ui.Wait<RenameDevice>(_fx);
+                _fx.OnUi(() => Ui.C<TextBox>(dlg, "nameTextBox").Text = "E2 renamed");
+                Ui.Post(_fx, () => Ui.C<Button>(dlg, "okButton").PerformClick());
+                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Contains("E2 renamed")), 10);
+                Assert.Contains("E2 renamed", File.ReadAllText(Path.Combine(_fx.Root, "data", "Evmetix", "penDirector", "obexNames.xml")));
+
+                _fx.OnUi(() => list.SelectedItem = "E2 renamed");
+                Ui.Post(_fx, () => AppFixture.Field<Button>(tab, "removeBtn").PerformClick());
+                Ui.Answer(_fx, "Yes");
+                AppFixture.WaitFor(() => _fx.OnUi(() => !list.Items.Contains("E2 renamed")), 10);
+                Assert.DoesNotContain(serial, File.ReadAllText(paired));
+            }
+            finally
+            {
+                Ui.Close(_fx, sheet);
+                File.WriteAllLines(paired, File.ReadAllLines(paired).Where(l => !l.Contains(serial)));
+                Directory.Delete(pen, true);
+            }
+        }
     }
 }
