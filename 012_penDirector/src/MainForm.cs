@@ -1160,6 +1160,9 @@ namespace penDirector
             penDirectorApp.ISManager.PenDisconnected -= OnInteractivePenDisconnected;
             penDirectorApp.ISManager.StartSynchronization -= OnInteractivePenStartSynchronization;
             ConsoleSession.CurrentSession.Dispose();
+            // Mono: Close does not dispose a form that was never shown, so the tray icons are taken
+            // down here; their finalizers would otherwise reach the display after it has closed.
+            components.Dispose();
         }
 
         private void pairPenToolStripMenuItem_Click(object sender, EventArgs e)

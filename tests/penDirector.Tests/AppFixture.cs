@@ -27,16 +27,45 @@ namespace penDirector.Tests
             Environment.SetEnvironmentVariable("EVMETIX_PEN_STORE", Store);
             Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"));
             Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"));
+            // Two configurations: "Store" keeps page 1.128.0.3 in Root/out; "Post" posts page 9.9.9.9
+            // to the HTTP receiver stand-in (Port) and keeps what failed to post in Root/repost.
+            Port = FreePort();
+            string confDir = Path.Combine(Root, "data", "Inkvendor", "penDirector");
+            Directory.CreateDirectory(confDir);
+            File.WriteAllText(Path.Combine(confDir, "penDirectorConf.xml"),
+                "<penDispatcherConfiguration>" +
+                Conf("Store", "ADPPPost", Path.Combine(Root, "out"), "", "1.128.0.3") +
+                Conf("Post", "SimplePost", Path.Combine(Root, "repost"), "http://127.0.0.1:" + Port + "/", "9.9.9.9") +
+                "</penDispatcherConfiguration>");
 
             _ui = new Thread(() =>
             {
-                try { penDirectorApp.Main(new[] { "-dl" }); }
+                try { typeof(penDirectorApp).GetMethod("Main", BindingFlags.Static | BindingFlags.NonPublic).Invoke(null, new object[] { new[] { "-dl" } }); }
                 catch (Exception e) { MainError = e; }
             });
             _ui.SetApartmentState(ApartmentState.STA);
             _ui.IsBackground = true;
             _ui.Start();
             WaitFor(() => Main != null && Main.IsHandleCreated, 30);
+        }
+
+        public readonly int Port;
+
+        private static string Conf(string name, string type, string folder, string url, string address)
+        {
+            Directory.CreateDirectory(folder);
+            return "<Application name=\"" + name + "\"><TransferProperties><StoragePath>" + folder + "</StoragePath><URL>" + url +
+                "</URL><Type>" + type + "</Type><StoreFile>1</StoreFile></TransferProperties><SubscribedAdresses><Address>" +
+                address + "</Address></SubscribedAdresses></Application>";
+        }
+
+        private static int FreePort()
+        {
+            var l = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            l.Start();
+            int port = ((System.Net.IPEndPoint)l.LocalEndpoint).Port;
+            l.Stop();
+            return port;
         }
 
         public MainForm Main { get { return penDirectorApp.MainForm; } }

@@ -157,7 +157,6 @@ namespace penDirector.Tests
             {
                 Ui.Close(_fx, sheet);
                 File.Delete(Path.Combine(pen, "docked"));
-                AppFixture.WaitFor(() => _fx.OnUi(() => !PenManager.Instance.IsAnyNonCorruptedSyncPenDocked()), 10);
                 Directory.Delete(pen, true);
             }
         }

@@ -30,10 +30,9 @@ namespace penDirector.Tests
         public void StartBuildsTrayAndSettingsWindowWithAllTabs()
         {
             Assert.Null(_fx.MainError);
-            Assert.True(File.Exists(penDirectorApp.LogFilePath.Replace('\\', '/')) || File.Exists(penDirectorApp.LogFilePath));
+            Assert.Contains("Terminal session is active", File.ReadAllText(penDirectorApp.LogFilePath));
             string[] menu = _fx.OnUi(() =>
             {
-                AppFixture.Field<NotifyIcon>(_fx.Main, "penDirectorSysTray");
                 typeof(MainForm).GetMethod("UpdateSystrayMenu", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(_fx.Main, null);
                 return AppFixture.Field<ContextMenuStrip>(_fx.Main, "sysTrayMenu").Items.OfType<ToolStripMenuItem>().Select(i => i.Text).ToArray();
             });
@@ -61,7 +60,7 @@ namespace penDirector.Tests
                 });
                 Assert.Equal(2, (int)penDirectorSettings.Instance.GetProperty("SyncMode"));
                 string saved = File.ReadAllText(Path.Combine(_fx.Root, "data", "Evmetix", "penDirector", "penDirectorSettings.xml"));
-                Assert.Contains("SyncMode", saved);
+                Assert.Contains("<SyncMode>2</SyncMode>", saved);
             }
             finally
             {

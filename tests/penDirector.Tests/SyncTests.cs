@@ -1,0 +1,205 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using penDirectorLogic;
+using Xunit;
+
+namespace penDirector.Tests
+{
+    /// <summary>Issue 8's jobs, through MainForm and its dialogs, with emulated pens in the store.</summary>
+    [Collection("penDirector")]
+    public class SyncTests
+    {
+        private readonly AppFixture _fx;
+
+        public SyncTests(AppFixture fx)
+        {
+            _fx = fx;
+        }
+
+        private static string Stf(string serial, string page)
+        {
+            return "STF 1\nSERIAL " + serial + "\nPAGE " + page + "\nSTROKE 1765800000000 2\n0 100 100 120\n10 110 105 130\n";
+        }
+
+        private void Dock(string serial, string props)
+        {
+            _fx.DockPen(serial, "type=UltimateLargeMem\n" + props, Stf(serial, "1.128.0.3"));
+            AppFixture.WaitFor(() => PenManager.Instance.GetDockedPens().Any(p => p.GetId() == serial), 20);
+        }
+
+        private void Undock(string serial)
+        {
+            File.Delete(Path.Combine(_fx.Store, serial, "docked"));
+            AppFixture.WaitFor(() => !PenManager.Instance.GetDockedPens().Any(p => p.GetId() == serial), 20);
+        }
+
+        private static ITransaction WaitTransaction(string serial)
+        {
+            ITransaction found = null;
+            AppFixture.WaitFor(() =>
+            {
+                object[] items = JobRouter.Instance.TransactionLog.GetMaxTransactionsMerged().Items ?? new object[0];
+                found = items.OfType<ITransaction>().LastOrDefault(t => t.Common != null && (t.Common.PenId ?? "").Contains(serial));
+                return found != null;
+            }, 30);
+            return found;
+        }
+
+        private void CallMainForm(string handler, object args)
+        {
+            _fx.OnUi(() => typeof(MainForm).GetMethod(handler, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(_fx.Main, new[] { null, args }));
+        }
+
+        private static void SetSetting(string name, int value)
+        {
+            penDirectorSettings.Instance.SetProperty(name, value);
+        }
+
+        [Fact]
+        public void DoubleClickSynchronizesDockedPenStoresItAndGivesFeedback()
+        {
+            const string serial = "7000000000001";
+            SetSetting("NotifyAction", 2);
+            SetSetting("ShowProgressBar", 1);
+            try
+            {
+                Dock(serial, "");
+                CallMainForm("penDirectorSysTray_DoubleClick", EventArgs.Empty);
+                AppFixture.WaitFor(() => _fx.OnUi(() => Application.OpenForms.OfType<SynchroProgressDialog>().Any()), 20);
+
+                Assert.Equal(StatusType.SUCCESS, WaitTransaction(serial).Common.Status);
+                string pgc = Directory.GetFiles(Path.Combine(_fx.Root, "out"), "*.pgc").Select(File.ReadAllText).Single(t => t.Contains(serial));
+                Assert.Contains("PAGE 1.128.0.3", pgc);
+                string strokes = Path.Combine(_fx.Store, serial, "objects", "strokes.stf2");
+                Assert.False(File.Exists(strokes) && File.ReadAllText(strokes).Contains("1.128.0.3")); // cleared from the pen
+                AppFixture.WaitFor(() => _fx.OnUi(() => _fx.Main.LastSysTrayNotifyType == MainForm.SysTrayNotifyTypes.TRANSACTION
+                    && _fx.Main.Transaction.Common.PenId.Contains(serial)), 10);
+            }
+            finally
+            {
+                SetSetting("NotifyAction", 1);
+                SetSetting("ShowProgressBar", 0);
+                Undock(serial);
+            }
+        }
+
+        [Fact]
+        public void LockedPenIsUnlockedInTheDialogAndNextTimeWithTheSavedPassword()
+        {
+            const string serial = "7000000000002";
+            Dock(serial, "password=secret\nlocked=1\n");
+            _fx.OnUi(() => AppFixture.Field<ToolStripMenuItem>(_fx.Main, "synchronizeToolStripMenuItem").PerformClick());
+            AppFixture.WaitFor(() => _fx.OnUi(() => Application.OpenForms.OfType<UnlockPenDlg>().Any()), 20);
+            _fx.OnUi(() =>
+            {
+                UnlockPenDlg dlg = Application.OpenForms.OfType<UnlockPenDlg>().Single();
+                AppFixture.Field<TextBox>(dlg, "edtPassword").Text = "secret";
+                AppFixture.Field<CheckBox>(dlg, "chbSavePassword").Checked = true;
+                AppFixture.Field<Button>(dlg, "btnOK").PerformClick();
+            });
+            Assert.Equal(StatusType.SUCCESS, WaitTransaction(serial).Common.Status);
+
+            Undock(serial);
+            string props = Path.Combine(_fx.Store, serial, "properties");
+            File.WriteAllText(props, File.ReadAllText(props).Replace("locked=0", "locked=1"));
+            Dock(serial, "password=secret\nlocked=1\n");
+            AppFixture.WaitFor(() => File.ReadAllText(props).Contains("locked=0"), 20);
+            Undock(serial);
+        }
+
+        [Fact]
+        public void PenNotificationWithPsendSynchronizesWithoutAsking()
+        {
+            const string serial = "7000000000003";
+            Dock(serial, "");
+            try
+            {
+                string dir = Path.Combine(_fx.Store, serial, "notifications");
+                Directory.CreateDirectory(dir);
+                File.WriteAllText(Path.Combine(dir, "1765800000000-1-1"), "{\"pSend\": true}");
+                Assert.Equal(StatusType.SUCCESS, WaitTransaction(serial).Common.Status);
+            }
+            finally
+            {
+                Undock(serial);
+            }
+        }
+
+        [Fact]
+        public void LowBatteryIconShowsWhileAPenIsBelowTheAlertLevel()
+        {
+            const string serial = "7000000000004";
+            Dock(serial, "battery=10\n");
+            NotifyIcon icon = AppFixture.Field<NotifyIcon>(_fx.Main, "LowBatteryIcon");
+            AppFixture.WaitFor(() => _fx.OnUi(() => icon.Visible), 20);
+            Undock(serial);
+            AppFixture.WaitFor(() => _fx.OnUi(() => !icon.Visible), 20);
+        }
+
+        [Fact]
+        public void TransactionHistoryListsFiltersAndClearsTheLog()
+        {
+            var t = new RepostTransactionType { Common = new PenMeta() };
+            t.Common.PenId = "7000000000005";
+            t.Common.Status = StatusType.SUCCESS;
+            JobRouter.Instance.TransactionLog.AddTransaction(t);
+            _fx.OnUi(() => AppFixture.Field<ToolStripMenuItem>(_fx.Main, "transactionHistoryToolStripMenuItem").PerformClick());
+            TransactionForm form = _fx.OnUi(() => Application.OpenForms.OfType<TransactionForm>().Single());
+            ListView list = AppFixture.Field<ListView>(form, "transactionsList");
+            Func<bool> listed = () => _fx.OnUi(() => list.Items.Cast<ListViewItem>().Any(i => i.SubItems[4].Text == "7000000000005"));
+            Assert.True(listed());
+
+            ComboBox filter = AppFixture.Field<ComboBox>(form, "filterComboBox");
+            _fx.OnUi(() => filter.SelectedIndex = 2); // penKeyLoader transactions only
+            Assert.False(listed());
+            _fx.OnUi(() => filter.SelectedIndex = 0);
+            Assert.True(listed());
+
+            AnswerNextMessageBox(DialogResult.Yes);
+            _fx.OnUi(() => AppFixture.Field<Button>(form, "clearLogBtn").PerformClick());
+            Assert.Equal(0, _fx.OnUi(() => list.Items.Count));
+            Assert.True(JobRouter.Instance.TransactionLog.IsEmpty());
+            _fx.OnUi(() => form.Close());
+        }
+
+        [Fact]
+        public void RepostTimerPostsStoredDocumentsAndDeletesThem()
+        {
+            string pgc = Path.Combine(_fx.Root, "repost", "failed.pgc");
+            File.WriteAllText(pgc, "PGC 1\nSERIAL 7000000000006\nBRAND\nOWNER ||\nTIME 0 0\n");
+            string received = Path.Combine(_fx.Root, "http");
+            string exe = Path.Combine(Path.GetDirectoryName(typeof(SyncTests).Assembly.Location), "HttpReceiver.exe");
+            using (Process receiver = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" " + _fx.Port + " \"" + received + "\"")
+                   { UseShellExecute = false, RedirectStandardOutput = true }))
+            {
+                try
+                {
+                    receiver.StandardOutput.ReadLine(); // "HttpReceiver listening on ..."
+                    CallMainForm("_automaticRepostTimer_Tick", EventArgs.Empty);
+                    AppFixture.WaitFor(() => !File.Exists(pgc), 30);
+                    Assert.Contains("SERIAL 7000000000006", File.ReadAllText(Path.Combine(received, "000001.body")));
+                }
+                finally
+                {
+                    receiver.Kill();
+                }
+            }
+        }
+
+        /// <summary>Answers the next modal message box from another thread.</summary>
+        private static void AnswerNextMessageBox(DialogResult answer)
+        {
+            new Thread(() =>
+            {
+                Form box = null;
+                AppFixture.WaitFor(() => (box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name.Contains("MessageBox"))) != null, 20);
+                box.Invoke((Action)(() => box.DialogResult = answer));
+            }) { IsBackground = true }.Start();
+        }
+    }
+}
