@@ -14,6 +14,8 @@ Partial Public Class Principal
 
 #Region "PROCESOS INDIVIDUALES FICHEROS"
 
+    Dim ficheroWacomRenombrado As String = String.Empty
+
     Private Sub FSWSplit_Created(ByVal sender As Object, ByVal e As System.IO.FileSystemEventArgs) Handles FSWSplit.Created
 
         Try
@@ -168,12 +170,15 @@ Partial Public Class Principal
                 System.IO.File.Delete(e.FullPath)
             End If
 
-            If infoFichero.Extension.ToLower = ".wacom" Then
+            ' Mono's watcher reports the rename below as a new file (Windows reports it as Renamed,
+            ' which is not handled), so the request this handler has just renamed is skipped.
+            If infoFichero.Extension.ToLower = ".wacom" And String.Compare(e.FullPath, ficheroWacomRenombrado) <> 0 Then
                 EscribirLogFicheros("FICHERO WACOM DETECTADO", e.FullPath)
                 ' The whole path is lower-cased and the current ticks are inserted before the
                 ' extension to give each request a unique name. Example: "C:\In\A.wacom" with
                 ' ticks 123 becomes "c:\in\a123.wacom".
                 Dim ficheroSolicitud As String = e.FullPath.ToLower.Replace(".wacom", DateTime.Now.Ticks & ".wacom")
+                ficheroWacomRenombrado = ficheroSolicitud
                 System.IO.File.Move(e.FullPath.ToString, ficheroSolicitud)
 
                 ActualizarFormularioEnviando(ficheroSolicitud)

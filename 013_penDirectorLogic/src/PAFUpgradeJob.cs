@@ -304,7 +304,7 @@ namespace penDirectorLogic
             }
             catch(Exception e)
             {
-                // Any failure after Cancel is reported as ABORTED rather than FAILED.
+                // Any failure after Cancel is reported as CANCELED rather than FAILED.
                 transaction.Common.Status = This._CancelUpdate ? StatusType.CANCELED : StatusType.FAILED;
                 FileLoggerImpl.Instance.error("Failed to upgrade pen.", e);
                 return;

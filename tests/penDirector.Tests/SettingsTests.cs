@@ -137,10 +137,10 @@ namespace penDirector.Tests
         {
             string serial = "E2PIN" + Guid.NewGuid().ToString("N").Substring(0, 6);
             string pen = Path.Combine(_fx.Store, serial);
-            _fx.DockPen(serial, "type=USB\npin=1234\n", null);
             PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
             try
             {
+                _fx.DockPen(serial, "type=USB\npin=1234\n", null);
                 ComboBox pens = _fx.OnUi(() => Ui.C<ComboBox>(sheet, "cmbCurrentPen"));
                 AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.Cast<object>().Any(i => i.ToString().Contains(serial))), 20);
                 _fx.OnUi(() => pens.SelectedItem = pens.Items.Cast<object>().First(i => i.ToString().Contains(serial)));

@@ -131,12 +131,14 @@ namespace penDirector.Tests
         }
 
         [Fact]
-        public void LowBatteryIconShowsWhileAPenIsBelowTheAlertLevel()
+        public void DockedPenShowsInTooltipAndLowBatteryIconWhileBelowTheAlertLevel()
         {
             const string serial = "7000000000004";
             Dock(serial, "battery=10\n");
             NotifyIcon icon = AppFixture.Field<NotifyIcon>(_fx.Main, "LowBatteryIcon");
             AppFixture.WaitFor(() => _fx.OnUi(() => icon.Visible), 20);
+            NotifyIcon tray = AppFixture.Field<NotifyIcon>(_fx.Main, "penDirectorSysTray");
+            AppFixture.WaitFor(() => _fx.OnUi(() => tray.Text.StartsWith("Battery: 10%")), 20); // the tooltip shows the pen
             Undock(serial);
             AppFixture.WaitFor(() => _fx.OnUi(() => !icon.Visible), 20);
         }
