@@ -361,13 +361,16 @@ Partial Public Class Principal
 
                 If My.Settings.ap701c = 1 And IO.File.Exists(PathAplicacion & "ap701c\getstrokes.exe") Then
                     Dim path As String = Application.StartupPath & "\"
-                    p.StartInfo.FileName = path & "ap701c\getstrokes.exe"
+                    ' The process is started with the system's separator (Mono's Process does not map "\").
+                    p.StartInfo.FileName = (path & "ap701c\getstrokes.exe").Replace("\", IO.Path.DirectorySeparatorChar)
 
-                    p.StartInfo.WorkingDirectory = path & "ap701c\"
+                    p.StartInfo.WorkingDirectory = (path & "ap701c\").Replace("\", IO.Path.DirectorySeparatorChar)
                 End If
 
                 Dim operadorComillas As Char = """"
-                p.StartInfo.Arguments = """" & txtRutaEscucha.Text & ""
+                ' The folder goes quoted without its final "\" (a "\" before the closing quote would
+                ' escape it; Mono's argument parser also refuses a lone trailing "\").
+                p.StartInfo.Arguments = """" & txtRutaEscucha.Text.TrimEnd("\"c) & """"
                 ' A non-empty VisorTrazos replaces the whole argument string with "noborrar".
                 If String.Compare(My.Settings.VisorTrazos, String.Empty) <> 0 Then
                     p.StartInfo.Arguments = "noborrar"

@@ -1177,7 +1177,7 @@ Partial Class Principal
         'FSWGetstrokes
         '
         Me.FSWGetstrokes.EnableRaisingEvents = True
-        Me.FSWGetstrokes.Filter = "getstrokes.log"
+        Me.FSWGetstrokes.Filter = "GetStrokes.log"
         Me.FSWGetstrokes.NotifyFilter = CType(System.IO.NotifyFilters.LastWrite, System.IO.NotifyFilters)
         Me.FSWGetstrokes.SynchronizingObject = Me
         '

@@ -1160,9 +1160,10 @@ namespace penDirector
             penDirectorApp.ISManager.PenDisconnected -= OnInteractivePenDisconnected;
             penDirectorApp.ISManager.StartSynchronization -= OnInteractivePenStartSynchronization;
             ConsoleSession.CurrentSession.Dispose();
-            // Mono: Close does not dispose a form that was never shown, so the tray icons are taken
-            // down here; their finalizers would otherwise reach the display after it has closed.
-            components.Dispose();
+            // Mono: the tray icons are taken down here; a tray icon still shown when the program ends
+            // is removed by its finalizer after the display has closed, which ends the process.
+            this.penDirectorSysTray.Visible = false;
+            this.LowBatteryIcon.Visible = false;
         }
 
         private void pairPenToolStripMenuItem_Click(object sender, EventArgs e)

@@ -11,7 +11,7 @@ using Evmetix.Live.PenAccess.Common;
 namespace Evmetix.Live.PenAccess.Client.Impl
 {
     internal class EmulatedPen : IPen, IPenProperties, IPenStrokes, IPenStrokesPages, IPenMemory, IPenConnection, IPenSecurity,
-        IPenAutoPower, IPenBluetooth, IPenMaintenance, IPenNotifications, IErrorPen, IPenUpgradeable, IPenEncryption
+        IPenAutoPower, IPenBluetooth, IPenPatternLicense, IPenMaintenance, IPenNotifications, IErrorPen, IPenUpgradeable, IPenEncryption
     {
         internal const long TotalMemory = 8L * 1024 * 1024;
         private static readonly int[] OffValues = { 0, 900, 1800, 3600, 7200, 14400, 28800 };
@@ -131,6 +131,8 @@ namespace Evmetix.Live.PenAccess.Client.Impl
         public IPenData[] GetStrokes()
         {
             byte[] data = Strokes();
+            if (data != null)
+                RequireLicence(Stf.Pages(data));
             OnProgress(100);
             return data == null ? new IPenData[0] : new IPenData[] { new StfPenData(_serial, data) };
         }
@@ -165,6 +167,7 @@ namespace Evmetix.Live.PenAccess.Client.Impl
             var wanted = new HashSet<string>(pages.Select(p => p.ToString()));
             if (data == null || !Stf.Pages(data).Any(wanted.Contains))
                 return new IPenData[0];
+            RequireLicence(Stf.Pages(data).Where(wanted.Contains));
             return new IPenData[] { new StfPenData(_serial, Stf.Filter(data, wanted.Contains)) };
         }
 
@@ -188,7 +191,7 @@ namespace Evmetix.Live.PenAccess.Client.Impl
             return PenStore.Objects(_serial).Sum(f => new System.IO.FileInfo(f).Length);
         }
 
-        public long GetTotalMemory() { return TotalMemory; }
+        public long GetTotalMemory() { return Int(Prop("totalmemory"), TotalMemory); }
 
         // ---- IPenConnection
         public ConnectionType GetConnection() { return PenStore.Docking(_serial); }
@@ -243,6 +246,39 @@ namespace Evmetix.Live.PenAccess.Client.Impl
             if (string.IsNullOrEmpty(pin) || !pin.All(char.IsDigit))
                 throw new PenException(PEN_ERROR.PEN_ERROR_INVALID_PARAMETER, "A PIN is made of digits.");
             PenStore.SetProperty(_serial, "pin", pin);
+        }
+
+        // ---- IPenPatternLicense: "licensedpages" names the pages (D.S.B.P, * fits any part) whose strokes need
+        // the licence; "licenseexpiry" (ms since 1970) ends an active licence; "licenseduration" (ms) is a licence
+        // not yet activated, which the first read of licensed pages activates.
+        public ulong GetExpiration()
+        {
+            string expiry = Prop("licenseexpiry");
+            if (expiry == null)
+                throw new PenException(PEN_ERROR.LicenseRequired, "The pen " + _serial + " holds no pattern licence.");
+            return (ulong)Math.Max(0, Int(expiry, 0));
+        }
+
+        public ulong GetDuration() { return (ulong)Math.Max(0, Int(Prop("licenseduration"), 0)); }
+
+        private void RequireLicence(IEnumerable<string> pages)
+        {
+            string[] licensed = (Prop("licensedpages") ?? "").Split(new[] { ' ', ',' }, StringSplitOptions.RemoveEmptyEntries);
+            if (!pages.Any(p => licensed.Any(l => Fits(l, p))))
+                return;
+            long now = (long)(DateTime.UtcNow - new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)).TotalMilliseconds;
+            if (Int(Prop("licenseexpiry"), 0) > now)
+                return;
+            long duration = Int(Prop("licenseduration"), 0);
+            if (duration <= 0)
+                throw new PenException(PEN_ERROR.LicenseRequired, "The pages need a pattern licence the pen " + _serial + " does not hold.");
+            PenStore.SetProperties(_serial, Pair("licenseexpiry", (now + duration).ToString(CultureInfo.InvariantCulture)), Pair("licenseduration", null));
+        }
+
+        private static bool Fits(string pattern, string page)
+        {
+            string[] a = pattern.Split('.'), b = page.Split('.');
+            return a.Length == b.Length && a.Zip(b, (x, y) => x == "*" || x == y).All(ok => ok);
         }
 
         // ---- IPenMaintenance

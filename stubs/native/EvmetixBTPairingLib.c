@@ -1,5 +1,6 @@
 /* Stand-in for the native EvmetixBTPairingLib (called by 004 Evmetix.Bluetooth.Pairing): a simulated
- * Bluetooth radio, always enabled. Its devices in range are the emulated pens of the pen store
+ * Bluetooth radio, enabled unless the file <store>/.bluetooth-off exists (then it sees no devices). Its
+ * devices in range are the emulated pens of the pen store
  * ($EVMETIX_PEN_STORE, default /tmp/evmetix-pen-store, see stubs/README.md) whose properties say
  * discoverable=1; their name and btaddress come from the same properties. Pairing checks the pen's
  * pin property when it has one. Paired devices persist in <store>/.bluetooth-paired, one line each:
@@ -35,6 +36,13 @@ static const char *store(void)
 }
 
 static void paired_path(char *buf, size_t n) { snprintf(buf, n, "%s/.bluetooth-paired", store()); }
+
+static int radio_on(void)
+{
+    char path[1024];
+    snprintf(path, sizeof path, "%s/.bluetooth-off", store());
+    return access(path, F_OK) != 0;
+}
 
 static void chomp(char *s)
 {
@@ -167,7 +175,7 @@ static uint16_t *to_utf16(const char *s, uint16_t *out, size_t max)
 int abtpairBTEnabled(uint8_t *enabled)
 {
     if (!enabled) return INVALIDPARAMETER;
-    *enabled = 1;
+    *enabled = (uint8_t)radio_on();
     return OK;
 }
 
@@ -177,7 +185,7 @@ int abtpairScanDevices(Device ***devices, int *count, int searchType)
     char address[64], name[256];
     List l = { 0 };
     if (!devices || !count) return INVALIDPARAMETER;
-    DIR *d = opendir(store());
+    DIR *d = radio_on() ? opendir(store()) : NULL;
     if (d) {
         struct dirent *e;
         while ((e = readdir(d))) {
