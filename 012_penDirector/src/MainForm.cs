@@ -535,8 +535,8 @@ namespace penDirector
                         PenManager.AdjustPenTime(pen);
                     }
 
-                    // Automatic sync starts only when the connection reads EMPTY_CONNECTION. That
-                    // is also the value kept when the connection query throws before assigning.
+                    // Automatic sync starts only when the connection was read (not EMPTY_CONNECTION,
+                    // the value kept when the connection query throws before assigning).
                     ConnectionType typeConnection = ConnectionType.EMPTY_CONNECTION;
                     try
                     {
@@ -579,7 +579,7 @@ namespace penDirector
                     {
                         if (ConsoleSession.CurrentSession.Active)
                         {
-                            if (typeConnection == ConnectionType.EMPTY_CONNECTION)
+                            if (typeConnection != ConnectionType.EMPTY_CONNECTION)
                             {
                                 this.StartFullSynchronizationForPen((IPen) pen);
                             }

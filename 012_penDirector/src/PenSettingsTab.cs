@@ -193,12 +193,16 @@ namespace penDirector
             // Removing and reinserting each item at the same index makes the combo read each pen
             // title again, for instance after an unlock changes it. Removing the selected item can
             // drop the selection, so the selection saved above is put back afterwards.
+            // The handler is detached while items are moved: on Mono removing the selected item reports
+            // a passing "no selection", which would rebind the panel and refresh it again without end.
+            cmbCurrentPen.SelectedIndexChanged -= cmbCurrentPen_SelectedIndexChanged;
             for (int i = 0; i < cmbCurrentPen.Items.Count; ++i)
             {
                 object item = cmbCurrentPen.Items[i];
                 cmbCurrentPen.Items.Remove(cmbCurrentPen.Items[i]);
                 cmbCurrentPen.Items.Insert(i, item);
             }
+            cmbCurrentPen.SelectedIndexChanged += cmbCurrentPen_SelectedIndexChanged;
             if (oldSelectedItem != null)
             {
                 cmbCurrentPen.SelectedItem = oldSelectedItem;

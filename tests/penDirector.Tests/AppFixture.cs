@@ -29,6 +29,10 @@ namespace penDirector.Tests
             Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"));
             // Two configurations: "Store" keeps page 1.128.0.3 in Root/out; "Post" posts page 9.9.9.9
             // to the HTTP receiver stand-in (Port) and keeps what failed to post in Root/repost.
+            // Docked pens wait for a manual sync unless a test sets SyncMode itself.
+            Directory.CreateDirectory(Path.Combine(Root, "data", "Evmetix", "penDirector"));
+            File.WriteAllText(Path.Combine(Root, "data", "Evmetix", "penDirector", "penDirectorSettings.xml"),
+                "<Properties><SyncMode>3</SyncMode></Properties>");
             Port = FreePort();
             string confDir = Path.Combine(Root, "data", "Inkvendor", "penDirector");
             Directory.CreateDirectory(confDir);

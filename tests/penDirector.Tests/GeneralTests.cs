@@ -74,5 +74,132 @@ namespace penDirector.Tests
                 Ui.Close(_fx, sheet);
             }
         }
+
+        [Fact]
+        public void PenUpgraderDownloadsTheFirmwareToTheChosenPen()
+        {
+            string serial = "E2UPG" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string pen = Path.Combine(_fx.Store, serial), package = Path.Combine(_fx.Root, serial + ".dfu");
+            File.WriteAllText(package, "EVMETIX-FIRMWARE 1\nPID 4660\nVID 1234\nVERSION 2.0\n");
+            _fx.DockPen(serial, "type=NJI\npid=4660\nvid=1234\nfirmware=1.0\n", null);
+            penDirectorSettings.Instance.SetProperty("PathToDfu", package);
+            PagesSheet sheet = Ui.Open(_fx, "generalToolStripMenuItem");
+            UpgraderForm upgrader = null;
+            try
+            {
+                upgrader = _fx.OnUi(() =>
+                {
+                    AppFixture.Field<Button>((GeneralTab)sheet.SelectedPage, "penUpgraderBtn").PerformClick();
+                    return Application.OpenForms.OfType<UpgraderForm>().Single();
+                });
+                ComboBox pens = AppFixture.Field<ComboBox>(upgrader, "pensComboBox");
+                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.Cast<object>().Any(i => i.ToString().Contains(serial))), 20);
+                _fx.OnUi(() =>
+                {
+                    pens.SelectedItem = pens.Items.Cast<object>().First(i => i.ToString().Contains(serial));
+                    AppFixture.Field<Button>(upgrader, "btnDownload").PerformClick();
+                });
+                AppFixture.WaitFor(() => _fx.OnUi(() => AppFixture.Field<Label>(upgrader, "lblMessage").Text == "The pen was upgraded."), 30);
+                Assert.Contains("firmware=2.0", File.ReadAllText(Path.Combine(pen, "properties")));
+            }
+            finally
+            {
+                if (upgrader != null) _fx.OnUi(() => upgrader.Close());
+                Ui.Close(_fx, sheet);
+                penDirectorSettings.Instance.SetProperty("PathToDfu", "");
+                Directory.Delete(pen, true);
+            }
+        }
+
+        /// <summary>A self-signed certificate made for the tests (CN=E2 pen, RSA 512).</summary>
+        private const string Cer = "MIIBezCCASWgAwIBAgIUCEGg5i9RWTJrqqmfBnIB4TQ5AlYwDQYJKoZIhvcNAQELBQAwETEPMA0GA1UEAwwGRTIgcGVuMCAXDTI2MTIxNTEyMjIyOFoYDzIxMjYxMTIxMTIyMjI4WjARMQ8wDQYDVQQDDAZFMiBwZW4wXDANBgkqhkiG9w0BAQEFAANLADBIAkEA0ScofqSsS5+/v+/X4hloefuWjT3S6JQpc1QQkmFClsTqsX7s2eEDsmGxd/OyNUQt+IQeUCsyxbcnVPG5tfC8HQIDAQABo1MwUTAdBgNVHQ4EFgQUwY53jDyuQ0wy5yP4xUtZm/vg8eowHwYDVR0jBBgwFoAUwY53jDyuQ0wy5yP4xUtZm/vg8eowDwYDVR0TAQH/BAUwAwEB/zANBgkqhkiG9w0BAQsFAANBABtkB36pqt/hrtWFzGnExP8HwIPHrpuDMzK8z0p3wcNaw88v1wiG6HyUDoRzlVC3JBFcpF6zudvSaJeAyDRS+bo=";
+
+        [Fact]
+        public void PenKeyLoaderInstallsACertificateWritesTheRegistrationFileAndRemovesIt()
+        {
+            string serial = "E2KEY" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string pen = Path.Combine(_fx.Store, serial), reg = Path.Combine(_fx.Root, serial + ".xml");
+            _fx.DockPen(serial, "type=NovaPenLite\n", null);
+            PagesSheet sheet = Ui.Open(_fx, "generalToolStripMenuItem");
+            penKeyLoader loader = null;
+            try
+            {
+                loader = _fx.OnUi(() =>
+                {
+                    AppFixture.Field<Button>((GeneralTab)sheet.SelectedPage, "penKeyLoaderBtn").PerformClick();
+                    return Application.OpenForms.OfType<penKeyLoader>().Single();
+                });
+                ComboBox pens = AppFixture.Field<ComboBox>(loader, "pensComboBox"), modes = AppFixture.Field<ComboBox>(loader, "modeComboBox");
+                Label status = AppFixture.Field<Label>(loader, "applyInfoLabel");
+                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.OfType<Evmetix.Live.PenAccess.Client.IPen>().Any(p => p.GetId() == serial)), 20);
+                Action<penKeyLoader.ModeItem.ModeType> apply = mode => _fx.OnUi(() =>
+                {
+                    pens.SelectedItem = pens.Items.OfType<Evmetix.Live.PenAccess.Client.IPen>().First(p => p.GetId() == serial);
+                    modes.SelectedItem = modes.Items.Cast<penKeyLoader.ModeItem>().First(m => m.Mode == mode);
+                    status.Text = "";
+                    AppFixture.Field<Button>(loader, "applyButton").PerformClick();
+                });
+
+                CertificateCert cert = _fx.OnUi(() => (CertificateCert)modes.Items.Cast<penKeyLoader.ModeItem>().First(m => m.Mode == penKeyLoader.ModeItem.ModeType.INSTALL_CERT).ModeImplementation);
+                _fx.OnUi(() =>
+                {
+                    // What the certificate's browse button reads from the chosen file.
+                    typeof(CertificateCert).GetField("_certificate", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                        .SetValue(cert, new Evmetix.Live.PenAccess.Client.EvmetixEncryptionCertificate(Convert.FromBase64String(Cer)));
+                    Ui.C<TextBox>(cert, "RegFileTextBox").Text = reg;
+                });
+                apply(penKeyLoader.ModeItem.ModeType.INSTALL_CERT);
+                AppFixture.WaitFor(() => _fx.OnUi(() => status.Text == "succeeded"), 20);
+                Assert.True(File.Exists(Path.Combine(pen, "objects", "certificate.der")));
+                Assert.Contains(serial, File.ReadAllText(reg));
+
+                apply(penKeyLoader.ModeItem.ModeType.REMOVE_CERT);
+                AppFixture.WaitFor(() => _fx.OnUi(() => status.Text == "succeeded"), 20);
+                Assert.False(File.Exists(Path.Combine(pen, "objects", "certificate.der")));
+            }
+            finally
+            {
+                if (loader != null) _fx.OnUi(() => loader.Close());
+                Ui.Close(_fx, sheet);
+                Directory.Delete(pen, true);
+            }
+        }
+
+        [Fact]
+        public void ProAuthenticationModeMakesAKeyForANewKeyNameAndLoadsItIntoThePen()
+        {
+            string serial = "E2AUT" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
+            _fx.DockPen(serial, "type=NovaPenLite\n", null);
+            File.WriteAllText(Path.Combine(pen, "docked"), "bluetooth");
+            penDirectorSettings.Instance.SetProperty("PenKeyLoaderProEnabled", true);
+            penKeyLoader loader = null;
+            try
+            {
+                loader = _fx.OnUi(() => { penKeyLoader l = new penKeyLoader(); l.Show(); return l; });
+                ComboBox pens = AppFixture.Field<ComboBox>(loader, "pensComboBox"), modes = AppFixture.Field<ComboBox>(loader, "modeComboBox");
+                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.OfType<Evmetix.Live.PenAccess.Client.IPen>().Any(p => p.GetId() == serial)), 20);
+                string puk = _fx.OnUi(() =>
+                {
+                    pens.SelectedItem = pens.Items.OfType<Evmetix.Live.PenAccess.Client.IPen>().First(p => p.GetId() == serial);
+                    penKeyLoader.ModeItem auth = modes.Items.Cast<penKeyLoader.ModeItem>().First(m => m.Mode == penKeyLoader.ModeItem.ModeType.INSTALL_AUTHENT);
+                    modes.SelectedItem = auth;
+                    penKeyLoaderControl control = (penKeyLoaderControl)auth.ModeImplementation.GetControls();
+                    control.loadAuthControl.domainComboBox.Text = "E2 domain";
+                    control.loadAuthControl.keyNameComboBox.Text = serial;
+                    AppFixture.Field<Button>(loader, "applyButton").PerformClick();
+                    return AuthenticationKeyStore.Load().GetPuk("E2 domain", serial);
+                });
+                Assert.Equal(16, puk.Length);
+                string authenticator = Path.Combine(pen, "objects", "authenticator");
+                AppFixture.WaitFor(() => File.Exists(authenticator), 20);
+                Assert.Equal(puk, BitConverter.ToString(File.ReadAllBytes(authenticator)).Replace("-", ""));
+            }
+            finally
+            {
+                if (loader != null) _fx.OnUi(() => loader.Close());
+                penDirectorSettings.Instance.SetProperty("PenKeyLoaderProEnabled", false);
+                Directory.Delete(pen, true);
+            }
+        }
     }
 }

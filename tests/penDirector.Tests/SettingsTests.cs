@@ -133,7 +133,7 @@ namespace penDirector.Tests
         }
 
         [Fact]
-        public void PinChangedOnTheUsbPenPanelIsWrittenToThePen()
+        public void PinAndPasswordSetOnTheUsbPenPanelAreWrittenToThePen()
         {
             string serial = "E2PIN" + Guid.NewGuid().ToString("N").Substring(0, 6);
             string pen = Path.Combine(_fx.Store, serial);
@@ -152,6 +152,20 @@ namespace penDirector.Tests
                 _fx.OnUi(() => Ui.C<TextBox>(dlg, "edtNewPin").Text = Ui.C<TextBox>(dlg, "edtConfirmPin").Text = "4321");
                 Ui.Post(_fx, () => Ui.C<Button>(dlg, "btnOK").PerformClick());
                 AppFixture.WaitFor(() => File.ReadAllText(Path.Combine(pen, "properties")).Contains("pin=4321"), 10);
+
+                // The pen has no password, so the password button opens SetPasswordDlg.
+                Button password = _fx.OnUi(() => Ui.C<Button>(sheet, "btnChangePassword"));
+                AppFixture.WaitFor(() => _fx.OnUi(() => password.Enabled), 20);
+                Ui.Post(_fx, () => password.PerformClick());
+                SetPasswordDlg set = Ui.Wait<SetPasswordDlg>(_fx);
+                _fx.OnUi(() =>
+                {
+                    Ui.C<TextBox>(set, "edtNewPassword").Text = Ui.C<TextBox>(set, "edtConformPassword").Text = "secret";
+                    Ui.C<TextBox>(set, "edtPasswordHint").Text = "e2 hint";
+                });
+                Ui.Post(_fx, () => Ui.C<Button>(set, "btnOK").PerformClick());
+                AppFixture.WaitFor(() => File.ReadAllText(Path.Combine(pen, "properties")).Contains("password=secret"), 10);
+                Assert.Contains("passwordhint=e2 hint", File.ReadAllText(Path.Combine(pen, "properties")));
             }
             finally
             {
@@ -193,6 +207,46 @@ namespace penDirector.Tests
             {
                 Ui.Close(_fx, sheet);
                 File.WriteAllLines(paired, File.ReadAllLines(paired).Where(l => !l.Contains(serial)));
+                Directory.Delete(pen, true);
+            }
+        }
+
+        [Fact]
+        public void PairingWizardFindsADiscoverablePenAndPairsItWithItsPinInTheSecondTry()
+        {
+            string serial = "E2PAIR" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string pen = Path.Combine(_fx.Store, serial), paired = Path.Combine(_fx.Store, ".bluetooth-paired");
+            Directory.CreateDirectory(pen);
+            File.WriteAllText(Path.Combine(pen, "properties"), "serial=" + serial + "\nname=" + serial + "\nbtaddress=00:11:22:E2:55:66\ndiscoverable=1\npin=1234\n");
+            PagesSheet sheet = Ui.Open(_fx, "bluetoothToolStripMenuItem");
+            try
+            {
+                BluetoothTab tab = _fx.OnUi(() => (BluetoothTab)sheet.SelectedPage);
+                _fx.OnUi(() => AppFixture.Field<Button>(tab, "addPenBtn").PerformClick());
+                PairDeviceStart start = Ui.Wait<PairDeviceStart>(_fx);
+                Ui.Post(_fx, () => Ui.C<Button>(start, "buttonSearch").PerformClick());
+                PairDeviceProcess process = Ui.Wait<PairDeviceProcess>(_fx);
+                ListBox found = Ui.C<ListBox>(process, "m_listBoxDevices");
+                AppFixture.WaitFor(() => _fx.OnUi(() => found.Items.Contains(serial)), 20);
+                _fx.OnUi(() => found.SelectedItem = serial);
+                Ui.Post(_fx, () => Ui.C<Button>(process, "buttonPair").PerformClick());
+
+                PairDeviceFinish finish = Ui.Wait<PairDeviceFinish>(_fx);
+                TextBox pin = Ui.C<TextBox>(finish, "textBoxPin");
+                Label status = Ui.C<Label>(finish, "labelStatus");
+                _fx.OnUi(() => { pin.Text = "9999"; Ui.C<Button>(finish, "buttonNext").PerformClick(); });
+                Assert.Equal("Wrong PIN", _fx.OnUi(() => status.Text));
+                _fx.OnUi(() => { pin.Text = "1234"; Ui.C<Button>(finish, "buttonNext").PerformClick(); });
+                Assert.Contains(serial, File.ReadAllText(paired));
+                _fx.OnUi(() => pin.Text = "E2 paired pen");
+                Ui.Post(_fx, () => Ui.C<Button>(finish, "buttonCancel").PerformClick());
+                ListBox list = AppFixture.Field<ListBox>(tab, "m_pairedPensListBox");
+                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Contains("E2 paired pen")), 10);
+            }
+            finally
+            {
+                Ui.Close(_fx, sheet);
+                if (File.Exists(paired)) File.WriteAllLines(paired, File.ReadAllLines(paired).Where(l => !l.Contains(serial)));
                 Directory.Delete(pen, true);
             }
         }

@@ -66,7 +66,7 @@ namespace penDirector.Tests
             {
                 _fx.OnUi(() =>
                 {
-                    AppFixture.Field<RadioButton>((SyncronizationTab)sheet.SelectedPage, "automaticWhenDockedRadio").Checked = true;
+                    AppFixture.Field<RadioButton>((SyncronizationTab)sheet.SelectedPage, "onDemandRadio").Checked = true;
                     AppFixture.Field<Button>(sheet, "okBtn").PerformClick();
                 });
             }

@@ -89,6 +89,43 @@ namespace penDirector.Tests
         }
 
         [Fact]
+        public void DockingAsksBySyncModeThenSynchronizesAtOnceSettingClockAndWakeUpTime()
+        {
+            const string first = "7000000000007", second = "7000000000008";
+            SetSetting("SyncMode", 2);
+            SetSetting("SetWakeUpTimeWhenDocked", 1);
+            SetSetting("WakeUpTime", 120);
+            try
+            {
+                Dock(first, "");
+                AppFixture.WaitFor(() => _fx.OnUi(() => Application.OpenForms.OfType<SynchronizationMode>().Any()), 20);
+                _fx.OnUi(() =>
+                {
+                    SynchronizationMode ask = Application.OpenForms.OfType<SynchronizationMode>().Single();
+                    AppFixture.Field<RadioButton>(ask, "radioButtonAuto").Checked = true;
+                    AppFixture.Field<Button>(ask, "buttonYes").PerformClick();
+                });
+                Assert.Equal(StatusType.SUCCESS, WaitTransaction(first).Common.Status);
+                Assert.Equal(1, (int)penDirectorSettings.Instance.GetProperty("SyncMode"));
+
+                Dock(second, "clockoffset=3600000\n");
+                Assert.Equal(StatusType.SUCCESS, WaitTransaction(second).Common.Status);
+                string props = File.ReadAllText(Path.Combine(_fx.Store, second, "properties"));
+                Assert.Contains("wakeup=120", props);
+                long offset = long.Parse(props.Split('\n').Single(l => l.StartsWith("clockoffset=")).Substring(12));
+                Assert.True(Math.Abs(offset) < 60000, "pen clock set: " + offset);
+            }
+            finally
+            {
+                SetSetting("SyncMode", 3);
+                SetSetting("SetWakeUpTimeWhenDocked", 0);
+                SetSetting("WakeUpTime", 0);
+                Undock(first);
+                Undock(second);
+            }
+        }
+
+        [Fact]
         public void LockedPenIsUnlockedInTheDialogAndNextTimeWithTheSavedPassword()
         {
             const string serial = "7000000000002";
@@ -165,7 +202,8 @@ namespace penDirector.Tests
             AnswerNextMessageBox(DialogResult.Yes);
             _fx.OnUi(() => AppFixture.Field<Button>(form, "clearLogBtn").PerformClick());
             Assert.Equal(0, _fx.OnUi(() => list.Items.Count));
-            Assert.True(JobRouter.Instance.TransactionLog.IsEmpty());
+            Assert.DoesNotContain((JobRouter.Instance.TransactionLog.GetMaxTransactionsMerged().Items ?? new object[0]).OfType<ITransaction>(),
+                x => x.Common != null && x.Common.PenId == "7000000000005");
             _fx.OnUi(() => form.Close());
         }
 

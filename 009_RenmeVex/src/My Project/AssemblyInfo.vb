@@ -13,3 +13,5 @@ Imports System.Runtime.InteropServices
 
 <Assembly: AssemblyVersion("1.0.0.0")>
 <Assembly: AssemblyFileVersion("1.0.0.0")>
+
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("RenmeVex.Tests")>

@@ -1,0 +1,104 @@
+Imports System.Data
+Imports MySettings = RenmeVex.My.MySettings
+
+''' <summary>Issue 13: the watched folder, the upload queue, the history and its retries.</summary>
+Public Class EnviosTests
+
+    Private Const DosPaginas As String = "PGC 1" & vbLf & "SERIAL P1" & vbLf & "TIME 0 9" & vbLf &
+        "PAGE 1.128.0.3" & vbLf & "STROKE 0 1 000000 1 1" & vbLf & "0 1 2 9" & vbLf &
+        "PAGE 1.128.0.4" & vbLf & "STROKE 5 9 000000 1 1" & vbLf & "0 3 4 9" & vbLf
+
+    Private Shared Function Ajustes(ParamArray pares() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String) From {{"penStrokes", "0"}}
+        For i As Integer = 0 To pares.Length - 1 Step 2
+            d(pares(i)) = pares(i + 1)
+        Next
+        Return d
+    End Function
+
+    <Fact>
+    Public Sub PgcEnLaCarpeta_SeParteEnPaginasQueSeEnvianYSeAnotan()
+        Using p As New Programa(Ajustes())
+            File.WriteAllText(Path.Combine(p.Dir, "tmp/20261215_boli01.pgc"), DosPaginas)
+            Programa.Esperar(Function() p.Ficheros("pgcOK").Length = 2 AndAlso p.Leer("Envios.xml").Split({"<EnvioOK>true"}, StringSplitOptions.None).Length = 3)
+            Dim recibidos As String() = p.Recibidos()
+            Assert.Equal(2, recibidos.Length)
+            Assert.Contains("PAGE 1.128.0.3", recibidos.First(Function(r) Not r.Contains("PAGE 1.128.0.4")))
+            Assert.Contains("20261215_boli01.pgc", p.Ficheros("pgcOriginal"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EnvioFallido_SeReintentaHastaReintentosYQuedaEnPgcKO()
+        Using p As New Programa(Ajustes("Reintentos", "2"))
+            File.WriteAllText(Path.Combine(p.Almacen, "FAIL"), "Servidor caido")
+            File.WriteAllText(Path.Combine(p.Dir, "tmp/20261215_boli02.pgc"), DosPaginas.Substring(0, DosPaginas.IndexOf("PAGE 1.128.0.4")))
+            Programa.Esperar(Function() p.Ficheros("pgcKO").Any(Function(f) f.EndsWith("(02).pgc")))
+            Assert.Equal(3, p.Recibidos().Length)
+            Assert.Contains("<Reintentos>2</Reintentos>", p.Leer("Envios.xml"))
+        End Using
+    End Sub
+
+    ''' <summary>The form run here on a copy of the program's folder, with the receiver of p.</summary>
+    Private Shared Function Formulario(p As Programa) As Principal
+        Dim f As Principal = SinCarga()
+        Asignar(f, "PathAplicacion", p.Dir & "\")
+        Environment.CurrentDirectory = p.Dir
+        CType(Campo(f, "dt"), DataTable).ReadXml(Path.Combine(p.Dir, "Envios.xml"))
+        For Each c As String In {"pgcOK", "pgcKO", "pgcSplitter", "pgcOriginal", "ps"}
+            Directory.CreateDirectory(Path.Combine(p.Dir, c))
+        Next
+        MySettings.Default.URL = p.Url
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub ReenviarPendientes_EnviaLosDePgcKO()
+        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+            File.WriteAllText(Path.Combine(p.Dir, "pgcKO/boli03-1.128.0.3(05).pgc"), DosPaginas)
+            Llamar(f, "butReenviar_Click", f.butReenviar, EventArgs.Empty)
+            Programa.Esperar(Function() p.Ficheros("pgcOK").Contains("boli03-1.128.0.3(05).pgc"))
+            Assert.Empty(p.Ficheros("pgcKO"))
+            Assert.Equal(DosPaginas, p.Recibidos().Single())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LimpiarLista_BorraLosEnviadosYVaciaLaLista()
+        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+            Dim dt As DataTable = Campo(f, "dt")
+            dt.Rows.Add(1, "15/12/2026 10:00:00", "Enviado", "000", True, 0, "x.pgc")
+            File.WriteAllText(Path.Combine(p.Dir, "pgcOK/x.pgc"), DosPaginas)
+            MySettings.Default.TiempoAlmacen = 0
+            Llamar(f, "butLimpiar_Click", f.butLimpiar, EventArgs.Empty)
+            MySettings.Default.TiempoAlmacen = 30
+            Assert.Empty(p.Ficheros("pgcOK"))
+            Assert.Equal(0, dt.Rows.Count)
+            Assert.DoesNotContain("<Envios>", p.Leer("Envios.xml"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DobleClicEnLaLista_MuestraLaRespuestaCompleta()
+        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+            Dim dt As DataTable = Campo(f, "dt")
+            dt.Rows.Add(1, "15/12/2026 10:00:00", "Envío pendiente", "001Servidor caido" & vbCrLf & "Fichero: x.pgc", False, 0, "x.pgc")
+            f.dgv.DataSource = dt
+            f.CreateControl()
+            Llamar(f, "dgv_CellContentClick", f.dgv, New DataGridViewCellEventArgs(0, 0))
+            Dim ventana As Form = Application.OpenForms.Cast(Of Form)().First(Function(x) x.Name = "verError")
+            Assert.Equal("001Servidor caido" & vbCrLf & "Fichero: x.pgc", ventana.Controls("txtError").Text)
+            ventana.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DocumentoWord_SeConvierteAPdf()
+        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+            File.WriteAllText(Path.Combine(p.Dir, "Informe.rtf"), "{\rtf1\ansi Informe de prueba.\par}")
+            f.WordToPdf(Path.Combine(p.Dir, "Informe.rtf"), Path.Combine(p.Dir, "Informe.pdf"))
+            Assert.StartsWith("%PDF-", File.ReadAllText(Path.Combine(p.Dir, "Informe.pdf")))
+        End Using
+    End Sub
+
+End Class
