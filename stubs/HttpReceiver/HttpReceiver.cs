@@ -10,6 +10,7 @@
 // post N's body back.
 // The reply mode of a post: a path segment ok|fail|link|message|attach|confirm, else the first word of
 // <store>/MODE, else ok. While <store>/FAIL exists every post is answered with HTTP 500 ("001" + its text).
+// GET /prolink/... stands in for the prolink licence server (010's restUrl): it refuses every key.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -165,6 +166,13 @@ namespace HttpReceiver
                 foreach (string meta in Directory.GetFiles(_store, "*.meta").OrderBy(f => f))
                     sb.Append(Path.GetFileNameWithoutExtension(meta)).Append(' ').Append(File.ReadAllLines(meta)[0]).Append('\n');
                 Answer(ctx, 200, sb.ToString());
+                return;
+            }
+            if (segs[0] == "prolink")
+            {
+                // The prolink licence server's stand-in: it refuses every key.
+                Answer(ctx, 200, "<reply><status><code>1</code><message>licence key refused</message></status><data><prolinkStatus>0</prolinkStatus>" +
+                    "<description>no licence is granted here</description><penId>" + System.Security.SecurityElement.Escape(ctx.Request.QueryString["penId"] ?? "") + "</penId></data></reply>");
                 return;
             }
             Answer(ctx, 404, "001No encontrado: " + ctx.Request.Url.AbsolutePath);
