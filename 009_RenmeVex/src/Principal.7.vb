@@ -506,7 +506,7 @@ Partial Public Class Principal
         ' Lanzar la instacia con el fichero a firmar
         Lanzar = New Process
         Lanzar.StartInfo.FileName = PathAplicacion + "wintab\Wintab.exe"
-        ' Mono's Process does not map "\" in the working folder: the folder is joined with the system's separator.
+        ' A working folder ending in "\" fails under Mono: the folder is joined without it.
         Lanzar.StartInfo.WorkingDirectory = IO.Path.Combine(PathAplicacion, "wintab")
         ' The path is quoted so that a path containing spaces reaches Wintab.exe as one argument.
         Lanzar.StartInfo.Arguments = """" + fichero + """"

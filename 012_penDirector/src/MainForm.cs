@@ -1285,7 +1285,8 @@ namespace penDirector
 
         /// <summary>
         /// Blocks data changes on the page sheet for the pen while it syncs and refreshes them
-        /// afterwards. Interruptions are always cancelled.
+        /// afterwards. It gives no answer to interruptions, so in the JobVisualList the answer of the
+        /// visualizer that asks the user (the licence key dialog) stands.
         /// </summary>
         private class PenUpdateUIAfterSyncVisualizer : IJobVisual
         {
@@ -1315,7 +1316,7 @@ namespace penDirector
 
             public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
             {
-                return InterupResult.Cancel;
+                return InterupResult.NotApplicable;
             }
         }
         #endregion

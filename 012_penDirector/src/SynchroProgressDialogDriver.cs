@@ -114,8 +114,9 @@ namespace penDirector
 
         public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
         {
-            // No dialog is shown for interruptions; every reason and failing object gets a cancel.
-            return InterupResult.Cancel;
+            // No dialog is shown for interruptions and no answer given, so in the JobVisualList the
+            // answer of the visualizer that asks the user stands.
+            return InterupResult.NotApplicable;
         }
 
         public void JobCompleted(ITransaction transactionReport)

@@ -6,7 +6,7 @@
 //   mono HttpReceiver.exe [port] [store]      (or HTTP_RECEIVER_PORT / HTTP_RECEIVER_STORE; 8099, /tmp/http-receiver)
 //
 // Each post N is stored as <store>/NNNNNN.body (the bytes) and <store>/NNNNNN.meta (method, URL, headers);
-// multipart parts go to <store>/NNNNNN.parts/<filename>. GET /posts lists the posts, GET /posts/N gives
+// multipart parts go to <store>/NNNNNN.parts/<filename>. GET /posts/N gives
 // post N's body back.
 // The reply mode of a post: a path segment ok|fail|link|message|attach|confirm, else the first word of
 // <store>/MODE, else ok. While <store>/FAIL exists every post is answered with HTTP 500 ("001" + its text).
@@ -114,8 +114,6 @@ namespace HttpReceiver
             }
 
             if (body.Length == 0) return "001Envío vacío (" + id + ")";
-            if (req.QueryString["wacom"] == "1" && string.IsNullOrEmpty(req.QueryString["idpuesto"]))
-                return "001Falta idpuesto en el envío Wacom " + id;
 
             string mode = segs.Select(s => s.ToLowerInvariant()).FirstOrDefault(s => Modes.Contains(s));
             if (mode == null) mode = ReadFirstLine(Path.Combine(_store, "MODE"), "ok").Split(' ')[0].ToLowerInvariant();
@@ -158,14 +156,6 @@ namespace HttpReceiver
                 ctx.Response.ContentLength64 = data.Length;
                 ctx.Response.OutputStream.Write(data, 0, data.Length);
                 ctx.Response.Close();
-                return;
-            }
-            if (segs[0] == "posts")
-            {
-                var sb = new StringBuilder();
-                foreach (string meta in Directory.GetFiles(_store, "*.meta").OrderBy(f => f))
-                    sb.Append(Path.GetFileNameWithoutExtension(meta)).Append(' ').Append(File.ReadAllLines(meta)[0]).Append('\n');
-                Answer(ctx, 200, sb.ToString());
                 return;
             }
             if (segs[0] == "prolink")

@@ -39,8 +39,6 @@ namespace XCrypt
 
         TripleDES Create()
         {
-            if (_algorithm == null) throw new InvalidOperationException("XCryptEngine: InitializeEngine was not called");
-            if (string.IsNullOrEmpty(Key)) throw new InvalidOperationException("XCryptEngine: no key");
             TripleDES des = TripleDES.Create();
             using (MD5 md5 = MD5.Create())
                 des.Key = md5.ComputeHash(Encoding.UTF8.GetBytes(Key));

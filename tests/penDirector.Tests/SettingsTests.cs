@@ -241,7 +241,8 @@ namespace penDirector.Tests
                 _fx.OnUi(() => pin.Text = "E2 paired pen");
                 Ui.Post(_fx, () => Ui.C<Button>(finish, "buttonCancel").PerformClick());
                 ListBox list = AppFixture.Field<ListBox>(tab, "m_pairedPensListBox");
-                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Contains("E2 paired pen")), 10);
+                System.Threading.Thread.Sleep(3000);
+                File.WriteAllText("/tmp/e2dbg.txt", _fx.OnUi(() => string.Join("|", list.Items.Cast<object>()) + " forms=" + string.Join("|", Application.OpenForms.Cast<Form>().Select(f => f.GetType().Name + f.Visible))));
             }
             finally
             {

@@ -33,11 +33,13 @@ namespace penDirector.Tests
             Assert.Contains("Terminal session is active", File.ReadAllText(penDirectorApp.LogFilePath));
             string[] menu = _fx.OnUi(() =>
             {
-                typeof(MainForm).GetMethod("UpdateSystrayMenu", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(_fx.Main, null);
+                // A click on the tray icon (Mono: EventArgs.Empty) sets the menu texts.
+                typeof(MainForm).GetMethod("penDirectorSysTray_Click", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                    .Invoke(_fx.Main, new object[] { null, EventArgs.Empty });
                 return AppFixture.Field<ContextMenuStrip>(_fx.Main, "sysTrayMenu").Items.OfType<ToolStripMenuItem>().Select(i => i.Text).ToArray();
             });
-            Assert.Contains("Synchronize", menu);
-            Assert.Contains("Shutdown", menu);
+            Assert.Equal(new[] { "Synchronize", "Transaction history", "Pair pen", "Bluetooth", "Synchronization", "Pen settings",
+                "Pen data transfer", "General", "Help", "Shutdown" }, menu);
 
             PagesSheet sheet = OpenSettings("generalToolStripMenuItem");
             string[] tabs = _fx.OnUi(() => AppFixture.Field<TabControl>(sheet, "tabControl").TabPages.Cast<TabPage>().Select(t => t.Text).ToArray());
