@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Windows.Forms;
-using CommonLogging;
 
 namespace penDirector
 {
@@ -17,7 +16,7 @@ namespace penDirector
         {
             InitializeComponent();
             _logFile = logFile;
-            Text = logFile.Name;
+            Text = Path.GetFileName(logFile.FullName.Replace('\\', Path.DirectorySeparatorChar));
             refreshButton.Text = penDirectorApp.LocalizationManager.GetString("ID_LOGVIEWER_REFRESH");
             closeButton.Text = penDirectorApp.LocalizationManager.GetString("ID_SYNCHISTORY_CLOSE");
             InitializePosition();

@@ -174,6 +174,7 @@ namespace penDirector
             this.infoTextBox.ReadOnly = true;
             this.infoTextBox.Size = new System.Drawing.Size(396, 90);
             this.infoTextBox.TabIndex = 0;
+            this.infoTextBox.TabStop = false;
             // 
             // exportButton
             // 

@@ -40,9 +40,11 @@ namespace penDirectorLogic {
                     device.Name = name;
                     device.Address = ConvertStringAddressToByte(addressStr);
 
-                    // AddName rewrites the whole file for every entry read, so loading N names
-                    // saves the file N times.
-                    AddName(ref device);
+                    // Added without saving: the file is still open for reading here (Mono would
+                    // empty it).
+                    if (!FindAndUpdateDevice(device)) {
+                        _devices.Add(device);
+                    }
                 }
             } catch (Exception) {
                 // do nothing

@@ -190,6 +190,7 @@ namespace penDirectorLogic
 
         public Boolean IsEmpty()
         {
+            _transactionLogFile.Refresh();
             return (!_transactionLogFile.Exists || !(_transactionLogFile.Length > 0));
         }
 

@@ -103,7 +103,12 @@ namespace Evmetix.Live.PenAccess.Client
                     {
                         _docked.Add(serial);
                         EmulatedPen pen = Pen(serial);
-                        if (pen.GetError() != PEN_ERROR.PEN_ERROR_NONE)
+                        string type = PenStore.GetProperty(serial, "type");
+                        PenType known;
+                        // A pen of a type the SDK does not know is reported, not connected.
+                        if (!string.IsNullOrEmpty(type) && !Enum.TryParse(type, out known))
+                            events.Add(() => { var h = PenNotification; if (h != null) h(pen, NotifyType.ERROR_NOTIFY, type); });
+                        else if (pen.GetError() != PEN_ERROR.PEN_ERROR_NONE)
                             events.Add(() => { var h = MalfunctionedPenConnected; if (h != null) h(pen); });
                         else
                             events.Add(() => { var h = PenConnected; if (h != null) h(pen); });

@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using Evmetix.LocalizationLibrary;
 using penDirectorLogic;
 using Xunit;
+using IPen = Evmetix.Live.PenAccess.Client.IPen;
 
 namespace penDirector.Tests
 {
@@ -131,10 +132,10 @@ namespace penDirector.Tests
                 });
                 ComboBox pens = AppFixture.Field<ComboBox>(loader, "pensComboBox"), modes = AppFixture.Field<ComboBox>(loader, "modeComboBox");
                 Label status = AppFixture.Field<Label>(loader, "applyInfoLabel");
-                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.OfType<Evmetix.Live.PenAccess.Client.IPen>().Any(p => p.GetId() == serial)), 20);
+                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.OfType<IPen>().Any(p => p.GetId() == serial)), 20);
                 Action<penKeyLoader.ModeItem.ModeType> apply = mode => _fx.OnUi(() =>
                 {
-                    pens.SelectedItem = pens.Items.OfType<Evmetix.Live.PenAccess.Client.IPen>().First(p => p.GetId() == serial);
+                    pens.SelectedItem = pens.Items.OfType<IPen>().First(p => p.GetId() == serial);
                     modes.SelectedItem = modes.Items.Cast<penKeyLoader.ModeItem>().First(m => m.Mode == mode);
                     status.Text = "";
                     AppFixture.Field<Button>(loader, "applyButton").PerformClick();
@@ -177,10 +178,10 @@ namespace penDirector.Tests
             {
                 loader = _fx.OnUi(() => { penKeyLoader l = new penKeyLoader(); l.Show(); return l; });
                 ComboBox pens = AppFixture.Field<ComboBox>(loader, "pensComboBox"), modes = AppFixture.Field<ComboBox>(loader, "modeComboBox");
-                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.OfType<Evmetix.Live.PenAccess.Client.IPen>().Any(p => p.GetId() == serial)), 20);
+                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.OfType<IPen>().Any(p => p.GetId() == serial)), 20);
                 string puk = _fx.OnUi(() =>
                 {
-                    pens.SelectedItem = pens.Items.OfType<Evmetix.Live.PenAccess.Client.IPen>().First(p => p.GetId() == serial);
+                    pens.SelectedItem = pens.Items.OfType<IPen>().First(p => p.GetId() == serial);
                     penKeyLoader.ModeItem auth = modes.Items.Cast<penKeyLoader.ModeItem>().First(m => m.Mode == penKeyLoader.ModeItem.ModeType.INSTALL_AUTHENT);
                     modes.SelectedItem = auth;
                     penKeyLoaderControl control = (penKeyLoaderControl)auth.ModeImplementation.GetControls();
@@ -199,6 +200,53 @@ namespace penDirector.Tests
                 if (loader != null) _fx.OnUi(() => loader.Close());
                 penDirectorSettings.Instance.SetProperty("PenKeyLoaderProEnabled", false);
                 Directory.Delete(pen, true);
+            }
+        }
+
+        [Fact]
+        public void LicenceKeyForLicensedPagesIsRefusedByTheLicenceServerAndTheSyncCancelled()
+        {
+            string serial = "E2LIC" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
+            _fx.DockPen(serial, "type=Livescribe\nlicensedpages=1.2.3.4\n", "STF 1\nSERIAL " + serial + "\nPAGE 1.2.3.4\nSTROKE 0 2\n0 10 10 100\n5 20 20 100\n");
+            try
+            {
+                IPen docked = null;
+                AppFixture.WaitFor(() => (docked = PenManager.Instance.GetDockedPens().FirstOrDefault(p => p.GetId() == serial)) != null, 20);
+                _fx.OnUi(() => _fx.Main.RunSynchronizationForPen(docked));
+                AddProlinkKeyDlg dlg = Ui.Wait<AddProlinkKeyDlg>(_fx);
+                _fx.OnUi(() => Ui.C<TextBox>(dlg, "keyTextBox").Text = "E2-KEY");
+                Ui.Post(_fx, () => Ui.C<Button>(dlg, "addButton").PerformClick());
+                Ui.Answer(_fx, "OK");
+                Assert.True(_fx.OnUi(() => dlg.Visible));
+                Assert.Equal(InterupResult.Cancel, dlg.Result);
+                _fx.OnUi(() => Ui.C<Button>(dlg, "cancelButton").PerformClick());
+                AppFixture.WaitFor(() => _fx.OnUi(() => !dlg.Visible), 10);
+                Assert.True(File.Exists(Path.Combine(pen, "objects", "strokes.stf2")));
+            }
+            finally
+            {
+                Directory.Delete(pen, true);
+            }
+        }
+
+        [Fact]
+        public void GeneralTabShowsOrEnablesEachPartByItsSetting()
+        {
+            penDirectorSettings.Instance.SetProperty("PenUpgraderEnabled", false);
+            penDirectorSettings.Instance.SetProperty("GUILanguageEnabled", false);
+            PagesSheet sheet = Ui.Open(_fx, "generalToolStripMenuItem");
+            try
+            {
+                GeneralTab tab = _fx.OnUi(() => (GeneralTab)sheet.SelectedPage);
+                Assert.False(_fx.OnUi(() => AppFixture.Field<Button>(tab, "penUpgraderBtn").Visible));
+                Assert.True(_fx.OnUi(() => AppFixture.Field<Button>(tab, "penKeyLoaderBtn").Visible));
+                Assert.False(_fx.OnUi(() => AppFixture.Field<ComboBox>(tab, "languageComboBox").Enabled));
+            }
+            finally
+            {
+                Ui.Close(_fx, sheet);
+                penDirectorSettings.Instance.SetProperty("PenUpgraderEnabled", true);
+                penDirectorSettings.Instance.SetProperty("GUILanguageEnabled", true);
             }
         }
     }

@@ -232,7 +232,7 @@ namespace penDirector.Tests
                 Ui.Post(_fx, () => Ui.C<Button>(process, "buttonPair").PerformClick());
 
                 PairDeviceFinish finish = Ui.Wait<PairDeviceFinish>(_fx);
-                TextBox pin = Ui.C<TextBox>(finish, "textBoxPin");
+                TextBoxBase pin = Ui.C<TextBoxBase>(finish, "textBoxPin");
                 Label status = Ui.C<Label>(finish, "labelStatus");
                 _fx.OnUi(() => { pin.Text = "9999"; Ui.C<Button>(finish, "buttonNext").PerformClick(); });
                 Assert.Equal("Wrong PIN", _fx.OnUi(() => status.Text));
@@ -241,13 +241,42 @@ namespace penDirector.Tests
                 _fx.OnUi(() => pin.Text = "E2 paired pen");
                 Ui.Post(_fx, () => Ui.C<Button>(finish, "buttonCancel").PerformClick());
                 ListBox list = AppFixture.Field<ListBox>(tab, "m_pairedPensListBox");
-                System.Threading.Thread.Sleep(3000);
-                File.WriteAllText("/tmp/e2dbg.txt", _fx.OnUi(() => string.Join("|", list.Items.Cast<object>()) + " forms=" + string.Join("|", Application.OpenForms.Cast<Form>().Select(f => f.GetType().Name + f.Visible))));
+                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Contains("E2 paired pen")), 10);
+            }
+            finally
+            {
+                _fx.OnUi(() => { foreach (Form f in Application.OpenForms.OfType<PairDeviceFinish>().ToList()) f.Close(); });
+                Ui.Close(_fx, sheet);
+                if (File.Exists(paired)) File.WriteAllLines(paired, File.ReadAllLines(paired).Where(l => !l.Contains(serial)));
+                Directory.Delete(pen, true);
+            }
+        }
+
+        [Fact]
+        public void LivePen2PanelSavesNameAndLeftHandToThePenOnApply()
+        {
+            string serial = "E2LP2" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
+            PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
+            try
+            {
+                _fx.DockPen(serial, "type=LivePen2\nowner=old\n", null);
+                ComboBox pens = _fx.OnUi(() => Ui.C<ComboBox>(sheet, "cmbCurrentPen"));
+                AppFixture.WaitFor(() => _fx.OnUi(() => pens.Items.Cast<object>().Any(i => i.ToString().Contains(serial))), 20);
+                _fx.OnUi(() => pens.SelectedItem = pens.Items.Cast<object>().First(i => i.ToString().Contains(serial)));
+                TextBox name = _fx.OnUi(() => Ui.C<TextBox>(sheet, "edtFirstName"));
+                AppFixture.WaitFor(() => _fx.OnUi(() => name.Enabled && name.Text == "old"), 20);
+                _fx.OnUi(() =>
+                {
+                    name.Text = "E2 owner";
+                    Ui.C<CheckBox>(sheet, "LeftHandCheckBox").Checked = true;
+                    AppFixture.Field<Button>(sheet, "applyBtn").PerformClick();
+                });
+                AppFixture.WaitFor(() => File.ReadAllText(Path.Combine(pen, "properties")).Contains("lefthand=1"), 10);
+                Assert.Contains("owner=E2 owner", File.ReadAllText(Path.Combine(pen, "properties")));
             }
             finally
             {
                 Ui.Close(_fx, sheet);
-                if (File.Exists(paired)) File.WriteAllLines(paired, File.ReadAllLines(paired).Where(l => !l.Contains(serial)));
                 Directory.Delete(pen, true);
             }
         }

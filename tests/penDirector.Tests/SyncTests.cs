@@ -50,6 +50,12 @@ namespace penDirector.Tests
             return found;
         }
 
+        private bool PenHas(string serial, string page)
+        {
+            string strokes = Path.Combine(_fx.Store, serial, "objects", "strokes.stf2");
+            return File.Exists(strokes) && File.ReadAllText(strokes).Contains("PAGE " + page);
+        }
+
         private void CallMainForm(string handler, object args)
         {
             _fx.OnUi(() => typeof(MainForm).GetMethod(handler, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(_fx.Main, new[] { null, args }));
@@ -75,8 +81,7 @@ namespace penDirector.Tests
                 Assert.Equal(StatusType.SUCCESS, WaitTransaction(serial).Common.Status);
                 string pgc = Directory.GetFiles(Path.Combine(_fx.Root, "out"), "*.pgc").Select(File.ReadAllText).Single(t => t.Contains(serial));
                 Assert.Contains("PAGE 1.128.0.3", pgc);
-                string strokes = Path.Combine(_fx.Store, serial, "objects", "strokes.stf2");
-                Assert.False(File.Exists(strokes) && File.ReadAllText(strokes).Contains("1.128.0.3")); // cleared from the pen
+                Assert.False(PenHas(serial, "1.128.0.3")); // cleared from the pen
                 AppFixture.WaitFor(() => _fx.OnUi(() => _fx.Main.LastSysTrayNotifyType == MainForm.SysTrayNotifyTypes.TRANSACTION
                     && _fx.Main.Transaction.Common.PenId.Contains(serial)), 10);
             }
@@ -147,6 +152,26 @@ namespace penDirector.Tests
             Dock(serial, "password=secret\nlocked=1\n");
             AppFixture.WaitFor(() => File.ReadAllText(props).Contains("locked=0"), 20);
             Undock(serial);
+        }
+
+        [Fact]
+        public void LicensedPagesAskForAKeyAndRemovedPagesLetTheSyncSucceed()
+        {
+            const string serial = "7000000000009";
+            _fx.DockPen(serial, "type=Livescribe\nlicensedpages=1.128.0.4\n", Stf(serial, "1.128.0.3") + "PAGE 1.128.0.4\nSTROKE 1765800000100 1\n0 5 5 90\n");
+            AppFixture.WaitFor(() => PenManager.Instance.GetDockedPens().Any(p => p.GetId() == serial), 20);
+            try
+            {
+                _fx.OnUi(() => AppFixture.Field<ToolStripMenuItem>(_fx.Main, "synchronizeToolStripMenuItem").PerformClick());
+                AppFixture.WaitFor(() => _fx.OnUi(() => Application.OpenForms.OfType<AddProlinkKeyDlg>().Any()), 20);
+                _fx.OnUi(() => AppFixture.Field<Button>(Application.OpenForms.OfType<AddProlinkKeyDlg>().Single(), "removeButton").PerformClick());
+                Assert.Equal(StatusType.SUCCESS, WaitTransaction(serial).Common.Status);
+                Assert.False(PenHas(serial, "1.128.0.4"));
+            }
+            finally
+            {
+                Undock(serial);
+            }
         }
 
         [Fact]
