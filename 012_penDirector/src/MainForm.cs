@@ -1213,7 +1213,7 @@ namespace penDirector
             }
 
             /// <summary>
-            /// Only PROLINK_KEY_NEEDED is handled; every other interruption is cancelled.
+            /// Only NoLicense (a prolink key is needed) is handled; every other interruption is cancelled.
             /// </summary>
             public InterupResult JobInterrupt(InterruptReason reason, object failingObject)
             {

@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -208,8 +209,12 @@ namespace penDirector.Tests
         {
             string serial = "E2LIC" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
             _fx.DockPen(serial, "type=Livescribe\nlicensedpages=1.2.3.4\n", "STF 1\nSERIAL " + serial + "\nPAGE 1.2.3.4\nSTROKE 0 2\n0 10 10 100\n5 20 20 100\n");
+            string exe = Path.Combine(Path.GetDirectoryName(typeof(GeneralTests).Assembly.Location), "HttpReceiver.exe");
+            Process licenceServer = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" 8099 \"" + Path.Combine(_fx.Root, "licence") + "\"")
+                { UseShellExecute = false, RedirectStandardOutput = true });
             try
             {
+                licenceServer.StandardOutput.ReadLine(); // "HttpReceiver listening on ..."
                 IPen docked = null;
                 AppFixture.WaitFor(() => (docked = PenManager.Instance.GetDockedPens().FirstOrDefault(p => p.GetId() == serial)) != null, 20);
                 _fx.OnUi(() => _fx.Main.RunSynchronizationForPen(docked));
@@ -222,9 +227,11 @@ namespace penDirector.Tests
                 _fx.OnUi(() => Ui.C<Button>(dlg, "cancelButton").PerformClick());
                 AppFixture.WaitFor(() => _fx.OnUi(() => !dlg.Visible), 10);
                 Assert.True(File.Exists(Path.Combine(pen, "objects", "strokes.stf2")));
+                Assert.Contains("Licence server reply for pen " + serial + ": code 1, status 0, licence key refused", CommonLogging.FileLoggerImpl.Instance.logText());
             }
             finally
             {
+                licenceServer.Kill();
                 Directory.Delete(pen, true);
             }
         }
