@@ -44,4 +44,4 @@ else
 fi
 [ "$1" = "--layout-only" ] && exit 0
 cd "$OUT"
-MONO_IOMAP=all exec xvfb-run -a mono RenmeVex.exe
+LD_LIBRARY_PATH="$SH/cups" MONO_IOMAP=all exec xvfb-run -a mono RenmeVex.exe

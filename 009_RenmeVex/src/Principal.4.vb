@@ -102,7 +102,7 @@ Partial Public Class Principal
                     PDFProcess.StartInfo.UseShellExecute = False
                     PDFProcess.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
                     PDFProcess.StartInfo.FileName = txtURLImpresion.Text
-                    PDFProcess.StartInfo.Arguments = """" & e.FullPath & ""
+                    PDFProcess.StartInfo.Arguments = """" & e.FullPath & """" ' Mono refuses an unclosed quote.
                     PDFProcess.StartInfo.RedirectStandardError = False
                     PDFProcess.StartInfo.RedirectStandardOutput = False
                     PDFProcess.StartInfo.UseShellExecute = False

@@ -566,6 +566,8 @@ Partial Public Class Principal
             EscribirLogFicheros("Imprimir", Parametros)
             Try
                 Proceso.StartInfo.Arguments = Parametros
+                ' A working folder with "\" fails under Mono: it is given with the system's separator.
+                Proceso.StartInfo.WorkingDirectory = Proceso.StartInfo.WorkingDirectory.Replace("\", IO.Path.DirectorySeparatorChar)
                 Proceso.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 Proceso.StartInfo.CreateNoWindow = True
                 Proceso.Start()

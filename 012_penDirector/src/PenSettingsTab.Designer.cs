@@ -29,6 +29,7 @@ namespace penDirector
         {
             this.warningPicBox = new System.Windows.Forms.PictureBox();
             this.lblWarning = new System.Windows.Forms.Label();
+            this.btnRecover = new System.Windows.Forms.Button();
             this.lblCurrentPen = new System.Windows.Forms.Label();
             this.warningPanel = new System.Windows.Forms.Panel();
             this.panel5 = new System.Windows.Forms.Panel();
@@ -68,6 +69,17 @@ namespace penDirector
             this.lblWarning.TabIndex = 3;
             this.lblWarning.Visible = false;
             // 
+            // btnRecover
+            // 
+            this.btnRecover.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Right)));
+            this.btnRecover.Location = new System.Drawing.Point(293, 8);
+            this.btnRecover.Name = "btnRecover";
+            this.btnRecover.Size = new System.Drawing.Size(75, 23);
+            this.btnRecover.TabIndex = 4;
+            this.btnRecover.Text = "Recover";
+            this.btnRecover.UseVisualStyleBackColor = true;
+            this.btnRecover.Click += new System.EventHandler(this.btnRecover_Click);
+            // 
             // lblCurrentPen
             // 
             this.lblCurrentPen.AutoSize = true;
@@ -104,6 +116,7 @@ namespace penDirector
             // 
             this.groupBoxInnerWarning.Controls.Add(this.warningPicBox);
             this.groupBoxInnerWarning.Controls.Add(this.lblWarning);
+            this.groupBoxInnerWarning.Controls.Add(this.btnRecover);
             this.groupBoxInnerWarning.Dock = System.Windows.Forms.DockStyle.Fill;
             this.groupBoxInnerWarning.Location = new System.Drawing.Point(0, 0);
             this.groupBoxInnerWarning.Name = "groupBoxInnerWarning";
@@ -214,6 +227,7 @@ namespace penDirector
 
         private System.Windows.Forms.PictureBox warningPicBox;
         private System.Windows.Forms.Label lblWarning;
+        private System.Windows.Forms.Button btnRecover;
         private UnhandledExceptionFreeComboBox cmbCurrentPen;
         private System.Windows.Forms.Label lblCurrentPen;
         private System.Windows.Forms.Panel warningPanel;

@@ -68,21 +68,26 @@ namespace Evmetix.Live.PenAccess.Client.Impl
             return ReadProperties(serial).TryGetValue(key, out value) ? value : null;
         }
 
+        private static readonly object WriteLock = new object();
+
         /// <summary>Sets (or, with null, removes) keys, rewriting the file through a rename.</summary>
         internal static void SetProperties(string serial, params KeyValuePair<string, string>[] values)
         {
-            var props = ReadProperties(serial);
-            foreach (var kv in values)
+            lock (WriteLock)
             {
-                if (kv.Value == null)
-                    props.Remove(kv.Key);
-                else
-                    props[kv.Key] = kv.Value.Replace("\n", " ").Replace("\r", " ");
+                var props = ReadProperties(serial);
+                foreach (var kv in values)
+                {
+                    if (kv.Value == null)
+                        props.Remove(kv.Key);
+                    else
+                        props[kv.Key] = kv.Value.Replace("\n", " ").Replace("\r", " ");
+                }
+                var sb = new StringBuilder();
+                foreach (var kv in props)
+                    sb.Append(kv.Key).Append('=').Append(kv.Value).Append('\n');
+                WriteAtomic(Path.Combine(PenDir(serial), "properties"), Encoding.UTF8.GetBytes(sb.ToString()));
             }
-            var sb = new StringBuilder();
-            foreach (var kv in props)
-                sb.Append(kv.Key).Append('=').Append(kv.Value).Append('\n');
-            WriteAtomic(Path.Combine(PenDir(serial), "properties"), Encoding.UTF8.GetBytes(sb.ToString()));
         }
 
         internal static void SetProperty(string serial, string key, string value)
@@ -126,7 +131,7 @@ namespace Evmetix.Live.PenAccess.Client.Impl
 
         private static void WriteAtomic(string path, byte[] data)
         {
-            string tmp = path + ".tmp" + System.Diagnostics.Process.GetCurrentProcess().Id;
+            string tmp = path + ".tmp" + System.Diagnostics.Process.GetCurrentProcess().Id + "-" + System.Threading.Thread.CurrentThread.ManagedThreadId;
             File.WriteAllBytes(tmp, data);
             if (File.Exists(path))
                 File.Replace(tmp, path, null);

@@ -26,6 +26,7 @@ namespace penDirector.Tests
             Directory.CreateDirectory(Store);
             Environment.SetEnvironmentVariable("EVMETIX_PEN_STORE", Store);
             Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"));
+            Environment.SetEnvironmentVariable("EVMETIX_STREAMER_DIR", Path.Combine(Root, "streamer"));
             Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"));
             // Two configurations: "Store" keeps page 1.128.0.3 in Root/out; "Post" posts page 9.9.9.9
             // to the HTTP receiver stand-in (Port) and keeps what failed to post in Root/repost.
