@@ -32,7 +32,7 @@ namespace penDirectorLogic
       {
         PenDataWrapper data = new PenDataWrapper(_dataToHandle);
         _penSerial = data.GetPenSerial();
-        _pageAddressList = data.GetPageAddresses();
+        _pageAddressList = data.PagesToExtract();
       }
       return true;
     }

@@ -109,14 +109,6 @@ namespace penDirectorLogic
 		}
 
 		/// <summary>
-		/// Addresses of the pages in the PGC data.
-		/// </summary>
-		public string[] GetPageAddresses()
-		{
-			return PagesToExtract();
-		}
-
-		/// <summary>
 		/// True when the PGC data holds at least one page.
 		/// </summary>
 		public bool HasStrokes()

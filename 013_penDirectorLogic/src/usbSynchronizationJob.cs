@@ -365,7 +365,7 @@ namespace penDirectorLogic
                         str.CopyTo(strm);
 
                         PenDataWrapper pdw = new PenDataWrapper(strm.ToArray());
-                        string[] penDataPages = pdw.GetPageAddresses();
+                        string[] penDataPages = pdw.PagesToExtract();
 
                         List<String> pagesToExtract = new List<string>();
                         foreach (String page in penDataPages)
