@@ -128,6 +128,8 @@ namespace penDirector
             }
 
             this._freezUpdate = false;
+            // The first pen's panel is filled here when its tab is shown.
+            ActivePage(pagesOwner);
 
             return true;
         }

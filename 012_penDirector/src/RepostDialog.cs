@@ -83,12 +83,12 @@ namespace penDirector
 				if (config.TransferData.Url != null && config.TransferData.Url.StringValue != "")
 				{
 					// check for empty url config
-					string folder = config.TransferData.StorageFolder.StringValue.ToLower();
+					string folder = config.TransferData.StorageFolder.StringValue;
 					if (folder.EndsWith("\\"))
 					{
 						folder = folder.TrimEnd(charsToTrim);
 					}
-					if (!processedFolders.Contains(folder))
+					if (!processedFolders.Contains(folder.ToLower()))
 					{
 						try
 						{
@@ -106,7 +106,7 @@ namespace penDirector
 						}
 						// Marked as processed even when the listing failed, so later
 						// configurations sharing this folder do not retry it.
-						processedFolders.Add(folder);
+						processedFolders.Add(folder.ToLower());
 					}
 				}
 			}
@@ -115,8 +115,8 @@ namespace penDirector
 		}
 
 		/// <summary>
-		/// Stops at the first configuration whose folder holds any .pgc file. Unlike
-		/// GetFilesToRepost, the folder path is used exactly as configured. Listing errors are
+		/// Stops at the first configuration whose folder holds any .pgc file. The
+		/// folder path is used exactly as configured. Listing errors are
 		/// logged and the scan moves on.
 		/// </summary>
 		public static bool IsAnythingToPost(ILogger logger)

@@ -14,6 +14,7 @@ namespace penDirector
     {
         static LanguageManager localizationManager = null;
         static EventWaitHandle oneInstanceRunGuard = null;
+        static FileStream oneInstanceLock = null;
         static MainForm _MainForm;
 
         static public LanguageManager LocalizationManager
@@ -67,6 +68,13 @@ namespace penDirector
                 {
                     return;
                 }
+
+                // The named event is private to each process under Mono; a lock on this file is
+                // seen by every process, on Windows too, and is held for the whole run.
+                oneInstanceLock = new FileStream(Path.Combine(Path.GetTempPath(), "penDirector.lock"),
+                    FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
+                try { oneInstanceLock.Lock(0, 1); }
+                catch (IOException) { createNewHandle = false; }
 
                 // Another instance owns the named event, so release our reference to it and exit
                 // without touching logs or settings.

@@ -255,7 +255,7 @@ namespace penDirectorLogic
 						PenDataConfigurationTask penDataTask = task as PenDataConfigurationTask;
 						if (penDataTask != null)
 						{
-							postSucceeded = penDataTask.PostSucceeded();
+							postSucceeded &= penDataTask.PostSucceeded();
 						}
 					}
 					j++;

@@ -1,5 +1,5 @@
-// Stand-in: the streaming pen (a device). It replays pen events from files in a folder it is told
-// (EventFolder; by default $EVMETIX_STREAMER_DIR or /tmp/evmetix-streamer): format in stubs/README.md.
+// Stand-in: the streaming pen (a device). It replays pen events from files in a folder
+// ($EVMETIX_STREAMER_DIR, by default /tmp/evmetix-streamer): format in stubs/README.md.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -39,7 +39,7 @@ namespace EvmetixGenericStreamer
         public event StreamerPenUpHandler PenUp;
         public event StreamerNewCoordinateHandler NewCoordinate;
 
-        public string EventFolder = Environment.GetEnvironmentVariable("EVMETIX_STREAMER_DIR") ?? "/tmp/evmetix-streamer";
+        private string EventFolder = Environment.GetEnvironmentVariable("EVMETIX_STREAMER_DIR") ?? "/tmp/evmetix-streamer";
 
         /// <summary>Starts watching EventFolder: each *.pev file is replayed once, in name order, then renamed *.pev.done.</summary>
         public void StartPenManager()

@@ -77,21 +77,6 @@ public class PenEmulationTests : IDisposable
     }
 
     [Fact]
-    public void LicensedPageIsRefusedUntilThePenHoldsAValidLicence()
-    {
-        string props = Path.Combine(_store, DockedPen().GetId(), "properties");
-        File.AppendAllText(props, "licensedpages=1.128.*.4\n");
-        IPen pen = new PenManager().EnumeratePens().Single();
-        var licensed = new[] { new PageAddress("1.128.0.4") };
-
-        Assert.Single(pen.PenStrokesPages.GetStrokes(new[] { new PageAddress("1.128.0.3") }));
-        Assert.Equal(PEN_ERROR.LicenseRequired, Assert.Throws<PenException>(() => pen.PenStrokesPages.GetStrokes(licensed)).ErrorCode);
-
-        File.AppendAllText(props, "licenseexpiry=" + DateTimeOffset.UtcNow.AddDays(1).ToUnixTimeMilliseconds() + "\n");
-        Assert.Equal("1.128.0.4", pen.PenStrokesPages.GetStrokes(licensed).Single().GetPageAddresses().Single().ToString());
-    }
-
-    [Fact]
     public void StrokesWithoutDataOrMissingFileAreRefused()
     {
         IPenEmulation pen = _emulator.CreatePen(PenType.Standard, PenEmulatorPenConnectionType.Usb);

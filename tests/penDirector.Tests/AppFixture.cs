@@ -28,8 +28,12 @@ namespace penDirector.Tests
             Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"));
             Environment.SetEnvironmentVariable("EVMETIX_STREAMER_DIR", Path.Combine(Root, "streamer"));
             Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"));
-            // Two configurations: "Store" keeps page 1.128.0.3 in Root/out; "Post" posts page 9.9.9.9
-            // to the HTTP receiver stand-in (Port) and keeps what failed to post in Root/repost.
+            // The PC SDK notification stand-in hands the posted page to the subscriber "viewer".
+            Environment.SetEnvironmentVariable("EVMETIX_PCSDK_FOLDER", Path.Combine(Root, "pcsdk"));
+            Directory.CreateDirectory(Path.Combine(Root, "pcsdk"));
+            File.WriteAllText(Path.Combine(Root, "pcsdk", "subscribers"), "9.9.9.9 viewer\n");
+            // Two configurations: "Post" posts page 9.9.9.9 to the HTTP receiver stand-in (Port) and keeps
+            // what failed to post in Root/Repost; "Store" keeps page 1.128.0.3 in Root/out.
             // Docked pens wait for a manual sync unless a test sets SyncMode itself.
             Directory.CreateDirectory(Path.Combine(Root, "data", "Evmetix", "penDirector"));
             File.WriteAllText(Path.Combine(Root, "data", "Evmetix", "penDirector", "penDirectorSettings.xml"),
@@ -39,8 +43,8 @@ namespace penDirector.Tests
             Directory.CreateDirectory(confDir);
             File.WriteAllText(Path.Combine(confDir, "penDirectorConf.xml"),
                 "<penDispatcherConfiguration>" +
+                Conf("Post", "SimplePost", Path.Combine(Root, "Repost"), "http://127.0.0.1:" + Port + "/", "9.9.9.9") +
                 Conf("Store", "ADPPPost", Path.Combine(Root, "out"), "", "1.128.0.3") +
-                Conf("Post", "SimplePost", Path.Combine(Root, "repost"), "http://127.0.0.1:" + Port + "/", "9.9.9.9") +
                 "</penDispatcherConfiguration>");
 
             _ui = new Thread(() =>

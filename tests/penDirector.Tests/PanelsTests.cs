@@ -116,8 +116,7 @@ namespace penDirector.Tests
         public void InteractivePanelListsAStreamingPenAndClearsItsStrokes()
         {
             string serial = NewSerial("E3IP");
-            object streamer = typeof(InteractiveStrokesManager).GetField("_gspm", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(penDirectorApp.ISManager);
-            string folder = (string)streamer.GetType().GetField("EventFolder").GetValue(streamer);
+            string folder = Environment.GetEnvironmentVariable("EVMETIX_STREAMER_DIR"); // the streaming pen stand-in's events
             PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
             try
             {

@@ -66,29 +66,72 @@ namespace penDirector.Tests
             penDirectorSettings.Instance.SetProperty(name, value);
         }
 
+        /// <summary>Starts the HTTP receiver stand-in on the "Post" configuration's port, storing into Root/dir.</summary>
+        private Process StartReceiver(string dir)
+        {
+            string exe = Path.Combine(Path.GetDirectoryName(typeof(SyncTests).Assembly.Location), "HttpReceiver.exe");
+            Process receiver = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" " + _fx.Port + " \"" + Path.Combine(_fx.Root, dir) + "\"")
+                { UseShellExecute = false, RedirectStandardOutput = true });
+            receiver.StandardOutput.ReadLine(); // "HttpReceiver listening on ..."
+            return receiver;
+        }
+
         [Fact]
-        public void DoubleClickSynchronizesDockedPenStoresItAndGivesFeedback()
+        public void DoubleClickSynchronizesDockedPenSplitsStoresPostsNotifiesAndGivesFeedback()
         {
             const string serial = "7000000000001";
             SetSetting("NotifyAction", 2);
             SetSetting("ShowProgressBar", 1);
+            Process receiver = StartReceiver("http-sync");
             try
             {
-                Dock(serial, "");
+                _fx.DockPen(serial, "type=UltimateLargeMem\n", Stf(serial, "1.128.0.3") + "PAGE 9.9.9.9\nSTROKE 1765800000100 1\n0 5 5 90\n"
+                    + "PAGE 5.5.5.5\nSTROKE 1765800000200 1\n0 6 6 90\n");
+                AppFixture.WaitFor(() => PenManager.Instance.GetDockedPens().Any(p => p.GetId() == serial), 20);
                 CallMainForm("penDirectorSysTray_DoubleClick", EventArgs.Empty);
                 AppFixture.WaitFor(() => _fx.OnUi(() => Application.OpenForms.OfType<SynchroProgressDialog>().Any()), 20);
 
-                Assert.Equal(StatusType.SUCCESS, WaitTransaction(serial).Common.Status);
+                TransactionsPenDirectorTrans report = (TransactionsPenDirectorTrans)WaitTransaction(serial);
+                Assert.Equal(StatusType.SUCCESS, report.Common.Status);
                 string pgc = Directory.GetFiles(Path.Combine(_fx.Root, "out"), "*.pgc").Select(File.ReadAllText).Single(t => t.Contains(serial));
                 Assert.Contains("PAGE 1.128.0.3", pgc);
-                Assert.False(PenHas(serial, "1.128.0.3")); // cleared from the pen
+                Assert.DoesNotContain("9.9.9.9", pgc);
+                string posted = Directory.GetFiles(Path.Combine(_fx.Root, "http-sync"), "*.body").Select(File.ReadAllText).Single(t => t.Contains(serial));
+                Assert.Contains("PAGE 9.9.9.9", posted);
+                Assert.DoesNotContain("1.128.0.3", posted);
+                Assert.Equal(StatusType.SUCCESS, report.Notification.Status);
+                Assert.Contains("PAGE 9.9.9.9", File.ReadAllText(Directory.GetFiles(Path.Combine(_fx.Root, "pcsdk", "viewer"), serial + "-*.pgc").Single()));
+                Assert.False(PenHas(serial, "1.128.0.3") || PenHas(serial, "9.9.9.9")); // cleared from the pen
+                Assert.True(PenHas(serial, "5.5.5.5")); // no configuration takes it
                 AppFixture.WaitFor(() => _fx.OnUi(() => _fx.Main.LastSysTrayNotifyType == MainForm.SysTrayNotifyTypes.TRANSACTION
                     && _fx.Main.Transaction.Common.PenId.Contains(serial)), 10);
             }
             finally
             {
+                receiver.Kill();
                 SetSetting("NotifyAction", 1);
                 SetSetting("ShowProgressBar", 0);
+                Undock(serial);
+            }
+        }
+
+        [Fact]
+        public void FailedPostOfTheFirstConfigurationKeepsThePagesOnThePen()
+        {
+            const string serial = "7000000000010";
+            SetSetting("StoreToPcIfPostFailed", 0);
+            try
+            {
+                // No receiver listens on the "Post" configuration's port, so its post fails.
+                _fx.DockPen(serial, "type=UltimateLargeMem\n", Stf(serial, "9.9.9.9") + "PAGE 1.128.0.3\nSTROKE 1765800000100 1\n0 5 5 90\n");
+                AppFixture.WaitFor(() => PenManager.Instance.GetDockedPens().Any(p => p.GetId() == serial), 20);
+                _fx.OnUi(() => AppFixture.Field<ToolStripMenuItem>(_fx.Main, "synchronizeToolStripMenuItem").PerformClick());
+                WaitTransaction(serial);
+                Assert.True(PenHas(serial, "9.9.9.9") && PenHas(serial, "1.128.0.3"));
+            }
+            finally
+            {
+                SetSetting("StoreToPcIfPostFailed", 1);
                 Undock(serial);
             }
         }
@@ -233,21 +276,17 @@ namespace penDirector.Tests
         }
 
         [Fact]
-        public void RepostTimerPostsStoredDocumentsAndDeletesThem()
+        public void RepostTimerPostsStoredDocumentsFromAFolderWithCapitalLettersAndDeletesThem()
         {
-            string pgc = Path.Combine(_fx.Root, "repost", "failed.pgc");
+            string pgc = Path.Combine(_fx.Root, "Repost", "failed.pgc");
             File.WriteAllText(pgc, "PGC 1\nSERIAL 7000000000006\nBRAND\nOWNER ||\nTIME 0 0\n");
-            string received = Path.Combine(_fx.Root, "http");
-            string exe = Path.Combine(Path.GetDirectoryName(typeof(SyncTests).Assembly.Location), "HttpReceiver.exe");
-            using (Process receiver = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" " + _fx.Port + " \"" + received + "\"")
-                   { UseShellExecute = false, RedirectStandardOutput = true }))
+            using (Process receiver = StartReceiver("http"))
             {
                 try
                 {
-                    receiver.StandardOutput.ReadLine(); // "HttpReceiver listening on ..."
                     CallMainForm("_automaticRepostTimer_Tick", EventArgs.Empty);
                     AppFixture.WaitFor(() => !File.Exists(pgc), 30);
-                    Assert.Contains("SERIAL 7000000000006", File.ReadAllText(Path.Combine(received, "000001.body")));
+                    Assert.Contains(Directory.GetFiles(Path.Combine(_fx.Root, "http"), "*.body").Select(File.ReadAllText), t => t.Contains("SERIAL 7000000000006"));
                 }
                 finally
                 {

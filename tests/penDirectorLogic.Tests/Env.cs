@@ -1,9 +1,6 @@
 using System;
-using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using System.Threading;
 using CommonLogging;
 using Evmetix.Live.PenAccess.Client;
@@ -14,29 +11,24 @@ namespace penDirectorLogic.Tests
 {
     /// <summary>
     /// One temp world for the process (013's singletons live once per process): data folders, pen store,
-    /// streamer folder, PC SDK subscribers, a 127.0.0.1 receiver for the posts, and penDirectorConf.xml with
-    /// "Store" (stores 1.128.0.*) and "Post" (posts 1.128.1.*), started as penDirectorApp starts 013.
+    /// streamer folder and penDirectorConf.xml with "Store" (stores 1.128.0.*) and "Post" (posts 1.128.1.*),
+    /// started as penDirectorApp starts 013.
     /// </summary>
     public static class Env
     {
         public static readonly string Root = Path.Combine(Path.GetTempPath(), "pdl-" + Guid.NewGuid().ToString("N"));
         public static readonly string StoreDir = Path.Combine(Root, "stored"), PostStoreDir = Path.Combine(Root, "poststored");
-        public static readonly string PenStore = Path.Combine(Root, "pens"), Streamer = Path.Combine(Root, "streamer"), PcSdk = Path.Combine(Root, "pcsdk");
+        public static readonly string PenStore = Path.Combine(Root, "pens"), Streamer = Path.Combine(Root, "streamer");
         public static readonly string Data = Path.Combine(Root, "data");
-        public static string Url;
-        public static readonly List<byte[]> Posts = new List<byte[]>();
-        public static volatile bool FailPosts;
+        public const string Url = "http://127.0.0.1:1/post/";
 
         static Env()
         {
             Environment.SetEnvironmentVariable("XDG_DATA_HOME", Data);
             Environment.SetEnvironmentVariable("EVMETIX_PEN_STORE", PenStore);
             Environment.SetEnvironmentVariable("EVMETIX_STREAMER_DIR", Streamer);
-            Environment.SetEnvironmentVariable("EVMETIX_PCSDK_FOLDER", PcSdk);
-            foreach (string d in new[] { StoreDir, PostStoreDir, PenStore, Streamer, PcSdk, Path.Combine(Data, "Inkvendor", "penDirector") })
+            foreach (string d in new[] { StoreDir, PostStoreDir, PenStore, Streamer, Path.Combine(Data, "Inkvendor", "penDirector") })
                 Directory.CreateDirectory(d);
-            File.WriteAllText(Path.Combine(PcSdk, "subscribers"), "1.128.1.* viewer\n");
-            StartReceiver();
             File.WriteAllText(Path.Combine(Data, "Inkvendor", "penDirector", "penDirectorConf.xml"),
                 "<penDispatcherConfiguration>" + Conf("Store", StoreDir, "", "ADPPPost", "1.128.0.*") +
                 Conf("Post", PostStoreDir, Url, "SimplePost", "1.128.1.*") + "</penDispatcherConfiguration>");
@@ -59,41 +51,9 @@ namespace penDirectorLogic.Tests
                 address + "</Address></SubscribedAdresses></Application>";
         }
 
-        static void StartReceiver()
-        {
-            TcpListener t = new TcpListener(IPAddress.Loopback, 0);
-            t.Start();
-            int port = ((IPEndPoint)t.LocalEndpoint).Port;
-            t.Stop();
-            Url = "http://127.0.0.1:" + port + "/post/";
-            HttpListener http = new HttpListener();
-            http.Prefixes.Add(Url);
-            http.Start();
-            new Thread(() =>
-            {
-                while (true)
-                {
-                    HttpListenerContext c = http.GetContext();
-                    MemoryStream m = new MemoryStream();
-                    c.Request.InputStream.CopyTo(m);
-                    lock (Posts) Posts.Add(m.ToArray());
-                    c.Response.StatusCode = FailPosts ? 500 : 200;
-                    c.Response.Close();
-                }
-            }) { IsBackground = true }.Start();
-        }
-
         public static penDirectorConfiguration Configuration(string name)
         {
             return ConfigurationManager.Instance.Configurations.Find(c => c.Name == name);
-        }
-
-        public static string Pgc(string serial, params string[] pages)
-        {
-            string s = "PGC 1\nSERIAL " + serial + "\nBRAND Test pen\nOWNER Ann|ann@example.org|\nTIME 1000 2000\n";
-            foreach (string p in pages)
-                s += "PAGE " + p + "\nSTROKE 1000 2000 000000 1 2\n0 10 10 100\n1000 20 20 100\n";
-            return s;
         }
 
         /// <summary>Docks an emulated pen (pen store layout of stubs/README.md) and waits until 013 lists it.</summary>
