@@ -44,4 +44,5 @@ else
 fi
 [ "$1" = "--layout-only" ] && exit 0
 cd "$OUT"
-LD_LIBRARY_PATH="$SH/cups" MONO_IOMAP=all exec xvfb-run -a mono RenmeVex.exe
+# stdin from /dev/null: GetStrokes, started by RenmeVex, waits for a console line when its service check fails.
+LD_LIBRARY_PATH="$SH/cups" MONO_IOMAP=all exec xvfb-run -a mono RenmeVex.exe < /dev/null

@@ -86,9 +86,17 @@ Partial Public Class Principal
         End Try
 
         ' GetProcessesByName counts this process too when its name equals ProductName, so more
-        ' than one match means another copy is running. End stops the process at once, without
-        ' closing events.
-        If procesosHD.Length > 1 And My.Settings.Multiinstancia = 0 Then
+        ' than one match means another copy is running. Under Mono every process is named
+        ' "mono-sgen", so a lock on RenmeVex.lock, held for the run, also tells that another copy of
+        ' this folder is running. End stops the process at once, without closing events.
+        Dim otraCopia As Boolean = procesosHD.Length > 1
+        Try
+            bloqueoInstancia = New FileStream(PathAplicacion & "RenmeVex.lock", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+            bloqueoInstancia.Lock(0, 1)
+        Catch ex As IOException
+            otraCopia = True
+        End Try
+        If otraCopia And My.Settings.Multiinstancia = 0 Then
             MessageBox.Show("RenmeVex ya se está ejecutando. Haga doble clic en el icono de notificación")
             End
         End If
@@ -351,6 +359,7 @@ Partial Public Class Principal
             procesosHD = System.Diagnostics.Process.GetProcessesByName("GetStrokes")
             If procesosHD.Length = 0 Then
                 Dim p As New Process
+                procesoGetStrokes = p
 
                 p.StartInfo.UseShellExecute = False
                 p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden

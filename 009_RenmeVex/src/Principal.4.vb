@@ -174,10 +174,10 @@ Partial Public Class Principal
             ' which is not handled), so the request this handler has just renamed is skipped.
             If infoFichero.Extension.ToLower = ".wacom" And String.Compare(e.FullPath, ficheroWacomRenombrado) <> 0 Then
                 EscribirLogFicheros("FICHERO WACOM DETECTADO", e.FullPath)
-                ' The whole path is lower-cased and the current ticks are inserted before the
+                ' The file name is lower-cased and the current ticks are inserted before the
                 ' extension to give each request a unique name. Example: "C:\In\A.wacom" with
-                ' ticks 123 becomes "c:\in\a123.wacom".
-                Dim ficheroSolicitud As String = e.FullPath.ToLower.Replace(".wacom", DateTime.Now.Ticks & ".wacom")
+                ' ticks 123 becomes "C:\In\a123.wacom".
+                Dim ficheroSolicitud As String = Path.Combine(infoFichero.DirectoryName, infoFichero.Name.ToLower.Replace(".wacom", DateTime.Now.Ticks & ".wacom"))
                 ficheroWacomRenombrado = ficheroSolicitud
                 System.IO.File.Move(e.FullPath.ToString, ficheroSolicitud)
 

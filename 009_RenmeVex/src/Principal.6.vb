@@ -258,10 +258,10 @@ Partial Public Class Principal
                 'Valorando si se ha acabado la cola para mostrar el balloontip
                 If miCola.Count = 0 Then
                     If VerSiHayPGCsEnPgcKO() = 0 Then
-                        Me.oNotifyIcon.ShowBalloonTip(1000, "Envíos finalizados", "Envíos finalizados", ToolTipIcon.Info)
+                        Me.Invoke(New MethodInvoker(Sub() Me.oNotifyIcon.ShowBalloonTip(1000, "Envíos finalizados", "Envíos finalizados", ToolTipIcon.Info)))
                         Me.ToolStripStatusLabel1.Text = "Envíos finalizados"
                     Else
-                        Me.oNotifyIcon.ShowBalloonTip(1000, "Envíos finalizados", "Se finalizaron los envíos, pero algunos quedaron pendientes", ToolTipIcon.Error)
+                        Me.Invoke(New MethodInvoker(Sub() Me.oNotifyIcon.ShowBalloonTip(1000, "Envíos finalizados", "Se finalizaron los envíos, pero algunos quedaron pendientes", ToolTipIcon.Error)))
                         Me.ToolStripStatusLabel1.Text = "Envíos pendientes"
                     End If
                 End If
@@ -345,12 +345,11 @@ Partial Public Class Principal
             End Try
         Next
     End Sub
-    Private Sub BorrarPGCsViejos(ByVal carpetaPGC As String)
+    Private Sub BorrarPGCsViejos(ByVal carpetaPGC As String, Optional ByVal iTiempoAlmacen As Integer? = Nothing)
         Dim fecha As DateTime
         fecha = New DateTime
         fecha = Now()
-        Dim iTiempoAlmacen As Integer = My.Settings.TiempoAlmacen
-        fecha = fecha.AddDays(-iTiempoAlmacen)
+        fecha = fecha.AddDays(-If(iTiempoAlmacen, My.Settings.TiempoAlmacen))
         EscribirLogFicheros(carpetaPGC, "BORRANDO FICHEROS PGC")
         Dim TipoDeFichero() As String = {"*.pgc", "*.twacom", "*.stf2cifrado", "*.stf2"}
 
@@ -370,6 +369,8 @@ Partial Public Class Principal
             End Try
         Next
 
+        ' The originals are kept for TiempoAlmacen days whatever age was asked for the pending files.
+        fecha = Now().AddDays(-My.Settings.TiempoAlmacen)
         For Each fichero As String In My.Computer.FileSystem.GetFiles((PathAplicacion & "pgcOriginal"), FileIO.SearchOption.SearchTopLevelOnly, TipoDeFichero)
             Dim fic As FileInfo
             fic = New FileInfo(fichero)

@@ -201,6 +201,12 @@ Partial Public Class Principal
         Config.AppSettings.Settings.Remove("BPP")
         Config.AppSettings.Settings.Add("BPP", My.Settings.BPP)
 
+        Config.AppSettings.Settings.Remove("IniciarMinimizado")
+        Config.AppSettings.Settings.Add("IniciarMinimizado", My.Settings.IniciarMinimizado)
+
+        Config.AppSettings.Settings.Remove("Multiinstancia")
+        Config.AppSettings.Settings.Add("Multiinstancia", My.Settings.Multiinstancia)
+
         Config.AppSettings.Settings.Remove("RutaAdobe")
         Config.AppSettings.Settings.Add("RutaAdobe", My.Settings.RutaAdobe)
 
@@ -259,7 +265,7 @@ Partial Public Class Principal
         Dim respuesta As Integer = MessageBox.Show("¿Desea borrar los ficheros pendientes?", "Limpiar", MessageBoxButtons.YesNo)
         If respuesta = MsgBoxResult.Yes Then
             BorrarPDFsViejos(0)
-            BorrarPGCsViejos("pgcKO")
+            BorrarPGCsViejos("pgcKO", 0)
             butLimpiar_Click(sender, e)
         End If
     End Sub

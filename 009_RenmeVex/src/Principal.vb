@@ -140,6 +140,8 @@ Partial Public Class Principal
     Dim buclePDF As Boolean = False
 
     Dim shiftActivo As Boolean
+    Dim procesoGetStrokes As Process
+    Dim bloqueoInstancia As FileStream
     Dim TIMEOUTWEB As Integer = 360
 
 
@@ -161,6 +163,9 @@ Partial Public Class Principal
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            ' The tray icon is disposed here, while the display is still open; left to its finalizer,
+            ' it would throw at exit.
+            If disposing Then oNotifyIcon.Dispose()
         Finally
             MyBase.Dispose(disposing)
         End Try

@@ -86,6 +86,18 @@ Public Class ArranqueTests
     End Sub
 
     <Fact>
+    Public Sub IniciarMinimizadoYMultiinstancia_SeGuardanEnLaConfig()
+        Using p As New Programa(Sin("penStrokes", "0"))
+            Dim ventana As String = Xdotool("search --sync --name ^RenmeVex$").Trim()
+            ' The Configuración tab, then its Iniciar minimizado and Multi-instancia boxes.
+            Xdotool("mousemove --window " & ventana & " 240 9 click 1")
+            Xdotool("mousemove --window " & ventana & " 670 297 click 1")
+            Xdotool("mousemove --window " & ventana & " 366 297 click 1")
+            Programa.Esperar(Function() p.Leer("RenmeVex.exe.config").Contains("<add key=""IniciarMinimizado"" value=""1"" />") AndAlso p.Leer("RenmeVex.exe.config").Contains("<add key=""Multiinstancia"" value=""1"" />"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CambioDeCarpetaDeEscucha_ReescribeLaConfiguracionDePenDirector()
         Dim datos As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Dim conf As String = Path.Combine(datos, "Evmetix/penDirector/penDirectorConf.xml")

@@ -39,6 +39,20 @@ Public Class EnviosTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SolicitudWacom_EnCarpetaConMayusculas_SeRenombraYSeAbre()
+        Dim escucha As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "RvEscucha-" & Guid.NewGuid().ToString("N"))).FullName
+        Try
+            Using p As New Programa(Ajustes("RutaEscucha", escucha & "\"))
+                File.WriteAllText(Path.Combine(escucha, "Solicitud.wacom"), "Firme aquí")
+                Programa.Esperar(Function() p.Leer("RenmeVex.log").Contains("LANZANDO FIRMA WACOM"))
+                Assert.Matches("^solicitud\d+\.wacom$", Path.GetFileName(Directory.GetFiles(escucha).Single()))
+            End Using
+        Finally
+            Directory.Delete(escucha, True)
+        End Try
+    End Sub
+
     ''' <summary>The form run here on a copy of the program's folder, with the receiver of p.</summary>
     Private Shared Function Formulario(p As Programa) As Principal
         Dim f As Principal = SinCarga()
@@ -75,6 +89,20 @@ Public Class EnviosTests
             Assert.Empty(p.Ficheros("pgcOK"))
             Assert.Equal(0, dt.Rows.Count)
             Assert.DoesNotContain("<Envios>", p.Leer("Envios.xml"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BorrarEnviosPendientes_Si_BorraLosDePgcKO()
+        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+            MySettings.Default.RutaEscucha = Directory.CreateDirectory(Path.Combine(p.Dir, "tmp")).FullName & "\"
+            File.WriteAllText(Path.Combine(p.Dir, "pgcKO/boli04-1.128.0.3(01).pgc"), DosPaginas)
+            ' The question is answered Yes as it is shown.
+            Dim si As New Timer With {.Interval = 200, .Enabled = True}
+            AddHandler si.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Text = "Limpiar").ToList().ForEach(Sub(x) x.DialogResult = DialogResult.Yes)
+            Llamar(f, "butBorrarEnviosPendientes_Click", f.butBorrarEnviosPendientes, EventArgs.Empty)
+            si.Dispose()
+            Assert.Empty(p.Ficheros("pgcKO"))
         End Using
     End Sub
 
