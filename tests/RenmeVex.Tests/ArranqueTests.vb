@@ -3,17 +3,9 @@ Imports System.Diagnostics
 ''' <summary>Issue 12: RenmeVex starts, with its tray, configuration, info and GetStrokes.</summary>
 Public Class ArranqueTests
 
-    Private Shared Function Sin(ParamArray pares() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i As Integer = 0 To pares.Length - 1 Step 2
-            d(pares(i)) = pares(i + 1)
-        Next
-        Return d
-    End Function
-
     <Fact>
     Public Sub Arranque_CreaSusCarpetasYConfiguraPenDirector()
-        Using p As New Programa(Sin("penStrokes", "0"))
+        Using p As New Programa(Programa.Ajustes())
             For Each carpeta As String In {"pgcOK", "pgcKO", "pgcOriginal", "pgcSplitter", "tmp"}
                 Assert.True(Directory.Exists(Path.Combine(p.Dir, carpeta)), carpeta)
             Next
@@ -25,7 +17,7 @@ Public Class ArranqueTests
 
     <Fact>
     Public Sub Arranque_LanzaGetStrokesQueEscribeSuLogJuntoAlPrograma()
-        Using p As New Programa(Sin("penStrokes", "1", "ap701c", "1"))
+        Using p As New Programa(Programa.Ajustes("penStrokes", "1", "ap701c", "1"))
             Programa.Esperar(Function() File.Exists(Path.Combine(p.Dir, "GetStrokes.log")) AndAlso p.Leer("GetStrokes.log").Contains("INFO: Esperando"))
             Assert.Contains("Carpeta de destino de los strokes: " & p.Dir & "\tmp", p.Leer("GetStrokes.log"))
         End Using
@@ -74,7 +66,7 @@ Public Class ArranqueTests
 
     <Fact>
     Public Sub PestanaConfiguracion_CadaCambioSeGuardaEnMySettingsYEnLaConfig()
-        Using p As New Programa(Sin("penStrokes", "0"))
+        Using p As New Programa(Programa.Ajustes())
             ' The window is driven as a user does (xdotool: the Configuración tab, then the Reintentos box).
             Dim ventana As String = Xdotool("search --sync --name ^RenmeVex$").Trim()
             Xdotool("mousemove --window " & ventana & " 240 9 click 1")
@@ -87,7 +79,7 @@ Public Class ArranqueTests
 
     <Fact>
     Public Sub IniciarMinimizadoYMultiinstancia_SeGuardanEnLaConfig()
-        Using p As New Programa(Sin("penStrokes", "0"))
+        Using p As New Programa(Programa.Ajustes())
             Dim ventana As String = Xdotool("search --sync --name ^RenmeVex$").Trim()
             ' The Configuración tab, then its Iniciar minimizado and Multi-instancia boxes.
             Xdotool("mousemove --window " & ventana & " 240 9 click 1")

@@ -8,17 +8,9 @@ Public Class EnviosTests
         "PAGE 1.128.0.3" & vbLf & "STROKE 0 1 000000 1 1" & vbLf & "0 1 2 9" & vbLf &
         "PAGE 1.128.0.4" & vbLf & "STROKE 5 9 000000 1 1" & vbLf & "0 3 4 9" & vbLf
 
-    Private Shared Function Ajustes(ParamArray pares() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String) From {{"penStrokes", "0"}}
-        For i As Integer = 0 To pares.Length - 1 Step 2
-            d(pares(i)) = pares(i + 1)
-        Next
-        Return d
-    End Function
-
     <Fact>
     Public Sub PgcEnLaCarpeta_SeParteEnPaginasQueSeEnvianYSeAnotan()
-        Using p As New Programa(Ajustes())
+        Using p As New Programa(Programa.Ajustes())
             File.WriteAllText(Path.Combine(p.Dir, "tmp/20261215_boli01.pgc"), DosPaginas)
             Programa.Esperar(Function() p.Ficheros("pgcOK").Length = 2 AndAlso p.Leer("Envios.xml").Split({"<EnvioOK>true"}, StringSplitOptions.None).Length = 3)
             Dim recibidos As String() = p.Recibidos()
@@ -30,7 +22,7 @@ Public Class EnviosTests
 
     <Fact>
     Public Sub EnvioFallido_SeReintentaHastaReintentosYQuedaEnPgcKO()
-        Using p As New Programa(Ajustes("Reintentos", "2"))
+        Using p As New Programa(Programa.Ajustes("Reintentos", "2"))
             File.WriteAllText(Path.Combine(p.Almacen, "FAIL"), "Servidor caido")
             File.WriteAllText(Path.Combine(p.Dir, "tmp/20261215_boli02.pgc"), DosPaginas.Substring(0, DosPaginas.IndexOf("PAGE 1.128.0.4")))
             Programa.Esperar(Function() p.Ficheros("pgcKO").Any(Function(f) f.EndsWith("(02).pgc")))
@@ -43,7 +35,7 @@ Public Class EnviosTests
     Public Sub SolicitudWacom_EnCarpetaConMayusculas_SeRenombraYSeAbre()
         Dim escucha As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "RvEscucha-" & Guid.NewGuid().ToString("N"))).FullName
         Try
-            Using p As New Programa(Ajustes("RutaEscucha", escucha & "\"))
+            Using p As New Programa(Programa.Ajustes("RutaEscucha", escucha & "\"))
                 File.WriteAllText(Path.Combine(escucha, "Solicitud.wacom"), "Firme aquí")
                 Programa.Esperar(Function() p.Leer("RenmeVex.log").Contains("LANZANDO FIRMA WACOM"))
                 Assert.Matches("^solicitud\d+\.wacom$", Path.GetFileName(Directory.GetFiles(escucha).Single()))
@@ -68,7 +60,7 @@ Public Class EnviosTests
 
     <Fact>
     Public Sub ReenviarPendientes_EnviaLosDePgcKO()
-        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+        Using p As New Programa(Programa.Ajustes(), False), f As Principal = Formulario(p)
             File.WriteAllText(Path.Combine(p.Dir, "pgcKO/boli03-1.128.0.3(05).pgc"), DosPaginas)
             Llamar(f, "butReenviar_Click", f.butReenviar, EventArgs.Empty)
             Programa.Esperar(Function() p.Ficheros("pgcOK").Contains("boli03-1.128.0.3(05).pgc"))
@@ -79,7 +71,7 @@ Public Class EnviosTests
 
     <Fact>
     Public Sub LimpiarLista_BorraLosEnviadosYVaciaLaLista()
-        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+        Using p As New Programa(Programa.Ajustes(), False), f As Principal = Formulario(p)
             Dim dt As DataTable = Campo(f, "dt")
             dt.Rows.Add(1, "15/12/2026 10:00:00", "Enviado", "000", True, 0, "x.pgc")
             File.WriteAllText(Path.Combine(p.Dir, "pgcOK/x.pgc"), DosPaginas)
@@ -94,7 +86,7 @@ Public Class EnviosTests
 
     <Fact>
     Public Sub BorrarEnviosPendientes_Si_BorraLosDePgcKO()
-        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+        Using p As New Programa(Programa.Ajustes(), False), f As Principal = Formulario(p)
             MySettings.Default.RutaEscucha = Directory.CreateDirectory(Path.Combine(p.Dir, "tmp")).FullName & "\"
             File.WriteAllText(Path.Combine(p.Dir, "pgcKO/boli04-1.128.0.3(01).pgc"), DosPaginas)
             ' The question is answered Yes as it is shown.
@@ -108,7 +100,7 @@ Public Class EnviosTests
 
     <Fact>
     Public Sub DobleClicEnLaLista_MuestraLaRespuestaCompleta()
-        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+        Using p As New Programa(Programa.Ajustes(), False), f As Principal = Formulario(p)
             Dim dt As DataTable = Campo(f, "dt")
             dt.Rows.Add(1, "15/12/2026 10:00:00", "Envío pendiente", "001Servidor caido" & vbCrLf & "Fichero: x.pgc", False, 0, "x.pgc")
             f.dgv.DataSource = dt
@@ -122,7 +114,7 @@ Public Class EnviosTests
 
     <Fact>
     Public Sub DocumentoWord_SeConvierteAPdf()
-        Using p As New Programa(Ajustes(), False), f As Principal = Formulario(p)
+        Using p As New Programa(Programa.Ajustes(), False), f As Principal = Formulario(p)
             File.WriteAllText(Path.Combine(p.Dir, "Informe.rtf"), "{\rtf1\ansi Informe de prueba.\par}")
             f.WordToPdf(Path.Combine(p.Dir, "Informe.rtf"), Path.Combine(p.Dir, "Informe.pdf"))
             Assert.StartsWith("%PDF-", File.ReadAllText(Path.Combine(p.Dir, "Informe.pdf")))

@@ -28,7 +28,7 @@ Public Class ImpresionFirmaTests
         Environment.SetEnvironmentVariable("GSWIN32C_SPOOL", tmp & "/spool")
         Environment.SetEnvironmentVariable("LD_LIBRARY_PATH", Path.Combine(Programa.Raiz, "stubs/gswin32c/bin/Debug/net48/cups"))
         Try
-            Using p As New Programa(New Dictionary(Of String, String) From {{"penStrokes", "0"}, {"URLImpresion", genps}, {"MetodoImpresion", "1"}, {"Impresora", "Impresora 1"}})
+            Using p As New Programa(Programa.Ajustes("URLImpresion", genps, "MetodoImpresion", "1", "Impresora", "Impresora 1"))
                 Directory.CreateDirectory(Path.Combine(p.Dir, "gswin32c"))
                 For Each f As String In Directory.GetFiles(Path.Combine(Programa.Raiz, "stubs/gswin32c/bin/Debug/net48"), "gswin32c.exe*")
                     File.Copy(f, Path.Combine(p.Dir, "gswin32c", Path.GetFileName(f)), True)

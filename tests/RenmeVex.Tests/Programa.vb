@@ -77,6 +77,15 @@ Public NotInheritable Class Programa
         Return Directory.GetFiles(Path.Combine(Dir, carpeta)).Select(Function(f) Path.GetFileName(f)).ToArray()
     End Function
 
+    ''' <summary>The settings for a run: penStrokes 0 unless given, then the name/value pairs.</summary>
+    Public Shared Function Ajustes(ParamArray pares() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String) From {{"penStrokes", "0"}}
+        For i As Integer = 0 To pares.Length - 1 Step 2
+            d(pares(i)) = pares(i + 1)
+        Next
+        Return d
+    End Function
+
     ''' <summary>Waits for the condition, letting the form of the in-process tests handle its messages.</summary>
     Public Shared Sub Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 40)
         Dim limite As DateTime = DateTime.Now.AddSeconds(segundos)
