@@ -148,8 +148,10 @@ namespace Evmetix.Live.PenAccess.EmulationApi
             // Needs a stream that reports Length. The bytes are decoded as UTF-8 and stored as
             // JSON text.
             byte[] tmp = new byte[data.Length];
-            data.Read(tmp, 0, (int)data.Length);
-            PenEmulatorException.RaiseIfNotSucceeded(InternalCAPI.EvmetixPenEmulatorPenPutJsonObject(_penHandle, id, System.Text.Encoding.UTF8.GetString(tmp)));
+            int total = 0, n;
+            while (total < tmp.Length && (n = data.Read(tmp, total, tmp.Length - total)) > 0)
+                total += n;
+            PenEmulatorException.RaiseIfNotSucceeded(InternalCAPI.EvmetixPenEmulatorPenPutJsonObject(_penHandle, id, System.Text.Encoding.UTF8.GetString(tmp, 0, total)));
         }
 
         public void Remove(string id)
@@ -188,7 +190,7 @@ namespace Evmetix.Live.PenAccess.EmulationApi
 
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return _penIdAsString.GetHashCode();
         }
     }
 }
