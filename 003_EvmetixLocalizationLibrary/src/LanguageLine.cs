@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Text.RegularExpressions;
 
 namespace Evmetix.LocalizationLibrary
 {
@@ -83,15 +84,16 @@ namespace Evmetix.LocalizationLibrary
             string sLocalizedtext = _rawString.Substring(p, _rawString.Length - p);
             // Strips quotes only at the ends, so escaped inner quotes survive until the
             // replacement below.
-            sLocalizedtext = sLocalizedtext.Trim(new Char[] { ' ', '\t', '\"' });
+            sLocalizedtext = sLocalizedtext.Trim(new Char[] { ' ', '\t' });
+            if (sLocalizedtext.StartsWith("\"")) { sLocalizedtext = sLocalizedtext.Substring(1); }
+            if (sLocalizedtext.EndsWith("\"")) { sLocalizedtext = sLocalizedtext.Substring(0, sLocalizedtext.Length - 1); }
 
             // convert standard mask \" (\n, \t etc) to standard charachters
-            sLocalizedtext = sLocalizedtext.Replace("\\\\", "\\");
-            // Order matters: "\\" is reduced first, so the text \\n ends up as a newline.
-            sLocalizedtext = sLocalizedtext.Replace("\\\"", "\"");
-            sLocalizedtext = sLocalizedtext.Replace("\\n", "\n");
-            sLocalizedtext = sLocalizedtext.Replace("\\r", "\r");
-            sLocalizedtext = sLocalizedtext.Replace("\\t", "\t");
+            // Escapes are read left to right in one pass, so the text \\n ends up as a backslash and n.
+            sLocalizedtext = Regex.Replace(sLocalizedtext, @"\\([\\""nrt])", m =>
+                m.Groups[1].Value == "n" ? "\n" :
+                m.Groups[1].Value == "r" ? "\r" :
+                m.Groups[1].Value == "t" ? "\t" : m.Groups[1].Value);
 
             // Runs after unescaping, so an escaped "\%" is no longer preceded by a backslash at
             // this point.
@@ -134,8 +136,8 @@ namespace Evmetix.LocalizationLibrary
                 }
                 if (index == 0 || (index > 0 && result[index - 1] != '\\'))
                 {
-                    // Always removes two characters, whatever follows the '%'.
-                    result = result.Remove(index, 2);
+                    // Removes the '%' and the character after it, whatever it is.
+                    result = result.Remove(index, Math.Min(2, result.Length - index));
                     result = result.Insert(index, "{" + counter + "}");
                     ++counter;
                     ++index;
