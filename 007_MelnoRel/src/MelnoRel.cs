@@ -234,11 +234,13 @@ namespace MelnoRel
 
         internal override bool ReadValue(PropertySource adminSource, PropertySource userSource)
         {
-            // There is no fallback to _defaultValue here. A missing element leaves _value as
-            // whatever GetElementValue assigned on a miss. Initialized is never set by this
+            // A missing element falls back to _defaultValue. Initialized is never set by this
             // override, so GetProperty reads it again on each call.
             if (adminSource != null)
-                adminSource.GetElementValue(_propertyName, out _value);
+            {
+                if (!adminSource.GetElementValue(_propertyName, out _value))
+                    _value = _defaultValue;
+            }
             else
                 return false;
 
