@@ -185,6 +185,8 @@ namespace GetStrokes
                             escribirLog("INFO: Esperando bolígrafo");
                         else//Miramos todos los bolígrafos
                         {
+                          try
+                          {
                             existingPens = pm.EnumeratePens();
 
                             boligrafos = string.Empty;
@@ -199,6 +201,11 @@ namespace GetStrokes
                             }
                             if (existingPens.Length > 1)
                                 escribirLog("INFO: Varios bolígrafos conectados " + boligrafos);
+                          }
+                          catch (Exception ex)
+                          {
+                            ShowError("Pen enumeration failed.\n", ex);
+                          }
                         }
                     }
                 }
@@ -422,14 +429,13 @@ namespace GetStrokes
 
                         // This way we can create different file formats if we chose so.
                         int fileFormat = (int)data.GetDataType();
-                        // The file name is built from FileEndings[fileFormat] before the range
-                        // test below runs, so a data type past the last ending throws here and
-                        // never reaches the branch meant for it. Ticks keep names distinct when
+                        // The file name is built from FileEndings, using the last ending for a
+                        // data type past the end of the array. Ticks keep names distinct when
                         // one pen yields several stroke objects in the same second.
-                        fichero = Directorio + "\\" + _currentPen.GetId() + "-" + DateTime.Now.Ticks + FileEndings[fileFormat];
+                        fichero = Directorio + "\\" + _currentPen.GetId() + "-" + DateTime.Now.Ticks + FileEndings[Math.Min(fileFormat, FileEndings.Length - 1)];
 
-                        // Only reached when fileFormat is within FileEndings, so this branch never
-                        // runs as written; with four endings the highest usable index is 3.
+                        // Runs for data types past the last ending; with four endings the
+                        // highest index within FileEndings is 3.
                         if (fileFormat > FileEndings.Length - 1) //datos cifrados.
                         {
                             escribirLog("DATOS CIFRADOS..");
