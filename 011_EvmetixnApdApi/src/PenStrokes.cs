@@ -40,6 +40,7 @@ namespace Evmetix.nApdApi
             {
                 // A null value throws before the native call, because Length is read first.
                 APDException.RaiseIfNotSucceeded(ApdApiInternalCAPI.apdPenStrokesSetStream(_resourceHandle, value, value.Length));
+                _bounds = null;
             }
         }
 
@@ -50,8 +51,8 @@ namespace Evmetix.nApdApi
 		{
 			get
 			{
-				// Bounds is fetched once and kept; later reads return the cached rectangle even
-				// after Stream is set again.
+				// Bounds is fetched once and kept; setting Stream clears the cached rectangle so
+				// the next read fetches it again.
 				if(_bounds == null)
 				{
 					IntPtr handle;
