@@ -90,8 +90,9 @@ namespace penDirector
                 
                 foreach (Control cntr in this._form.Controls)
                 {
-                    // Controls anchored to the bottom are left in place, since the form grows by
+                    // Controls anchored to the bottom are left in place here, since the form grows by
                     // the same height below them and keeps their distance to the bottom edge.
+                    // Controls anchored to both top and bottom are moved after the form has grown.
                     if ((cntr.Anchor & AnchorStyles.Bottom) == 0)
                     {
                         // Move control down by image height
@@ -105,6 +106,18 @@ namespace penDirector
                 this._form.Controls.Add(this._bannerContainer);
                 this._form.Size = new Size(this._form.Size.Width,
                                          this._form.Size.Height + this._bannerItself.Size.Height);
+
+                // Controls anchored to both top and bottom were stretched by the growth; move their
+                // top down by the banner height and restore their original height.
+                foreach (Control cntr in this._form.Controls)
+                {
+                    if (cntr != this._bannerContainer &&
+                        (cntr.Anchor & (AnchorStyles.Top | AnchorStyles.Bottom)) == (AnchorStyles.Top | AnchorStyles.Bottom))
+                    {
+                        cntr.SetBounds(cntr.Left, cntr.Top + this._bannerItself.Size.Height,
+                                       cntr.Width, cntr.Height - this._bannerItself.Size.Height);
+                    }
+                }
             }
         }
     }
