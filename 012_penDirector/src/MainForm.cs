@@ -974,6 +974,7 @@ namespace penDirector
             // Timers are started here rather than in the constructor so they tick only once the
             // form is loaded.
             this._automaticPostTimer.Start();
+            this._checkBtBatteryTimer.Start();
         }
 
         private void PenManager_PenNotification(IPen pen, NotifyType type, string data)
