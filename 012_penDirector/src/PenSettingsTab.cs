@@ -295,11 +295,11 @@ namespace penDirector
 
         public void SetPenSelected(IPen pen)
         {
-            // Every combo item is assumed to be a PenComboBoxItem. If no title matches the pen ID,
+            // Every combo item is assumed to be a PenComboBoxItem. If no serial matches the pen ID,
             // the selection stays unchanged.
             foreach (PenComboBoxItem item in cmbCurrentPen.Items)
             {
-                if (item._penInfo.GetPenTitle() == pen.GetId())
+                if (item._penInfo.GetPenSerial() == pen.GetId())
                 {
                     cmbCurrentPen.SelectedItem = item;
                     break;
@@ -610,6 +610,10 @@ namespace penDirector
             {
                 // With no item selected there is no current pen, so ApplyData and IsModified
                 // report nothing to save.
+                if (this._currentPenSettingsInfo != null)
+                {
+                    this._currentPenSettingsInfo.UnbindUserControls();
+                }
                 this._currentPenSettingsInfo = null;
             }
         }
