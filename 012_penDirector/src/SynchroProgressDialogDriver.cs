@@ -54,7 +54,10 @@ namespace penDirector
             }
             _mainForm.InvokeOnOtherThreadIfRequired(new MethodInvoker(delegate()
             {
-                _progressBarDialog.Visible = true;
+                if (_progressBarDialog.IsDisposed == false)
+                {
+                    _progressBarDialog.Visible = true;
+                }
             }));
 
         }
