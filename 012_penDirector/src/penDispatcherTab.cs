@@ -141,6 +141,7 @@ namespace penDirector
             if (configDialog.WasModified())
             {
                 AddItem(configDialog.Configuration, -1).Selected = true;
+                SetPageModified();
             }
         }
 
@@ -166,6 +167,7 @@ namespace penDirector
                         newItem.Selected = true;
 
                         UpdateItem(newItem);
+                        SetPageModified();
                     }
                 }
             }
@@ -184,6 +186,7 @@ namespace penDirector
                     ConfigurationManager.Instance.DeleteConfiguration(configuration);
                 }
                 RemoveItem(item);
+                SetPageModified();
                 // The store is saved once per deleted item.
                 ConfigurationManager.Instance.Save();//to save XML file without deleted configuration
 
@@ -236,6 +239,10 @@ namespace penDirector
 
             item.Text = conf.ToString();
             item.Tag = conf;
+            if (conf.TransferData.Type == TransferProperties.TransferType.adppPost)
+            {
+                conf.StatusChaged += UpdateStatusHandler;
+            }
             // A negative position appends. Any other position must lie between 0 and the item
             // count.
             if (pos < 0)
