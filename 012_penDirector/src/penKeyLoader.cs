@@ -725,7 +725,10 @@ namespace penDirector
                         // again.
                         if (!_processedPens.Contains(pensId))
                         {
-                            RunImpementation(penArray[0]);
+                            if (jobsInProgress == 0)
+                            {
+                                RunImpementation(penArray[0]);
+                            }
                             text = string.Format(penDirectorApp.LocalizationManager.GetString("ID_PROCESSING_PEN"), pensId);
                         }
                         else
