@@ -136,8 +136,8 @@ namespace penDirectorLogic
             {
                 try
                 {
-                    // If Load throws, needsNew is still true, so a fresh root is built and
-                    // replaces the file's contents on save.
+                    // If Load throws, the error is logged and rethrown, so the existing file is
+                    // left as it is.
                     RegFileDoc.Load(_regFilePath);
                     top = RegFileDoc.DocumentElement;
                     needsNew = false;
@@ -162,6 +162,7 @@ namespace penDirectorLogic
                 catch (System.Exception e)
                 {
                     _logger.error(String.Format("Although pen registration file {0} exists, penDirector failed to parse it", _regFilePath), e);
+                    throw;
                 }
             }
             if (needsNew)
