@@ -312,6 +312,7 @@ namespace penDirectorLogic
         /// </summary>
         private Boolean startNewLog()
         {
+            Boolean started = false;
             try
             {
                 long number = GetLastLogNumber();
@@ -330,6 +331,7 @@ namespace penDirectorLogic
                     {
                         _transactionLogFile.Create().Close();
                     }
+                    started = true;
                     // Runs after the new file is created, so the new file counts toward the
                     // 20-file limit and the oldest ones are removed.
                     RemoveExtraLogFiles(MAX_LOG_FILES_COUNT);
@@ -343,8 +345,8 @@ namespace penDirectorLogic
             {
                 Log.error("Could not create new transaction log:", e);
             }
-            // Always true here, because _transactionLogFile is never set to null.
-            return _transactionLogFile != null;
+            // True only when the new log file is in place.
+            return started;
         }
 
         /// <summary>
