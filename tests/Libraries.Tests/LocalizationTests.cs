@@ -15,7 +15,7 @@ public class LocalizationTests : IDisposable
     [Fact]
     public void FolderIsReadLanguageSelectedAndStringFormatted()
     {
-        Write("en.dat", "# English\nLOCALE_DESCRIPTION \"1033\"\nFILE_VERSION \"2.0\"\nGREETING \"Hello %s, %d pens\\n\" // comment\n");
+        Write("en.dat", "# English\nLOCALE_DESCRIPTION \"1033\"\nFILE_VERSION \"2.0\"\nGREETING \"Hello %s, %d pens\\n\" // comment\nFOLDER \"C:\\\\new\\\\table at 100%\"\nQUOTE \"say \\\"hi\\\"\"\n");
         Write("es.dat", "LOCALE_DESCRIPTION \"3082\"\nFILE_VERSION \"2.0\"\nGREETING \"Hola %s\"\n");
         Write("old.dat", "LOCALE_DESCRIPTION \"1031\"\nFILE_VERSION \"1.0\"\n");
         var manager = new LanguageManager();
@@ -26,6 +26,8 @@ public class LocalizationTests : IDisposable
         Assert.Equal(2, manager.GetLanguagesAvailable().Length);
         manager.SelectDefaultLanguage();
         Assert.Equal("Hello Ann, 3 pens\n", string.Format(manager.GetString("GREETING"), "Ann", 3));
+        Assert.Equal("C:\\new\\table at 100{0}", manager.GetString("FOLDER"));
+        Assert.Equal("say \"hi\"", manager.GetString("QUOTE"));
         manager.SelectLanguage(3082);
         Assert.Equal("Hola {0}", manager.GetString("GREETING"));
         Assert.Equal("", manager.GetString("MISSING"));

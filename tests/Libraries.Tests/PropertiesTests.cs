@@ -53,6 +53,9 @@ public class PropertiesTests : IDisposable
         Assert.Contains("<SyncMode>3</SyncMode>", File.ReadAllText(Path.Combine(_dir, "user.xml")));
         Assert.Contains("<Locked>0</Locked>", File.ReadAllText(Path.Combine(_dir, "admin.xml")));
         Assert.Equal(3, (int)Load().GetProperty("SyncMode"));
+
+        File.WriteAllText(Path.Combine(_dir, "admin.xml"), "<Properties />");
+        Assert.Equal("0", Load().GetProperty("Locked").Value);
     }
 
     [Fact]

@@ -43,6 +43,13 @@ namespace penDirectorLogic.Tests
             Assert.Empty(Directory.GetFiles(dir));
             log.AddTransaction(new TransactionsPenKeyloaderTrans());
             Assert.Equal(1, ((ITransaction)log.TransactionsObject.Items[0]).id);
+
+            // A full log whose next number cannot be read from the file names keeps its entries.
+            log.AddTransaction(new TransactionsPenKeyloaderTrans());
+            string current = Directory.GetFiles(dir).Single();
+            File.Copy(current, current.Replace(".xml", "_copy.xml"));
+            log.AddTransaction(new TransactionsPenKeyloaderTrans());
+            Assert.Equal(3, log.TransactionsObject.Items.Length);
         }
     }
 }
