@@ -150,6 +150,12 @@ namespace penDirector.Tests
                         .SetValue(cert, new Evmetix.Live.PenAccess.Client.EvmetixEncryptionCertificate(Convert.FromBase64String(Cer)));
                     Ui.C<TextBox>(cert, "RegFileTextBox").Text = reg;
                 });
+                // A registration file that cannot be read is left as it is, and the install fails.
+                File.WriteAllText(reg, "<Pens><Pen PenId=\"OTHER\">");
+                apply(penKeyLoader.ModeItem.ModeType.INSTALL_CERT);
+                AppFixture.WaitFor(() => _fx.OnUi(() => status.Text == "failed"), 20);
+                Assert.Equal("<Pens><Pen PenId=\"OTHER\">", File.ReadAllText(reg));
+                File.Delete(reg);
                 apply(penKeyLoader.ModeItem.ModeType.INSTALL_CERT);
                 AppFixture.WaitFor(() => _fx.OnUi(() => status.Text == "succeeded"), 20);
                 Assert.True(File.Exists(Path.Combine(pen, "objects", "certificate.der")));
