@@ -1,6 +1,6 @@
 Imports System.Diagnostics
 
-''' <summary>Issue 12: RenmeVex starts, with its tray, configuration, info and GetStrokes.</summary>
+''' <summary>RenmeVex starts, with its tray, configuration, info and GetStrokes.</summary>
 Public Class ArranqueTests
 
     <Fact>

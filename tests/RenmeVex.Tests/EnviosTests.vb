@@ -1,7 +1,7 @@
 Imports System.Data
 Imports MySettings = RenmeVex.My.MySettings
 
-''' <summary>Issue 13: the watched folder, the upload queue, the history and its retries.</summary>
+''' <summary>The watched folder, the upload queue, the history and its retries.</summary>
 Public Class EnviosTests
 
     Private Const DosPaginas As String = "PGC 1" & vbLf & "SERIAL P1" & vbLf & "TIME 0 9" & vbLf &

@@ -2,7 +2,7 @@ Imports System.Diagnostics
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Text.RegularExpressions
 
-''' <summary>Issue 13: the pieces of the print and certificate tabs that run without the browser.</summary>
+''' <summary>The pieces of the print and certificate tabs that run without the browser.</summary>
 Public Class ImpresionFirmaTests
 
     Private Shared Sub Ejecutar(exe As String, argumentos As String)

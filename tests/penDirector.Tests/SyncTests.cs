@@ -10,7 +10,7 @@ using Xunit;
 
 namespace penDirector.Tests
 {
-    /// <summary>Issue 8's jobs, through MainForm and its dialogs, with emulated pens in the store.</summary>
+    /// <summary>The synchronization jobs, through MainForm and its dialogs, with emulated pens in the store.</summary>
     [Collection("penDirector")]
     public class SyncTests
     {
