@@ -1,4 +1,4 @@
-// Stand-in: the file and splitter classes that 009 (RenmeVex) activates, with ProgIds for VB's CreateObject.
+// Stand-in: the file and splitter classes that RenmeVex activates, with ProgIds for VB's CreateObject.
 using System.Runtime.InteropServices;
 
 namespace EvmetixUtility

@@ -1,4 +1,4 @@
-// Stand-in: HDWacom.HDWacomForm(String), the signature-capture form RenmeVex (009) creates by
+// Stand-in: HDWacom.HDWacomForm(String), the signature-capture form RenmeVex creates by
 // reflection. The constructor shows the request text and a pad signed with the mouse (no tablet
 // here); "Aceptar" writes the strokes to firmaWacom.txt beside the program before the constructor
 // returns; "Cancelar" writes nothing. firmaWacom.txt: "FIRMA 1", "SIZE <w> <h>", then per stroke

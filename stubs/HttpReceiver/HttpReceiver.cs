@@ -10,7 +10,7 @@
 // post N's body back.
 // The reply mode of a post: a path segment ok|fail|link|message|attach|confirm, else the first word of
 // <store>/MODE, else ok. While <store>/FAIL exists every post is answered with HTTP 500 ("001" + its text).
-// GET /prolink/... stands in for the prolink licence server (010's restUrl): it refuses every key.
+// GET /prolink/... stands in for the prolink licence server (HttpUtils' restUrl): it refuses every key.
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -1,4 +1,4 @@
-// Stand-in for the pen SDK's PenManager: watches the pen store of 002's emulator (stubs/README.md).
+// Stand-in for the pen SDK's PenManager: watches the pen store of Evmetix.Live.PenAccess.EmulationApi's emulator (stubs/README.md).
 // A pen that docks raises PenConnected (MalfunctionedPenConnected when its "error" key is set), one that
 // leaves raises PenDisconnected, a new notification file of a pen with notifications enabled raises
 // PenNotification. Pens docked when the manager is made raise nothing: EnumeratePens gives them.

@@ -1,4 +1,4 @@
-// Stand-in: SignLib and SignLib.Pdf, the members RenmeVex (009) calls. It signs a PDF with the
+// Stand-in: SignLib and SignLib.Pdf, the members RenmeVex calls. It signs a PDF with the
 // framework's CMS classes (SignedCms, detached, over the PDF's /ByteRange) and appends the signature
 // to the PDF as an incremental update: a signature dictionary, a signature field in the catalog's
 // /AcroForm, a new cross-reference section. Only PDFs whose catalog is a plain (uncompressed) object

@@ -1,4 +1,4 @@
-// Stand-in: the members of Word's interop types that RenmeVex (009) calls, and a "Word.Application"
+// Stand-in: the members of Word's interop types that RenmeVex calls, and a "Word.Application"
 // class for VB's CreateObject. Documents (.doc, .docx, .rtf) are turned into PDF by Debian's
 // LibreOffice: `libreoffice --headless --convert-to pdf` (package libreoffice-writer). Not the maker's code.
 using System;

@@ -1,4 +1,4 @@
-// Stand-in: XCrypt.XCryptEngine, the members RenmeVex (009) calls, done with the framework's Triple DES.
+// Stand-in: XCrypt.XCryptEngine, the members RenmeVex calls, done with the framework's Triple DES.
 // The key text is hashed with MD5 to a 16-byte (two-key) Triple DES key; ECB, PKCS7 padding;
 // the cipher text is Base64 of the encrypted UTF-8 bytes. Not the maker's code.
 using System;

@@ -1,4 +1,4 @@
-/* Stand-in for the native EvmetixBTPairingLib (called by 004 Evmetix.Bluetooth.Pairing): a simulated
+/* Stand-in for the native EvmetixBTPairingLib (called by Evmetix.Bluetooth.Pairing): a simulated
  * Bluetooth radio, enabled unless the file <store>/.bluetooth-off exists (then it sees no devices). Its
  * devices in range are the emulated pens of the pen store
  * ($EVMETIX_PEN_STORE, default /tmp/evmetix-pen-store, see stubs/README.md) whose properties say
@@ -21,7 +21,7 @@ typedef struct {
     char name[256];    /* UTF-8 */
 } Device;
 
-/* The LocalDeviceInfo struct of 004: ByValTStr (UTF-16) name[250], address[6], manufacturer, lmpVersion. */
+/* The LocalDeviceInfo struct of Evmetix.Bluetooth.Pairing: ByValTStr (UTF-16) name[250], address[6], manufacturer, lmpVersion. */
 typedef struct {
     uint16_t name[250];
     uint8_t address[6];
@@ -293,7 +293,7 @@ int abtpairGetDeviceName(Device *device, uint16_t **name)
     return OK;
 }
 
-/* Six bytes, last octet first (004 prints them from the end). */
+/* Six bytes, last octet first (Evmetix.Bluetooth.Pairing prints them from the end). */
 int abtpairGetDeviceAddress(Device *device, uint8_t **address)
 {
     unsigned int b[6];

@@ -1,4 +1,4 @@
-/* Stand-in for the native pen emulator behind 002's InternalCAPI (libEvmetixPenEmulator).
+/* Stand-in for the native pen emulator behind Evmetix.Live.PenAccess.EmulationApi's InternalCAPI (libEvmetixPenEmulator).
  * It keeps the emulated pens in a store folder on disk, $EVMETIX_PEN_STORE (default
  * /tmp/evmetix-pen-store), laid out as stubs/README.md describes, so that separate processes see
  * the same pens. Handles are small numbers into a per-process table. Every call returns a status:

@@ -1,4 +1,4 @@
-/* Stand-in for the native InkConverterAPI library that 001 (Evmetix.Live.InkConverter) imports:
+/* Stand-in for the native InkConverterAPI library that Evmetix.Live.InkConverter imports:
  * converts STF strokes to a PGC document in the stand-ins' own format (stubs/README.md).
  * Own code, written from the project's call sites; not the maker's. */
 #include <stdint.h>

@@ -1,4 +1,4 @@
-/* Stand-in for the native PCSDKNotificationAPI.dll (called by 006 nPCSDKNotificationAPI): hands a pen's
+/* Stand-in for the native PCSDKNotificationAPI.dll (called by nPCSDKNotificationAPI): hands a pen's
  * pages to the PC SDK subscribers on this machine. The subscribers live in the folder named by
  * $EVMETIX_PCSDK_FOLDER (default /tmp/evmetix-pcsdk); its file "subscribers" has one line a
  * subscription, "<page address D.S.B.P> <subscriber name>", where a field of the address may be "*".

@@ -1,4 +1,4 @@
-/* Stand-in for the native apdapi library that 011 (Evmetix.nApdApi) imports: reads a PGC document in
+/* Stand-in for the native apdapi library that Evmetix.nApdApi imports: reads a PGC document in
  * the stand-ins' own format (stubs/README.md) and hands out its pen data, pages, strokes and samples.
  * What the format does not hold (page areas, attachments, attributes, logical books, pidgets) comes
  * back empty. Own code, written from the project's call sites; not the maker's. */

@@ -1,4 +1,4 @@
-/* Stand-in for the one shell32.dll function the settings tool (014) calls: SHGetSpecialFolderPath.
+/* Stand-in for the one shell32.dll function the settings tool (PropertyUtil) calls: SHGetSpecialFolderPath.
  * It answers the Windows and system folders (CSIDL_WINDOWS 0x24, CSIDL_SYSTEM 0x25,
  * CSIDL_SYSTEMX86 0x29) with their Linux counterparts, "/" and "/usr/lib", creating the folder
  * when asked; any other folder is refused (FALSE), as Windows does for an unknown CSIDL. */

@@ -94,7 +94,7 @@ Public Class ArranqueTests
         Dim datos As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Dim conf As String = Path.Combine(datos, "Evmetix/penDirector/penDirectorConf.xml")
         Directory.CreateDirectory(Path.GetDirectoryName(conf))
-        File.Copy(Path.Combine(Programa.Raiz, "009_RenmeVex/src/penDirectorConf.xml"), conf)
+        File.Copy(Path.Combine(Programa.Raiz, "RenmeVex/src/penDirectorConf.xml"), conf)
         File.WriteAllText(conf, File.ReadAllText(conf).Replace("<URL readonly=""0""></URL>", "<URL readonly=""0"">http://127.0.0.1:1/x</URL>"))
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", datos)
         Using f As Principal = SinCarga()

@@ -20,13 +20,13 @@ Public NotInheritable Class Programa
     ''' <summary>With conPrograma False only the folder and the receiver are made, for the tests that run the form here.</summary>
     Public Sub New(ajustes As Dictionary(Of String, String), Optional conPrograma As Boolean = True)
         Try
-            Copiar(Path.Combine(Raiz, "009_RenmeVex/src/bin/Debug/net48"), Dir)
+            Copiar(Path.Combine(Raiz, "RenmeVex/src/bin/Debug/net48"), Dir)
             File.Copy(Path.Combine(Dir, "Envios.bak"), Path.Combine(Dir, "Envios.xml"), True)
             Directory.CreateDirectory(Path.Combine(Dir, "ap701c"))
-            For Each f As String In Directory.GetFiles(Path.Combine(Raiz, "008_GetStrokes/bin/Debug/net48"))
+            For Each f As String In Directory.GetFiles(Path.Combine(Raiz, "GetStrokes/bin/Debug/net48"))
                 File.Copy(f, Path.Combine(Dir, "ap701c", Path.GetFileName(f).Replace("GetStrokes.", "getstrokes.")), True)
             Next
-            Dim config = System.Xml.Linq.XDocument.Load(Path.Combine(Raiz, "009_RenmeVex/src/app.config"))
+            Dim config = System.Xml.Linq.XDocument.Load(Path.Combine(Raiz, "RenmeVex/src/app.config"))
             For Each add In config.Descendants("add")
                 Dim valor As String = add.Attribute("value").Value.Replace(":8099/", ":" & Puerto & "/")
                 If ajustes.ContainsKey(add.Attribute("key").Value) Then valor = ajustes(add.Attribute("key").Value)

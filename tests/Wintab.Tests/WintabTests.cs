@@ -12,7 +12,7 @@ public class WintabTests
     [DllImport("libXtst.so.6")] static extern int XTestFakeMotionEvent(IntPtr display, int screen, int x, int y, ulong delay);
     [DllImport("libXtst.so.6")] static extern int XTestFakeButtonEvent(IntPtr display, uint button, bool press, ulong delay);
 
-    // Wintab.exe (as 009 starts it) renders a two-page PDF through the gswin32c shim and shows it;
+    // Wintab.exe (as RenmeVex starts it) renders a two-page PDF through the gswin32c shim and shows it;
     // a stroke dragged on its pad with the mouse is written to wacom.txt when Aceptar is clicked.
     // The screen positions are those of xvfb-run's default 1280x1024 screen.
     [Fact]

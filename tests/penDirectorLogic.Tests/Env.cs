@@ -10,9 +10,9 @@ using Xunit;
 namespace penDirectorLogic.Tests
 {
     /// <summary>
-    /// One temp world for the process (013's singletons live once per process): data folders, pen store,
+    /// One temp world for the process (penDirectorLogic's singletons live once per process): data folders, pen store,
     /// streamer folder and penDirectorConf.xml with "Store" (stores 1.128.0.*) and "Post" (posts 1.128.1.*),
-    /// started as penDirectorApp starts 013.
+    /// started as penDirectorApp starts penDirectorLogic.
     /// </summary>
     public static class Env
     {
@@ -56,7 +56,7 @@ namespace penDirectorLogic.Tests
             return ConfigurationManager.Instance.Configurations.Find(c => c.Name == name);
         }
 
-        /// <summary>Docks an emulated pen (pen store layout of stubs/README.md) and waits until 013 lists it.</summary>
+        /// <summary>Docks an emulated pen (pen store layout of stubs/README.md) and waits until penDirectorLogic lists it.</summary>
         public static IPen DockPen(string serial, string properties, string stf = null)
         {
             string dir = Path.Combine(PenStore, serial);
@@ -86,7 +86,7 @@ namespace penDirectorLogic.Tests
         }
     }
 
-    /// <summary>Collects what a job tells its visualisator, as 012's visualizers do.</summary>
+    /// <summary>Collects what a job tells its visualisator, as penDirector's visualizers do.</summary>
     public class Visual : IJobVisual
     {
         public readonly ManualResetEvent Done = new ManualResetEvent(false);

@@ -1,19 +1,19 @@
 #!/bin/sh
 # Lays out beside RenmeVex what it starts, then starts it under Xvfb.
-#   009_RenmeVex/run.sh [--layout-only]
-# Build first (dotnet build of penDirector.sln, or of 009, 008, 015 and stubs/gswin32c).
-# Layout in 009_RenmeVex/src/bin/Debug/net48:
+#   RenmeVex/run.sh [--layout-only]
+# Build first (dotnet build of penDirector.sln, or of RenmeVex, GetStrokes, FormTestApp and stubs/gswin32c).
+# Layout in RenmeVex/src/bin/Debug/net48:
 #   ap701c/getstrokes.exe (+ GetStrokes' files): started with ap701c=1, working folder ap701c\, so that
 #       GetStrokes' "..\GetStrokes.log" lands beside RenmeVex, where RenmeVex reads it; getstrokes.exe beside
 #       RenmeVex too, for ap701c=0.
-#   wintab/Wintab.exe (015), gswin32c/gswin32c.exe and gswin32c/gswin32cduplex[tumble]/gswin32c.exe (the shim).
+#   wintab/Wintab.exe (FormTestApp), gswin32c/gswin32c.exe and gswin32c/gswin32cduplex[tumble]/gswin32c.exe (the shim).
 set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
-OUT="$ROOT/009_RenmeVex/src/bin/Debug/net48"
-GS="$ROOT/008_GetStrokes/bin/Debug/net48"
-WT="$ROOT/015_FormTestApp/bin/Debug/net48"
+OUT="$ROOT/RenmeVex/src/bin/Debug/net48"
+GS="$ROOT/GetStrokes/bin/Debug/net48"
+WT="$ROOT/FormTestApp/bin/Debug/net48"
 SH="$ROOT/stubs/gswin32c/bin/Debug/net48"
-[ -f "$OUT/RenmeVex.exe" ] || { echo "build 009_RenmeVex first" >&2; exit 1; }
+[ -f "$OUT/RenmeVex.exe" ] || { echo "build RenmeVex first" >&2; exit 1; }
 if [ -f "$GS/GetStrokes.exe" ]; then
   for d in "$OUT" "$OUT/ap701c"; do
     mkdir -p "$d"
