@@ -17,7 +17,7 @@ namespace Evmetix.Bluetooth.Pairing
 		/// <summary>
 		/// Local device bluetooth address
 		/// </summary>
-		[MarshalAs(UnmanagedType.ByValArray, SizeConst = 6)]
+		[MarshalAs(UnmanagedType.ByValArray, SizeConst = BluetoothDevice.BT_ADDRESS_SIZE)]
 		public byte[] address;
         
 		/// <summary>

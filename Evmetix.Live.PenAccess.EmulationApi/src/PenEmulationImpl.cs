@@ -134,12 +134,12 @@ namespace Evmetix.Live.PenAccess.EmulationApi
 
         public System.IO.Stream Get(string id)
         {
-            System.IntPtr passed;
-            PenEmulatorException.RaiseIfNotSucceeded(InternalCAPI.EvmetixPenEmulatorPenGetJsonObject(_penHandle, id, out passed));
-            var tmpString = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(passed);
+            System.IntPtr jsonPtr;
+            PenEmulatorException.RaiseIfNotSucceeded(InternalCAPI.EvmetixPenEmulatorPenGetJsonObject(_penHandle, id, out jsonPtr));
+            var tmpString = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(jsonPtr);
             // The native string must be copied into a managed string before it is freed. The ANSI
             // text is then re-encoded as UTF-8.
-            InternalCAPI.EvmetixPenEmulatorFree(passed);
+            InternalCAPI.EvmetixPenEmulatorFree(jsonPtr);
             return new System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(tmpString));
         }
 

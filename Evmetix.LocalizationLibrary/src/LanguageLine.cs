@@ -53,10 +53,10 @@ namespace Evmetix.LocalizationLibrary
 
         public bool IsComment()
         {
-            const char symbol1 = '#';
-            const char symbol2 = '/';
+            const char symbolHash = '#';
+            const char symbolSlash = '/';
             // Lines starting with '#' are comments.
-            return (_rawString.Length > 0 && _rawString[0] == symbol1 || _rawString.Length > 1 && _rawString[0] == symbol2 && _rawString[1] == symbol2);
+            return (_rawString.Length > 0 && _rawString[0] == symbolHash || _rawString.Length > 1 && _rawString[0] == symbolSlash && _rawString[1] == symbolSlash);
         }
 
         public bool IsEmpty()
@@ -221,27 +221,27 @@ namespace Evmetix.LocalizationLibrary
         void GetRidOfComments()
         {
             // Cuts the line at the first "//" found outside quotes.
-            bool commented = false;
-            const char symbol1 = '\"';
-            const char symbol2 = '/';
+            bool insideQuotes = false;
+            const char symbolMarker = '\"';
+            const char symbolSlash = '/';
             for (int i = 0; i < _rawString.Length; i++)
             {
                 // if we are outside of the "" then we might want to update the state
-                if (commented == false && _rawString[i] == symbol1)
+                if (insideQuotes == false && _rawString[i] == symbolMarker)
                 {
-                    commented = true;
+                    insideQuotes = true;
                     continue;
                 }
                 else
                     // if we found closing - alse update the state
-                    if (commented && _rawString[i] == symbol1 && _rawString[i - 1] != '\\')
+                    if (insideQuotes && _rawString[i] == symbolMarker && _rawString[i - 1] != '\\')
                     {
-                        commented = false;
+                        insideQuotes = false;
                         continue;
                     }
                     //  quit at the first occurance of the comments pattern
                     else
-                        if (i != 0 && commented == false && _rawString[i] == symbol2 && _rawString[i - 1] == symbol2)
+                        if (i != 0 && insideQuotes == false && _rawString[i] == symbolSlash && _rawString[i - 1] == symbolSlash)
                         {
                             _rawString = _rawString.Substring(0, i - 1);
                             return;

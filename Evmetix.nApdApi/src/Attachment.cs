@@ -39,12 +39,12 @@ namespace Evmetix.nApdApi
         {
             get
             {
-                int lisec, sec;
+                int millisecond, sec;
                 // Seconds and milliseconds are read in two separate native calls and combined from
                 // the epoch.
                 APDException.RaiseIfNotSucceeded(ApdApiInternalCAPI.apdAttachmentGetStartSecond(_resourceHandle, out sec));
-                APDException.RaiseIfNotSucceeded(ApdApiInternalCAPI.apdAttachmentGetStartMillisecond(_resourceHandle, out lisec));
-                return TimeConverter.APDTimeToDateTime(sec, lisec);
+                APDException.RaiseIfNotSucceeded(ApdApiInternalCAPI.apdAttachmentGetStartMillisecond(_resourceHandle, out millisecond));
+                return TimeConverter.APDTimeToDateTime(sec, millisecond);
             }
         }
 

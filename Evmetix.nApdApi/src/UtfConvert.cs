@@ -30,13 +30,13 @@ namespace Evmetix.nApdApi
         {
 
             // Encode as bytes.
-            byte[] sourceAscii = Encoding.UTF8.GetBytes(StrToConvert);
+            byte[] utf8Bytes = Encoding.UTF8.GetBytes(StrToConvert);
 
             // Append the terminating zero byte.
-            Array.Resize(ref sourceAscii, sourceAscii.Length + 1);
-            sourceAscii[sourceAscii.Length - 1] = 0;
+            Array.Resize(ref utf8Bytes, utf8Bytes.Length + 1);
+            utf8Bytes[utf8Bytes.Length - 1] = 0;
 
-            return sourceAscii;
+            return utf8Bytes;
         }
     }
 }

@@ -211,7 +211,7 @@ namespace MelnoRel
         /// <summary>
         /// gets the list of dependent properties.
         /// </summary>
-        internal List<Property> DependentProperties
+        internal List<Property> DependedOnProperties
         {
             get { return _dependedOnProperties; }
         }
@@ -313,7 +313,7 @@ namespace MelnoRel
     public class PropertyProvider
     {
         bool _modified;
-        private PropertyFactory _userFactory;
+        private PropertyFactory _propertyFactory;
         private PropertySource _userSettings;
         private PropertySource _adminSettings;
         private ILogger _logger;
@@ -332,11 +332,11 @@ namespace MelnoRel
             // created only here.
             _modified = false;
             _logger = logger;
-            _userFactory = initializer;
+            _propertyFactory = initializer;
             _properties = new Dictionary<string, Property>();
 
-            _adminSettings = _userFactory.CreateAdminPropertiesSource();
-            _userSettings = _userFactory.CreateUserPropertiesSource();
+            _adminSettings = _propertyFactory.CreateAdminPropertiesSource();
+            _userSettings = _propertyFactory.CreateUserPropertiesSource();
 
             // A failed load is logged but not fatal; reads then fall back to defaults for what is
             // missing.
@@ -348,7 +348,7 @@ namespace MelnoRel
 
             // Properties are registered after both sources are loaded. Their values are read
             // lazily in GetProperty, not here.
-            _userFactory.InitializeDefaultProperties(_properties);
+            _propertyFactory.InitializeDefaultProperties(_properties);
         }
 
         /// <summary>
@@ -373,7 +373,7 @@ namespace MelnoRel
 
                 // Depended-on properties are loaded along with this one, so that Enabled sees
                 // their stored values rather than uninitialized ones.
-                foreach (Property prp in val.DependentProperties)
+                foreach (Property prp in val.DependedOnProperties)
                 {
                     if(!prp.Initialized)
                         prp.ReadValue(_adminSettings, _userSettings);
@@ -451,7 +451,7 @@ namespace MelnoRel
                 // check, so a save that fails is not retried by a later call unless another value
                 // changes.
                 _modified = false;
-                _userFactory.Save();
+                _propertyFactory.Save();
             }
         }
 

@@ -34,20 +34,20 @@ namespace PropertyUtil
         static PropertyUtilHelpers()
         {
             char pathSeparator = Path.DirectorySeparatorChar;
-            StringBuilder escapedWindowsPathSeparatorBuilder = new StringBuilder();
-            escapedWindowsPathSeparatorBuilder.Append(pathSeparator);
-            string escapedWindowsPathSeparator = escapedWindowsPathSeparatorBuilder.ToString();
+            StringBuilder separatorBuilder = new StringBuilder();
+            separatorBuilder.Append(pathSeparator);
+            string separator = separatorBuilder.ToString();
             // This builder starts from one separator and gets a second appended, giving the
             // two-character replacement.
-            StringBuilder forwardSlashPathSeparatorBuilder = new StringBuilder(escapedWindowsPathSeparatorBuilder.ToString());
-            forwardSlashPathSeparatorBuilder.Append(pathSeparator);
-            string forwardSlashPathSeparator = forwardSlashPathSeparatorBuilder.ToString();
+            StringBuilder escapedSeparatorBuilder = new StringBuilder(separatorBuilder.ToString());
+            escapedSeparatorBuilder.Append(pathSeparator);
+            string escapedSeparator = escapedSeparatorBuilder.ToString();
 
             string serviceLogFilePath = Path.Combine(_rootLogPath, "service.txt");
             string clientLogFilePath = Path.Combine(_rootLogPath, "client.txt");
 
-            _serviceLogFilePath = serviceLogFilePath.Replace(escapedWindowsPathSeparator, forwardSlashPathSeparator);
-            _clientLogFilePath = clientLogFilePath.Replace(escapedWindowsPathSeparator, forwardSlashPathSeparator);
+            _serviceLogFilePath = serviceLogFilePath.Replace(separator, escapedSeparator);
+            _clientLogFilePath = clientLogFilePath.Replace(separator, escapedSeparator);
         }
 
         /// <summary>
@@ -113,10 +113,10 @@ namespace PropertyUtil
                     string jsonString = String.Format(streamReader.ReadToEnd(), _logLevel, _maxNumOfLogFiles, _maxLogFileSize, _serviceLogFilePath, _clientLogFilePath);
                     using (XmlDictionaryReader jsonReader = JsonReaderWriterFactory.CreateJsonReader(new MemoryStream(Encoding.UTF8.GetBytes(jsonString)), new XmlDictionaryReaderQuotas()))
                     {
-                        XElement forceAdd = XElement.Load(jsonReader);
+                        XElement templateRoot = XElement.Load(jsonReader);
                         // the template holds the service entry and the client entry in a fixed order,
                         // so the client takes the last node and the service the first one
-                        root.Add(applicationName == "penDirector.exe" ? forceAdd.LastNode : forceAdd.FirstNode);
+                        root.Add(applicationName == "penDirector.exe" ? templateRoot.LastNode : templateRoot.FirstNode);
                     }
                 }
             }
@@ -176,11 +176,11 @@ namespace PropertyUtil
                 {
                     throw new Exception("Failed to load logger config");
                 }
-                bool sdkUpdated = SetEnabledLoggingForApplication(root, "penDirector.exe", enable);
+                bool penDirectorUpdated = SetEnabledLoggingForApplication(root, "penDirector.exe", enable);
                 bool pafUpdated = SetEnabledLoggingForApplication(root, "PafWindowsService.exe", enable);
                 // When neither application changed, the method returns before the write, so the
                 // file is left untouched.
-                if (!sdkUpdated && !pafUpdated)
+                if (!penDirectorUpdated && !pafUpdated)
                 {
                     return;
                 }
@@ -282,9 +282,9 @@ namespace PropertyUtil
         {
             // The 260-character buffer matches the Windows path length limit that
             // SHGetSpecialFolderPath expects its buffer to hold.
-            StringBuilder pathWindowsPath = new StringBuilder(260);
-            SHGetSpecialFolderPath(IntPtr.Zero, pathWindowsPath, (int)Environment.SpecialFolder.SystemX86, false);
-            return pathWindowsPath.ToString();
+            StringBuilder systemX86Path = new StringBuilder(260);
+            SHGetSpecialFolderPath(IntPtr.Zero, systemX86Path, (int)Environment.SpecialFolder.SystemX86, false);
+            return systemX86Path.ToString();
         }
 
         [DllImport("shell32.dll", EntryPoint = "SHGetSpecialFolderPath")]

@@ -79,7 +79,7 @@ namespace PropertyUtil
             string installDir = (string)penDirectorSettings.Instance.GetProperty("InstallDir") + "\\Languages\\";
             try
             {
-                languageMan.Initialize(installDir, (Evmetix.LogInterface.ILogger)null, "2.0");
+                languageMan.Initialize(installDir, null, "2.0");
             }
             catch (Exception)
             {
@@ -324,28 +324,28 @@ namespace PropertyUtil
                 if (cntrl.EnableComboBox)
                 {
                     key = cntrl.ControlTitle;
-                    Property p2 = provider.GetProperty(key);
-                    ComboBox.ObjectCollection d = cntrl.ComboBox.Items;
+                    Property comboProperty = provider.GetProperty(key);
+                    ComboBox.ObjectCollection items = cntrl.ComboBox.Items;
                     int i = 0;
-                    for (; i < d.Count; i++)
+                    for (; i < items.Count; i++)
                     {
                         // A stored "0" selects the "None" item, as in the BatteryAlert list.
                         // Otherwise the match is exact and case-sensitive. A value matching no
                         // item throws, so that control never gets the Apply handler.
-                        if ((p2.Value == "0") && (d[i].ToString() == "None"))
+                        if ((comboProperty.Value == "0") && (items[i].ToString() == "None"))
                         {
                             cntrl.ComboBox.SelectedIndex = i;
                             break;
                         }
-                        else if (((string)d[i]).Equals(p2.Value))
+                        else if (((string)items[i]).Equals(comboProperty.Value))
                         {
                             cntrl.ComboBox.SelectedIndex = i;
                             break;
                         }
                     }
-                    if (i == d.Count)
+                    if (i == items.Count)
                     {
-                        throw new Exception("Setting value does not match any of the predefined ones. Value found: " + p2.Value);
+                        throw new Exception("Setting value does not match any of the predefined ones. Value found: " + comboProperty.Value);
                     }
                 }
                 // The designer gives every control IsModified true, and setting the values above
@@ -588,24 +588,24 @@ namespace PropertyUtil
         private string GetSystemDirectory()
         {
             // 260 characters is the buffer size the API expects (MAX_PATH).
-            StringBuilder windowsFolderPath = new StringBuilder(260);
-            PropertyUtilUI.SHGetSpecialFolderPath(IntPtr.Zero, windowsFolderPath, 0x0029, false);
-            return windowsFolderPath.ToString();
+            StringBuilder systemX86Path = new StringBuilder(260);
+            PropertyUtilUI.SHGetSpecialFolderPath(IntPtr.Zero, systemX86Path, (int)Environment.SpecialFolder.SystemX86, false);
+            return systemX86Path.ToString();
         }
 
         void UpdateLog4netFiles(bool enable)
         {
-            string winActLogFileConfigPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
-            winActLogFileConfigPath += "\\Evmetix\\PenAccess\\Log4Net.xml";
-            string winActLogFileConfigPath2 = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
-            winActLogFileConfigPath2 += "\\Evmetix\\LiveSdk\\Log4Net.xml";
+            string penAccessLog4NetPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
+            penAccessLog4NetPath += "\\Evmetix\\PenAccess\\Log4Net.xml";
+            string liveSdkUserLog4NetPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
+            liveSdkUserLog4NetPath += "\\Evmetix\\LiveSdk\\Log4Net.xml";
             // This points at the profile used by services running under the system account.
-            string winActLogFileConfigPath3 = GetSystemDirectory() +
+            string liveSdkSystemProfileLog4NetPath = GetSystemDirectory() +
                 "\\config\\systemprofile\\AppData\\Roaming\\Evmetix\\LiveSdk\\Log4Net.xml";
 
-            UpdateLog4netFile(winActLogFileConfigPath, enable);
-            UpdateLog4netFile(winActLogFileConfigPath2, enable);
-            UpdateLog4netFile(winActLogFileConfigPath3, enable);
+            UpdateLog4netFile(penAccessLog4NetPath, enable);
+            UpdateLog4netFile(liveSdkUserLog4NetPath, enable);
+            UpdateLog4netFile(liveSdkSystemProfileLog4NetPath, enable);
             SetWindowsXpLogsEx(enable);
         }
 
@@ -622,8 +622,8 @@ namespace PropertyUtil
             // Settings\LocalService\Application Data", and the LiveSdk file is appended to that.
             pathItems[pathItems.Length - 2] = "LocalService";
             string sLogPath = string.Join("\\", pathItems);
-            string winXpLogPath2 = sLogPath + "\\Evmetix\\LiveSdk\\Log4Net.xml";
-            UpdateLog4netFile(winXpLogPath2, enable);
+            string liveSdkLocalServiceLog4NetPath = sLogPath + "\\Evmetix\\LiveSdk\\Log4Net.xml";
+            UpdateLog4netFile(liveSdkLocalServiceLog4NetPath, enable);
         }
         
         void UpdateLogsConfiguration(bool enable)

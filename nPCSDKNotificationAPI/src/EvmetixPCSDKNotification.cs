@@ -73,7 +73,7 @@ namespace nPCSDKNotificationAPI
             if (_notificationHandle != IntPtr.Zero)
                 throw new System.Exception("Old notification handle not freed. EvmetixPCSDKNotification object can only be used ones.");
 
-            byte[] ptr_binaryData = null;
+            byte[] binaryDataUtf8 = null;
             if (binaryData != null)
             {
                 System.Text.StringBuilder str = new System.Text.StringBuilder();
@@ -85,7 +85,7 @@ namespace nPCSDKNotificationAPI
                     str.Append(string.Join("*", entry.Value));
                     str.Append("*");
                 }
-                ptr_binaryData = UtfConvert.StringToUtf8(str.ToString());
+                binaryDataUtf8 = UtfConvert.StringToUtf8(str.ToString());
             }
 
             byte[] pBinaryPenSerial = UtfConvert.StringToUtf8(penSerial);
@@ -94,7 +94,7 @@ namespace nPCSDKNotificationAPI
             byte[] pBinaryPageAddressList = UtfConvert.StringToUtf8(string.Join(";", pageAddressList));           
 
             int result = PCSDKNotificationAPIWrapper.notificationUploadPages(pBinaryPenSerial, pBinaryPageAddressList, pPageData, 
-                                                                            pageDataSize, ptr_binaryData, ref _notificationHandle);
+                                                                            pageDataSize, binaryDataUtf8, ref _notificationHandle);
                                                                             
             return result;
         }
