@@ -577,7 +577,7 @@ namespace penDirector
 				}
 				else
 				{
-					offInterval = penDirectorLogic.Utils.GetDefaultAutoPowerOffInMs();
+					offInterval = penDirectorLogic.Utils.GetDefaultAutoPowerOffInSeconds();
 					_UIValues.Autopower = offInterval;
 				}
 			}

@@ -843,7 +843,7 @@ namespace penDirector
 			/// </summary>
 			private void UpdateComboAutopower()
 			{
-				int defTimeInMs = 0;
+				int defTimeInSeconds = 0;
 				// With auto-power disabled in the settings, the app default is shown instead of
 				// the pen value. A pen without IPenAutoPower leaves 0, which matches the "never"
 				// entry.
@@ -853,13 +853,13 @@ namespace penDirector
 					{
 						IPenAutoPower autoPower = _pen as IPenAutoPower;
 						if (autoPower != null)
-							defTimeInMs = autoPower.GetOffInterval();
+							defTimeInSeconds = autoPower.GetOffInterval();
 					}
 				}
 				else
-					defTimeInMs = penDirectorLogic.Utils.GetDefaultAutoPowerOffInMs();
+					defTimeInSeconds = penDirectorLogic.Utils.GetDefaultAutoPowerOffInSeconds();
 
-				_UIValues.Autopower = defTimeInMs;
+				_UIValues.Autopower = defTimeInSeconds;
 			}
 
 			/// <summary>

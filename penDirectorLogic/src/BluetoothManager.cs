@@ -246,7 +246,7 @@ namespace penDirectorLogic
             }
             catch (Exception ex)
             {
-                _log.error(string.Format("Failed to scan devices: {0}", ex.Message)); ;                                  
+                _log.error(string.Format("Failed to scan devices: {0}", ex.Message));                                  
             }  
             return deviceList; 
         }

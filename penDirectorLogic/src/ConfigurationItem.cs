@@ -455,7 +455,7 @@ namespace penDirectorLogic
         private const string cPenDispatcherType = "SimplePost";
 
         #region constructors
-        internal TransferProperties(ILogger logger) : base("TransferProperties", logger)
+        internal TransferProperties(ILogger logger) : base(cTransferProperties, logger)
         {
         }
 
@@ -600,7 +600,7 @@ namespace penDirectorLogic
         internal const string cAddress = "Address";
 
         #region constructors
-        internal SubscribedAdresses(ILogger logger) : base("SubscribedAdresses", logger)
+        internal SubscribedAdresses(ILogger logger) : base(cSubscribedAdresses, logger)
         {
         }
 

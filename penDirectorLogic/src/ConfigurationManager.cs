@@ -145,7 +145,7 @@ namespace penDirectorLogic
         // Every "Application" element anywhere in the document becomes one configuration, whatever
         // the root element is. Filtered entries go into neither list, so the next Save drops them
         // from the file.
-        foreach (XmlNode node in doc.GetElementsByTagName("Application"))
+        foreach (XmlNode node in doc.GetElementsByTagName(penDirectorConfiguration.cApplication))
         {
           penDirectorConfiguration configuration = new penDirectorConfiguration(_logger);
           configuration.Initialize(node);
@@ -264,7 +264,7 @@ namespace penDirectorLogic
     /// </summary>
     private bool FilterOut(penDirectorConfiguration conf)
     {
-      if (conf.Name == "Bluetooth Obex Push (DP-201)")
+      if (conf.Name == penDirectorConfiguration.BluetoothConfiguartionName)
       {
         return true;
       }

@@ -68,15 +68,15 @@ namespace penDirectorLogic
       try
       {
         PenDataWrapper data = new PenDataWrapper(penData);
-        string[] ss = _configuration.SubscribedAdressesData.StringAdresses;
-        if (ss == null || ss.Length == 0)
+        string[] subscribedAddresses = _configuration.SubscribedAdressesData.StringAdresses;
+        if (subscribedAddresses == null || subscribedAddresses.Length == 0)
         {
           return false;
         }
 
         PageAddressesList handled = new PageAddressesList(data.PagesToExtract());
         bool found = false;
-        foreach (string s in ss)
+        foreach (string s in subscribedAddresses)
         {
           PageAddress pa = new PageAddress(s);
           // A page matching several subscribed addresses is added once per match, so the list can
@@ -96,7 +96,7 @@ namespace penDirectorLogic
         }
 
         // Matched addresses are already recorded even if this extraction turns out empty.
-        _dataToHandle = data.Extract(ss);
+        _dataToHandle = data.Extract(subscribedAddresses);
         if (_dataToHandle == null || _dataToHandle.Length == 0)
         {
           return false;

@@ -23,7 +23,7 @@ namespace penDirectorLogic
         const short SendPGCPageToPhoneId = 413;
         const short SendPGCBookToPhoneId = 414;
         const short SendPGCPageToPCId = 1057;
-        const short endPGCBookToPCId = 1058;
+        const short SendPGCBookToPCId = 1058;
         const short SendPGCAllFormsToPhoneId = 1043;
         const short SendPGCAllFormsToPCId = 1059;
 
@@ -61,8 +61,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 1929, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 1929, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2028, 56, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 1929, 360, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2028, 155, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 1929, 360, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2028, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2226, 56, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2035, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 2127, 155, 27, 27));
@@ -79,8 +79,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 2286, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2392, 402, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2392, 508, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2498, 402, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2498, 508, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2498, 402, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2498, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2597, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2604, 402, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 2696, 508, 27, 27));
@@ -100,8 +100,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 4386, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 4492, 402, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 4492, 508, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 4598, 402, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 4598, 508, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 4598, 402, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 4598, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 4697, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 4704, 402, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 4796, 508, 27, 27));
@@ -119,8 +119,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 4386, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 4492, 402, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 4492, 508, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 4598, 402, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 4598, 508, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 4598, 402, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 4598, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 4697, 508, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 4704, 402, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 4796, 508, 27, 27));
@@ -141,8 +141,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 1929, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 1929, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2028, 56, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 1929, 360, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2028, 155, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 1929, 360, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2028, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2226, 56, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2035, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 2127, 155, 27, 27));
@@ -161,8 +161,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 1929, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 1929, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2028, 56, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 1929, 360, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2028, 155, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 1929, 360, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2028, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2226, 56, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2035, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 2127, 155, 27, 27));
@@ -181,8 +181,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 1929, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 1929, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2028, 56, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 1929, 360, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2028, 155, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 1929, 360, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2028, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2226, 56, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2035, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 2127, 155, 27, 27));
@@ -201,8 +201,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 1929, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 1929, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2028, 56, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 1929, 360, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2028, 155, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 1929, 360, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2028, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2226, 56, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2035, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 2127, 155, 27, 27));
@@ -221,8 +221,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 1929, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 1929, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2028, 56, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 1929, 360, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2028, 155, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 1929, 360, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2028, 155, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2226, 56, 27, 27));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPhoneId, 2035, 254, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCAllFormsToPCId, 2127, 155, 27, 27));
@@ -239,8 +239,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 1717, 162, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 1823, 56, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 1823, 268, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 1823, 162, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 1823, 367, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 1823, 162, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 1823, 367, 27, 27));
             _templates[id] = tempTemplate;
 
             id = 48;
@@ -251,8 +251,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 2286, 508, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2392, 402, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2392, 508, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2498, 402, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2498, 508, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2498, 402, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2498, 508, 27, 27));
             _templates[id] = tempTemplate;
 
             id = 49;
@@ -263,8 +263,8 @@ namespace penDirectorLogic
             tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPhoneId, 2286, 508, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2392, 402, 34, 34));
             tempTemplate.AddPidget(new PidgetInfo(SendPGCPageToPCId, 2392, 508, 27, 27));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2498, 402, 34, 34));
-            tempTemplate.AddPidget(new PidgetInfo(endPGCBookToPCId, 2498, 508, 27, 27));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2498, 402, 34, 34));
+            tempTemplate.AddPidget(new PidgetInfo(SendPGCBookToPCId, 2498, 508, 27, 27));
             _templates[id] = tempTemplate;
 
             // Segment number to template id. Every template id used here must be registered above,
@@ -282,26 +282,25 @@ namespace penDirectorLogic
             AddTemplateMappings(44, 22);
             AddTemplateMappings(48, 14);
             AddTemplateMappings(49, 15);
-            // Checked before any template. The ids are literals equal to the constants above (288
-            // = MagicBoxDonePidgetId, 413 = SendPGCPageToPhoneId, and so on). The placements equal
-            // template 45's, so a change to one has to be made in all three places.
+            // Checked before any template. The placements equal template 45's, so a change to one
+            // has to be made in both places.
             _specialPidgets = new List<PidgetInfo>();
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 288, 1823, 56, 34, 34));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 288, 1823, 162, 27, 27));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 413, 1422, 1127, 34, 34));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 413, 1717, 56, 34, 34));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 413, 1929, 56, 27, 27));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 414, 1571, 978, 34, 34));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 414, 1717, 162, 34, 34));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 414, 1929, 155, 27, 27));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 1057, 1929, 254, 34, 34));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 1057, 2028, 56, 27, 27));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 1058, 1929, 360, 34, 34));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 1058, 2028, 155, 27, 27));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 1043, 2226, 56, 27, 27));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 1043, 2035, 254, 34, 34));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 1059, 2127, 155, 27, 27));
-            _specialPidgets.Add(new PidgetInfo("169.633.21.*", 1059, 2035, 360, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", MagicBoxDonePidgetId, 1823, 56, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", MagicBoxDonePidgetId, 1823, 162, 27, 27));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCPageToPhoneId, 1422, 1127, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCPageToPhoneId, 1717, 56, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCPageToPhoneId, 1929, 56, 27, 27));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCBookToPhoneId, 1571, 978, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCBookToPhoneId, 1717, 162, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCBookToPhoneId, 1929, 155, 27, 27));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCPageToPCId, 1929, 254, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCPageToPCId, 2028, 56, 27, 27));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCBookToPCId, 1929, 360, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCBookToPCId, 2028, 155, 27, 27));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCAllFormsToPhoneId, 2226, 56, 27, 27));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCAllFormsToPhoneId, 2035, 254, 34, 34));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCAllFormsToPCId, 2127, 155, 27, 27));
+            _specialPidgets.Add(new PidgetInfo("169.633.21.*", SendPGCAllFormsToPCId, 2035, 360, 34, 34));
                     
         }
 

@@ -16,13 +16,13 @@ namespace penDirectorLogic
         private TransactionsPenDirectorTrans _transactionReport;
         private string _penSerial;
 
-        internal InteractiveStrokesJob(IJobVisual visualisator, Evmetix.LogInterface.ILogger logger, InteractivePgc interactivePGC, List<penDirectorTask> configurations)
+        internal InteractiveStrokesJob(IJobVisual visualisator, Evmetix.LogInterface.ILogger logger, InteractivePgc interactivePGC, List<penDirectorTask> tasks)
             : base(visualisator)
         {
             _logger = logger;
             // The caller's list is kept, not copied, so the Add below changes it too. The
             // notification task runs after the configured ones.
-            _tasks = configurations;
+            _tasks = tasks;
             _interactivePGC = interactivePGC;
             _penSerial = _interactivePGC.PGC.PenSerial;
             _tasks.Add(new ISNotificationTask(_logger));

@@ -83,14 +83,14 @@ namespace penDirectorLogic
     /// </summary>
     public int ClearQueue()
     {
-      int jobsLeft = 0;
+      int jobsRemoved = 0;
       lock (_jobsList)
       {
         // Returns the number of waiting jobs removed.
-        jobsLeft = _jobsList.Count;
+        jobsRemoved = _jobsList.Count;
         _jobsList.Clear();
       }
-      return jobsLeft;
+      return jobsRemoved;
     }
 
     /// <summary>

@@ -94,15 +94,10 @@ namespace penDirectorLogic
                         
                         // Reversed in place, and this reversed order is what CertificateId shows.
                         Array.Reverse(certSerial);//Confirmed in US
-                        byte[] uiCert = (byte[])certSerial.Clone();
-                        Array.Resize(ref uiCert, 8);
-                        uiCert[6] = 0;
-                        uiCert[7] = 0;
-                        Int64 certIDFull = BitConverter.ToInt64(uiCert, 0);
 
                         // An exception from GetId or from writing the file is caught below and
                         // marks the job FAILED, with the certificate already installed.
-                        GenerateRegFile(_pen.GetId(), certificateName, certSerial, rsa.Modulus, rsa.Exponent); ;
+                        GenerateRegFile(_pen.GetId(), certificateName, certSerial, rsa.Modulus, rsa.Exponent);
                     }                    
                 }
             }

@@ -94,7 +94,7 @@ namespace penDirectorLogic
 
       //calculate not subscribed
       PageAddressesList fromPGC = new PageAddressesList(_pageAddressList);
-      PageAddressesList handled2 = new PageAddressesList(_handledPageAddressList.ToArray());
+      PageAddressesList handledAddresses = new PageAddressesList(_handledPageAddressList.ToArray());
       StringBuilder adds = new StringBuilder();
       StringBuilder notSubs = new StringBuilder();
       // PGCPageInclude lists every page in the data. NotSubscribed lists those that no subscriber
@@ -102,7 +102,7 @@ namespace penDirectorLogic
       foreach (PageAddress padd in fromPGC)
       {
         adds.Append(padd.ToString() + "; ");
-        if (!handled2.IncludesAddress(padd))
+        if (!handledAddresses.IncludesAddress(padd))
         {
           notSubs.Append(padd.ToString() + "; ");
         }

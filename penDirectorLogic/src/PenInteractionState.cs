@@ -341,10 +341,10 @@ namespace penDirectorLogic
         }
 
         // Write new ones.
-        foreach (LocalStrokes qba in _localStrokes.Values)
+        foreach (LocalStrokes localStrokes in _localStrokes.Values)
         {
           // Pens without stroke data write no file.
-          qba.StoreToDisk(_storageFolder);
+          localStrokes.StoreToDisk(_storageFolder);
         }
       }
       catch (Exception ex)

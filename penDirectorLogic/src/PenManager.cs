@@ -255,9 +255,9 @@ namespace penDirectorLogic
         public void SynchronizePen(IPen pen, IJobVisual visualisator)
         {
             // This only builds and queues the job. Synchronization runs later through JobRouter.
-            usbSynchronizationJob firstTask = ConfigurationManager.Instance.CreateSynchronizationJob(pen, visualisator);
+            usbSynchronizationJob syncJob = ConfigurationManager.Instance.CreateSynchronizationJob(pen, visualisator);
 
-            JobRouter.Instance.EnqueueJob(firstTask);
+            JobRouter.Instance.EnqueueJob(syncJob);
         }
 
         /// <summary>
@@ -315,7 +315,7 @@ namespace penDirectorLogic
                 // true, the pen keeps its own interval.
                 if (!(bool)penDirectorSettings.Instance.GetProperty("AutoPowerEnabled"))
                 {
-                    ushort offInterval = Utils.GetDefaultAutoPowerOffInMs();
+                    ushort offInterval = Utils.GetDefaultAutoPowerOffInSeconds();
                     penAutoPower.SetOffInterval(offInterval);
                 }
             }

@@ -146,7 +146,7 @@ namespace penDirectorLogic
                 convertedStrokes.Add(ConvertToPgc11(data));
             }
 
-            return convertedStrokes; ;
+            return convertedStrokes;
         }
        
     }

@@ -424,9 +424,9 @@ namespace penDirectorLogic
             // numbers.
             if (logFiles != null && logFiles.Length > maxFilesNumber)
             {
-                int tmp = logFiles.Length - maxFilesNumber;
+                int filesToDelete = logFiles.Length - maxFilesNumber;
                 int index = 0;
-                while (tmp > 0)
+                while (filesToDelete > 0)
                 {
                     if (logFiles[index] != null && logFiles[index].Exists)
                     {
@@ -439,7 +439,7 @@ namespace penDirectorLogic
                             error("failed to remove extra log files: ", e);
                         }
                     }
-                    tmp--;
+                    filesToDelete--;
                     index++;
                 }
             }

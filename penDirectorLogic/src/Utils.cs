@@ -15,7 +15,7 @@ namespace penDirectorLogic
         /// <summary>
         ///Return auto pen power off periode
         /// </summary>    
-		public static ushort GetDefaultAutoPowerOffInMs()
+		public static ushort GetDefaultAutoPowerOffInSeconds()
 		{
 			ushort penPowerOff = 0;
             

@@ -114,15 +114,15 @@ namespace penDirectorLogic
         {
             DateTime now = DateTime.Now;
             
-            string devider = _transferProperties.StorageFolder.StringValue.Trim();
+            string storageFolder = _transferProperties.StorageFolder.StringValue.Trim();
             //this is for MakeUpBINDirectory function, because I'm going to add to
             //file path pgc directory and .bin directory and file extention is added at 
             //the end of the fuction, so it also calculated there
-            if (devider.Length > 0 && devider[devider.Length-1] == '\\')
-                devider = devider.Remove(devider.Length-1, 1);
+            if (storageFolder.Length > 0 && storageFolder[storageFolder.Length-1] == '\\')
+                storageFolder = storageFolder.Remove(storageFolder.Length-1, 1);
 
             string result = string.Format("{0}\\{1}_{2:D2}_{3:D2}_{4:D4}_{5:D2}.{6:D2}.{7:D2}.{8:D3}.{9}"
-                , devider, _name, now.Day, now.Month, now.Year
+                , storageFolder, _name, now.Day, now.Month, now.Year
                 , now.Hour, now.Minute, now.Second, now.Millisecond, fileType);
 
             _BinDirectoryName = result + ".bin";
@@ -728,7 +728,7 @@ namespace penDirectorLogic
 
         public void DeduceStatus()
         {
-            if (((PenMeta)Common).Status !=  StatusType.SUCCESS)
+            if (Common.Status !=  StatusType.SUCCESS)
                 return;
             
             if (Pgc != null)
@@ -738,7 +738,7 @@ namespace penDirectorLogic
                     if (pgc.PGCCreationStatus == StatusType.FAILED ||
                         pgc.PGCPostStatus == StatusType.FAILED)
                     {
-                        ((PenMeta)Common).Status = StatusType.FAILED;
+                        Common.Status = StatusType.FAILED;
                         return;
                     }
                 }
@@ -746,7 +746,7 @@ namespace penDirectorLogic
 
             if (Notification != null && 
                     Notification.Status == StatusType.FAILED)
-                ((PenMeta)Common).Status = StatusType.FAILED;
+                Common.Status = StatusType.FAILED;
         }
     }
     #endregion
@@ -909,7 +909,7 @@ namespace penDirectorLogic
 
         public void DeduceStatus()
         {
-            if (((PenMeta)Common).Status != StatusType.SUCCESS)
+            if (Common.Status != StatusType.SUCCESS)
                 return;
             
             if (Pgc != null)
@@ -917,7 +917,7 @@ namespace penDirectorLogic
                 if (Pgc.PGCCreationStatus == StatusType.FAILED ||
                     Pgc.PGCPostStatus == StatusType.FAILED)
                 {
-                    ((PenMeta)Common).Status = StatusType.FAILED;
+                    Common.Status = StatusType.FAILED;
                     return;
                 }
             }

@@ -88,10 +88,10 @@ namespace penDirectorLogic
             // InstallDir is added first because SyncOkSound further down is built from the same
             // installDir value.
             _providerToInitialize.AddProperty(new Property("InstallDir", installDir, _instance));
-            _providerToInitialize.AddProperty(new Property("LogFileLocation", Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+_logFolder, _instance));
+            _providerToInitialize.AddProperty(new Property(TransactionManager.TRANSACTION_LOG_FILE_LOCATION, Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+_logFolder, _instance));
             // Read by TransactionManager as the maximum number of transactions per log file, not
             // as a byte size; it must not be negative.
-            _providerToInitialize.AddProperty(new Property("LogFileSize", "2000", _instance));
+            _providerToInitialize.AddProperty(new Property(TransactionManager.TRANSACTION_LOG_FILE_SIZE, "2000", _instance));
 
             #region Device Tab Properties
             _providerToInitialize.AddProperty(new Property("PenSettingsTabVisible", "1", _instance));

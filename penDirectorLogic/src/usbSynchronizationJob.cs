@@ -106,7 +106,7 @@ namespace penDirectorLogic
         ///</summary>
 		private void TryToSetTimeAfter()
 		{
-			if ((int)penDirectorSettings.Instance.GetProperty("SetTimeBeforeSync") == 0)
+			if ((int)penDirectorSettings.Instance.GetProperty("SetTimeBeforeSync") == (int)PenManager.SetTimeTypeEnum.After)
 			{
 				PenManager.AdjustPenTime(_pen);
 			}
@@ -119,7 +119,7 @@ namespace penDirectorLogic
 		/// </summary>
 		internal override void DoWork()
 		{
-			bool proceed = true;
+			bool noData = true;
 			bool needsClear = false;
 			IPenData[] strokes = null;
 			try
@@ -145,11 +145,11 @@ namespace penDirectorLogic
 				{
 					if (needsClear)
 					{
-						proceed = false;
+						noData = false;
 					}
 				}
 				// Neither the pen nor the local storage holds any data
-				if (proceed)
+				if (noData)
 				{
 					_transactionReport.Common.Status = StatusType.NODATA;
 					return;
