@@ -225,7 +225,7 @@ namespace penDirector
 			{
 				int selectedIndex = m_pairedPensListBox.SelectedIndex;
 				if (selectedIndex >= 0 && _devices.Count > 0)
-				    btDevice = (PenDirectorBTDevice)_devices[selectedIndex];
+				    btDevice = _devices[selectedIndex];
 				else
 				    return;
 			}
@@ -299,7 +299,7 @@ namespace penDirector
 			lock (m_pairedPensListBox)
 			{
 				if (m_pairedPensListBox.SelectedIndex > -1)
-					btDevice = (PenDirectorBTDevice)_devices[m_pairedPensListBox.SelectedIndex];
+					btDevice = _devices[m_pairedPensListBox.SelectedIndex];
 				else
 					return;
 			}

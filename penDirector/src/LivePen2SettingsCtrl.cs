@@ -303,7 +303,7 @@ namespace penDirector
 
                 // The name is written only when the box is enabled and visible, which requires
                 // PenOwnerDataEnabled and an enabled panel.
-                bool condition = _bindedUserCtrl.edtFirstName.Enabled && _bindedUserCtrl.edtFirstName.Visible;
+                bool firstNameVisible = _bindedUserCtrl.edtFirstName.Enabled && _bindedUserCtrl.edtFirstName.Visible;
 
                 bool leftHandChecked = _bindedUserCtrl.LeftHandCheckBox.Checked;
 
@@ -314,7 +314,7 @@ namespace penDirector
                 _settingsTab.UpdateUIAsync(
                   () =>
                   {
-                      SavePenOwnerInfo(fullName, condition);
+                      SavePenOwnerInfo(fullName, firstNameVisible);
                       SaveBluetoothSettings(btEnabled);
                       SaveLeftHandSettings(leftHandChecked);
 
@@ -564,7 +564,6 @@ namespace penDirector
                     {
                         _UIValues.BatteryStatus = penDirectorApp.LocalizationManager.GetString("IDS_NA");
                     }
-                    string timeStr = penDirectorApp.LocalizationManager.GetString("IDS_FORMAT_TIME");
                     UpdateMemoryInfo();
                     UpdateTimeInfo();
                 }
@@ -960,7 +959,7 @@ namespace penDirector
                 }
             }
 
-            private void SavePenOwnerInfo(string fullName, bool condition)
+            private void SavePenOwnerInfo(string fullName, bool firstNameVisible)
             {
                 if (_pen != null)
                 {
@@ -970,7 +969,7 @@ namespace penDirector
                         try
                         {
                             // The name is set only when the pen exposes a Name property.
-                            if (condition && props.HasProperty(PropertyID.Name))
+                            if (firstNameVisible && props.HasProperty(PropertyID.Name))
                             {
                                 props.SetProperty(PropertyID.Name, fullName);
                                 _penOwner = fullName;

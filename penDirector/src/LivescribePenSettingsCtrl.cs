@@ -613,7 +613,6 @@ namespace penDirector
 						_UIValues.BatteryStatus = penDirectorApp.LocalizationManager.GetString("IDS_NA");
 					}
 
-					string timeFormat = penDirectorApp.LocalizationManager.GetString("IDS_FORMAT_TIME");
 					UpdateMemoryInfo();
 					UpdateTimeInfo();
 				}

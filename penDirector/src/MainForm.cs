@@ -475,7 +475,7 @@ namespace penDirector
         // Interactive Strokes Event Handler
         void OnInteractiveStrokesUpdated(string penSerial)
         {
-            ((Control)this).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
+            this.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
             {
                     this.UpdateSyncNowMenuItem();
             });
@@ -483,7 +483,7 @@ namespace penDirector
 
         void OnInteractivePenConnected(string penSerial, ISInfo penInfo, bool addedToList)
         {
-            ((Control)this).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate 
+            this.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate 
             {
                     this.UpdateSystrayIconStatus();
             });
@@ -491,7 +491,7 @@ namespace penDirector
 
         void OnInteractivePenDisconnected(string penSerial)
         {
-            ((Control)this).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
+            this.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
             {
                     this.UpdateSystrayIconStatus();
             });
@@ -500,7 +500,7 @@ namespace penDirector
         //start sync 
         void OnInteractivePenStartSynchronization(string penSerial)
         {
-            ((Control)this).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
+            this.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
             {
                     penDirectorApp.ISManager.SynchronizePen(new PenSynchronizationVisualizer(this), penSerial);
             });
@@ -508,7 +508,7 @@ namespace penDirector
 
         private void PenManager_MalfunctionedPenConnected(IPen pen)
         {
-            ((Control)this).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
+            this.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
             {
                     string title = penDirectorApp.LocalizationManager.GetString("IDS_STATUS_WARNING");
                     string pText = String.Format(penDirectorApp.LocalizationManager.GetString("ID_ERROR_PEN_WAS_CONNECTED"), pen.GetId());
@@ -523,14 +523,14 @@ namespace penDirector
 
         private void PenManager_PenConnected(IPen pen)
         {
-            ((Control)this).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
+            this.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate
             {
                     this.UpdateSystrayIconStatus();
                     this.UpdateSyncNowMenuItem();
                     this.UpdateBatterryCheck();
                     // Pen time is adjusted before any automatic sync starts below, so the synced
                     // data is read after the clock is set.
-                    if ((int)penDirectorSettings.Instance.GetProperty("SetTimeBeforeSync") == 1)
+                    if ((int)penDirectorSettings.Instance.GetProperty("SetTimeBeforeSync") == (int)PenManager.SetTimeTypeEnum.Before)
                     {
                         PenManager.AdjustPenTime(pen);
                     }
@@ -575,7 +575,7 @@ namespace penDirector
                     
                     // Automatic sync also requires an active console session. Otherwise it is only
                     // logged and the pen waits for a manual sync.
-                    if ((int)penDirectorSettings.Instance.GetProperty("SyncMode") != 3)//3- Synchronize manually
+                    if ((int)penDirectorSettings.Instance.GetProperty("SyncMode") != (int)SyncronizationTab.SyncronizationTypeEnum.Manually)
                     {
                         if (ConsoleSession.CurrentSession.Active)
                         {
@@ -648,7 +648,7 @@ namespace penDirector
         {
             try
             {
-                if ((int)penDirectorSettings.Instance.GetProperty("SyncMode") == 2)
+                if ((int)penDirectorSettings.Instance.GetProperty("SyncMode") == (int)SyncronizationTab.SyncronizationTypeEnum.Ask)
                 {//confirm sync
                     SynchronizationMode _notify = new SynchronizationMode(pen);
                     _notify.Show();
@@ -773,7 +773,7 @@ namespace penDirector
         {
             if (pen is IPenStrokes)
             {
-                this.SynchronizationRunAskProcedure((IPen)pen);
+                this.SynchronizationRunAskProcedure(pen);
             }
         }
 
@@ -781,7 +781,7 @@ namespace penDirector
         {
             if (pen is IPenStrokes)
             {
-                this.SynchronizationRunUnlockProcedure((IPen)pen);
+                this.SynchronizationRunUnlockProcedure(pen);
             }
         }
 
@@ -979,7 +979,7 @@ namespace penDirector
 
         private void PenManager_PenNotification(IPen pen, NotifyType type, string data)
         {
-            ((Control)this).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate() 
+            this.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate() 
             {
                 if (type == NotifyType.ERROR_NOTIFY)
                 {
@@ -1201,7 +1201,7 @@ namespace penDirector
 
             public void JobStarted(string penSerial)
             {
-                ((Control)_mainForm).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate()
+                _mainForm.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate()
                 {
                     _mainForm._blinkTimer.Start();
                 }
@@ -1234,7 +1234,7 @@ namespace penDirector
                         }
                     }
                     AddProlinkKeyDlg prolinkDlg = new AddProlinkKeyDlg(pen);
-                    ((Control)_mainForm).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate()
+                    _mainForm.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate()
                     {
                         prolinkDlg.ShowDialog();
                         res = prolinkDlg.Result;
@@ -1252,7 +1252,7 @@ namespace penDirector
             //signal that sync is complete
             public void JobCompleted(ITransaction transactionReport)
             {
-                ((Control)_mainForm).InvokeOnOtherThreadIfRequired((MethodInvoker)delegate()
+                _mainForm.InvokeOnOtherThreadIfRequired((MethodInvoker)delegate()
                 {
                     _mainForm._blinkTimer.Stop();
                     VisualizeTransactionReport(transactionReport);

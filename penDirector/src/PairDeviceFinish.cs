@@ -189,7 +189,7 @@ namespace penDirector
         private void textBoxPin_KeyPressedNumericValdation(object sender, KeyPressEventArgs e)
         {
             //ignore non-numeric characters
-            if (nonNumberEntered || (textBoxPin.Text.Length >= 16 && e.KeyChar != 8))
+            if (nonNumberEntered || (textBoxPin.Text.Length >= 16 && e.KeyChar != (char)Keys.Back))
             {
                 e.Handled = true;
             }

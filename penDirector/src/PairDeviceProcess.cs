@@ -107,7 +107,7 @@ namespace penDirector
                 // pairing even with a selection.
                 if (_btScanHelper != null && _btScanHelper.ScannedDevices.Count > 0)
                 {
-                    BluetoothManager.Instance._currentDevice = (PenDirectorBTDevice)_btScanHelper.ScannedDevices[index];
+                    BluetoothManager.Instance._currentDevice = _btScanHelper.ScannedDevices[index];
 
                     // This dialog hides while the finish dialog is shown, and then takes over its
                     // location so the next window opens where the user left off.

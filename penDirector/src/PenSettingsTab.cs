@@ -21,7 +21,7 @@ namespace penDirector
         private PenConnectHandler ConnectHandler;
         private PenDisconnectHandler DisconnectHandler;
         private MalfunctionedPenConnectedHandler MalfunctionedConnectedHandler;
-        private FormClosingEventHandler FormClosedHandler;
+        private FormClosingEventHandler FormClosingHandler;
         private LanguageManager _localizationManager;
         private IPagesSheet pagesOwner;
         private PenSettingsInfo _currentPenSettingsInfo = null;
@@ -91,12 +91,12 @@ namespace penDirector
                 PenManager.PenConnected += this.ConnectHandler;
                 PenManager.PenDisconnected += this.DisconnectHandler;
                 PenManager.MalfunctionedPenConnected += this.MalfunctionedConnectedHandler;
-                this.FormClosedHandler = new FormClosingEventHandler(ParentForm_FormClosing);
+                this.FormClosingHandler = new FormClosingEventHandler(ParentForm_FormClosing);
                 // ParentForm must already be set when InitializeData runs. If it is null, the
                 // exception is only logged, and the interactive pen events below are never
                 // attached.
                 this.ParentForm.FormClosing +=
-                    this.FormClosedHandler;
+                    this.FormClosingHandler;
 
                 penDirectorApp.ISManager.PenStateChanged +=
                     OnInteractiveStrokesUpdated;
@@ -238,9 +238,9 @@ namespace penDirector
                             {
                                 // For this event the data is the pen serial, so it is compared
                                 // with the current pen's serial.
-                                string penName = (string)args.Data;
+                                string penSerial = (string)args.Data;
                                 if (this._currentPenSettingsInfo != null && 
-                                    this._currentPenSettingsInfo.GetPenSerial() == penName)
+                                    this._currentPenSettingsInfo.GetPenSerial() == penSerial)
                                 {
                                     this._currentPenSettingsInfo.UpdateMemoryInfo();
                                 }
@@ -690,7 +690,7 @@ namespace penDirector
 
         private void Unsubscribe()
         {
-            this.ParentForm.FormClosing -= this.FormClosedHandler;
+            this.ParentForm.FormClosing -= this.FormClosingHandler;
             PenManager.PenConnected -= ConnectHandler;
             PenManager.PenDisconnected -= DisconnectHandler;
             PenManager.MalfunctionedPenConnected -= MalfunctionedConnectedHandler;

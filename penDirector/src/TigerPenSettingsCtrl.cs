@@ -262,7 +262,6 @@ namespace penDirector
                     {
                         _UIValues.BatteryStatus = penDirectorApp.LocalizationManager.GetString("IDS_NA");
                     }
-                    string format = penDirectorApp.LocalizationManager.GetString("IDS_FORMAT_TIME");
                     // UpdateTimeInfo has no catch of its own. A failure there, including the
                     // in-progress error, propagates to the handlers in UpdateInfo.
                     this.UpdateMemoryInfo();

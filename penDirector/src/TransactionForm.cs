@@ -109,10 +109,10 @@ namespace penDirector
         public void ConfigureUI()
         {
             // True when the list is empty. Clear and Export are disabled then.
-            bool anyElmentsInTable = transactionsList.Items.Count == 0;
-            Text = anyElmentsInTable ? _localizationManager.GetString("IDS_TRANSACTION_NO_HISTORY") : _localizationManager.GetString("IDS_TRANSACTION_HISTORY");
-            clearLogBtn.Enabled = !anyElmentsInTable;
-            exportBtn.Enabled = !anyElmentsInTable;
+            bool isTableEmpty = transactionsList.Items.Count == 0;
+            Text = isTableEmpty ? _localizationManager.GetString("IDS_TRANSACTION_NO_HISTORY") : _localizationManager.GetString("IDS_TRANSACTION_HISTORY");
+            clearLogBtn.Enabled = !isTableEmpty;
+            exportBtn.Enabled = !isTableEmpty;
 
             // The highlight is one-shot. It is reset to -1 after one search, found or not, so
             // later refreshes keep the user's selection.
@@ -189,7 +189,7 @@ namespace penDirector
 
             FilterEnum currentFilter = GetFilterComboboxSelectionAsEnum();
             // New rows obey the current filter; entries of another source are not shown.
-            if (FilterEnum.IDS_ALL_FILTER != currentFilter && GetType(transaction) != currentFilter)
+            if (FilterEnum.IDS_ALL_FILTER != currentFilter && GetSourceFilter(transaction) != currentFilter)
                 return;
 
             ListViewItem row = new ListViewItem(transaction.id.ToString("d"));
@@ -206,7 +206,7 @@ namespace penDirector
                 sSubItem = transaction.Common.TimeStamp.ToLocalTime().ToLongDateString() + " " + transaction.Common.TimeStamp.ToLocalTime().ToLongTimeString();
                 subItems[0] = string.IsNullOrEmpty(sSubItem) ? string.Empty : sSubItem;
 
-                sSubItem = _localizationManager.GetString(GetType(transaction).ToString());
+                sSubItem = _localizationManager.GetString(GetSourceFilter(transaction).ToString());
                 subItems[1] = string.IsNullOrEmpty(sSubItem) ? string.Empty : sSubItem;
 
                 sSubItem = transaction.Common.Connection;
@@ -227,7 +227,7 @@ namespace penDirector
             transactionsList.Items.Add(row);
         }
 
-        private FilterEnum GetType(ITransaction transaction)
+        private FilterEnum GetSourceFilter(ITransaction transaction)
         {
             // An unrecognised type maps to All. It is listed only under the All filter, with the
             // All label as its source.
@@ -269,22 +269,22 @@ namespace penDirector
                 switch (filter)
                 {
                     case FilterEnum.IDS_ALL_FILTER:
-                        theCollection = (object[])(_transactionsCollection.Items);
+                        theCollection = _transactionsCollection.Items;
                         break;
                     case FilterEnum.IDS_PENDIRECTOR_FILTER:
-                        theCollection = from t in (object[])(_transactionsCollection.Items) where t is TransactionsPenDirectorTrans select t;
+                        theCollection = from t in _transactionsCollection.Items where t is TransactionsPenDirectorTrans select t;
                         break;
                     case FilterEnum.IDS_PENKEYLOADER_FILTER:
-                        theCollection = from t in (object[])(_transactionsCollection.Items) where t is TransactionsPenKeyloaderTrans select t;
+                        theCollection = from t in _transactionsCollection.Items where t is TransactionsPenKeyloaderTrans select t;
                         break;
                     case FilterEnum.IDS_PENUPGRADER_FILTER:
-                        theCollection = from t in (object[])(_transactionsCollection.Items) where t is TransactionsPenUpgraderTrans select t;
+                        theCollection = from t in _transactionsCollection.Items where t is TransactionsPenUpgraderTrans select t;
                         break;
                     case FilterEnum.IDS_REPOST_FILTER:
-                        theCollection = from t in (object[])(_transactionsCollection.Items) where t is RepostTransactionType select t;
+                        theCollection = from t in _transactionsCollection.Items where t is RepostTransactionType select t;
                         break;
                     case FilterEnum.IDS_SHIPMENTMODE_FILTER:
-                        theCollection = from t in (object[])(_transactionsCollection.Items) where t is TransactionsShipmentModeTrans select t;
+                        theCollection = from t in _transactionsCollection.Items where t is TransactionsShipmentModeTrans select t;
                         break;
                     default:
                         return null;

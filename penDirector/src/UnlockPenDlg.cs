@@ -12,7 +12,7 @@ namespace penDirector
 	public class UnlockPenDlg : PersistentForm
 	{
         protected Evmetix.LocalizationLibrary.LanguageManager _localizationManager;
-        protected IPenSecurity _penPassword;
+        protected IPenSecurity _penSecurity;
         protected string _penSerial;
         private PenDisconnectHandler DisconnectHandler;
         private string _unlockReasonIdStr;
@@ -50,10 +50,10 @@ namespace penDirector
                 // If the pen does not implement IPenSecurity, the hint call throws and the catch
                 // below logs it. Subscribe runs last, so any earlier failure leaves the dialog
                 // without disconnect handling.
-                _penPassword = pen as IPenSecurity; //need to have access to IPenSecurity interface
+                _penSecurity = pen as IPenSecurity; //need to have access to IPenSecurity interface
                 _penSerial = pen.GetId();
                 SetUnlockDlgTitle();
-                lblPasswordHintValue.Text = _penPassword.GetPasswordHint();
+                lblPasswordHintValue.Text = _penSecurity.GetPasswordHint();
                 Subscribe();
             }
             catch (Exception e)
@@ -123,7 +123,7 @@ namespace penDirector
         {
             try
             {
-                _penPassword.Unlock(edtPassword.Text);
+                _penSecurity.Unlock(edtPassword.Text);
                 if (chbSavePassword.Checked)
                 {
                     // The saved entry is serial and password joined by a colon, e.g. serial "P1"
@@ -165,10 +165,10 @@ namespace penDirector
                     // The settings tab is told about the unlock before synchronization starts.
                     penDirectorApp.MainForm.PageSheet.NotifyTab(typeof(PenSettingsTab), new SheetPageNotifyArgs(SheetPageNotifyArgs.SheetPageEvent.SheetPageUnlocked, _penSerial));
                 }
-                var penPassword = _penPassword as IPen;
-				if (penPassword != null)
+                var pen = _penSecurity as IPen;
+				if (pen != null)
 				{
-                    penDirectorApp.MainForm.RunSynchronizationForPen(penPassword);
+                    penDirectorApp.MainForm.RunSynchronizationForPen(pen);
 				}
 			}
                 
@@ -221,7 +221,7 @@ namespace penDirector
                 // Only the pen this dialog belongs to closes it; disconnects of other pens are
                 // ignored. The event may arrive off the UI thread, so the check runs through
                 // InvokeOnOtherThreadIfRequired.
-                if ((object)pen == (object)_penPassword)
+                if (pen == _penSecurity)
                 {
                     DialogResult = DialogResult.Cancel;
                     Close();

@@ -43,8 +43,8 @@ namespace penDirector
             _localizationManager = penDirectorApp.LocalizationManager;
             _localizationManager.ChangeLanguage += new ChangeLanguageEvent(localizationManager_ChangeLanguage);
             InitializePosition();
-            EvmetixBanner m = new EvmetixBanner(this, (string)penDirectorSettings.Instance.GetProperty("PathToLogo"), Properties.Resources.Evmetix_penDirector_banner_408x36);
-            m.Apply();
+            EvmetixBanner banner = new EvmetixBanner(this, (string)penDirectorSettings.Instance.GetProperty("PathToLogo"), Properties.Resources.Evmetix_penDirector_banner_408x36);
+            banner.Apply();
             pensComboBox.Items.Add(new UpgradeAllItem(GetUpdateAllPensText(_localizationManager)));
         }
 
@@ -424,13 +424,13 @@ namespace penDirector
         {
             if(pafItem != null)
             {
-                IPenUpgradeable pex = pafItem.Pen as IPenUpgradeable;
-                if (pex != null)
+                IPenUpgradeable upgradeable = pafItem.Pen as IPenUpgradeable;
+                if (upgradeable != null)
                 {
-                    IPen pen = pex as IPen;
+                    IPen pen = upgradeable as IPen;
                     try
                     {
-                        IPenUpgrader upgrader = pex.CreateUpgrader(_firmwareData);
+                        IPenUpgrader upgrader = upgradeable.CreateUpgrader(_firmwareData);
                         if (upgrader == null)
                         {
                             return false;
@@ -483,8 +483,8 @@ namespace penDirector
             {
                 UpdateMany = false;
 
-                UpgradableItem pit = pensComboBox.SelectedItem as UpgradableItem;
-                if (!VerifyAndAddUpgrader(pit as PAFUpgradableItem))
+                UpgradableItem selectedItem = pensComboBox.SelectedItem as UpgradableItem;
+                if (!VerifyAndAddUpgrader(selectedItem as PAFUpgradableItem))
                 {
                     ++_nmbSkipped;
                     MessageBox.Show(String.Format(_localizationManager.GetString("IDS_WRONG_FIRMWARE"), _firmwarePath));
@@ -662,18 +662,18 @@ namespace penDirector
             UpdateButtonStatus();
         }
 
-        private void UpdatePenInfo(IPen appl_pen)
+        private void UpdatePenInfo(IPen pen)
         {
             this.UpdateUIAsync((() =>
             {
                 String txt = null;
                 try
                 {
-                    IPenSecurity secPen = appl_pen as IPenSecurity;
+                    IPenSecurity secPen = pen as IPenSecurity;
                     if (secPen == null || secPen.IsLocked() == false)
                     {
-                        string model = PAFUpgradeJob.GetPenModel(appl_pen as IPenProperties, appl_pen);
-                        string version = appl_pen.GetFirmareVersion();
+                        string model = PAFUpgradeJob.GetPenModel(pen as IPenProperties, pen);
+                        string version = pen.GetFirmareVersion();
                         txt = String.Format(_localizationManager.GetString("IDS_UPGRADER_PEN_INFO"), model, version);
                     }  
                     else

@@ -900,7 +900,6 @@ namespace penDirector
 						_UIValues.BatteryStatus = penDirectorApp.LocalizationManager.GetString("IDS_NA");
 					}
 
-					string TIME_FORMAT = penDirectorApp.LocalizationManager.GetString("IDS_FORMAT_TIME");
 
 					UpdateMemoryInfo();
 					UpdateTimeInfo();
@@ -1015,12 +1014,12 @@ namespace penDirector
 			/// </summary>
 			private void UpdatePinInfo()
 			{
-				IPenBluetooth penprop = _pen as IPenBluetooth;
-				if (penprop != null)
+				IPenBluetooth penBluetooth = _pen as IPenBluetooth;
+				if (penBluetooth != null)
 				{
 					try
 					{
-						_UIValues.Pin = penprop.GetPin();
+						_UIValues.Pin = penBluetooth.GetPin();
 					}
 					catch(PenException penEx)
 					{
@@ -1043,11 +1042,11 @@ namespace penDirector
 			/// </summary>
 			private void UpdatePasswordInfo()
 			{
-				IPenSecurity penprop = _pen as IPenSecurity;
-				if(penprop != null && (bool)penDirectorSettings.Instance.GetProperty("PenAccessEnabled"))
+				IPenSecurity penSecurity = _pen as IPenSecurity;
+				if(penSecurity != null && (bool)penDirectorSettings.Instance.GetProperty("PenAccessEnabled"))
 				{
 					// _isPasswordSet also decides which dialog btnChangePassword_Click opens.
-					_UIValues.IsPasswordSet = _isPasswordSet = penprop.IsPasswordSet();
+					_UIValues.IsPasswordSet = _isPasswordSet = penSecurity.IsPasswordSet();
 				}
 				else
 				{

@@ -67,7 +67,7 @@ namespace penDirector
             }
         }
 
-        public static void ExportTransactionLog(string destinationDir, string sourceDir)
+        public static void ExportTransactionLog(string destinationFile, string sourceDir)
         {
             // Ordering by path makes the merged export keep file-name order; an empty directory
             // yields a file with no items.
@@ -103,7 +103,7 @@ namespace penDirector
 
             tranasctions.Items = allTranasctionItems.ToArray();
             // FileMode.Create overwrites any existing file at the destination path.
-            using (FileStream outputStream = new FileStream(destinationDir, FileMode.Create))
+            using (FileStream outputStream = new FileStream(destinationFile, FileMode.Create))
             {
                 xsTransactions.Serialize(outputStream, tranasctions);
             }

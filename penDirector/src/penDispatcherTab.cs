@@ -260,10 +260,10 @@ namespace penDirector
         {
             RemoveAllItems();
 
-            FormClosedHandler = new FormClosingEventHandler(ParentForm_FormClosing);
+            FormClosingHandler = new FormClosingEventHandler(ParentForm_FormClosing);
             // When the parent form closes, the items are removed, which also detaches status
             // handlers. ParentForm must exist when Load runs.
-            ParentForm.FormClosing += FormClosedHandler;
+            ParentForm.FormClosing += FormClosingHandler;
 
             UpdateStatusHandler = new StatusHandler(UpdateStatusInfo);
 
@@ -361,7 +361,7 @@ namespace penDirector
 
         private void UpdateStatusInfo(string name) 
         {
-            Action printText = delegate {
+            Action refreshItem = delegate {
                 foreach (ListViewItem item in lbConfigurations.Items)
                 {
                     // Items are matched by displayed text, so only the first item whose text
@@ -376,7 +376,7 @@ namespace penDirector
                 
             // ListView items belong to the control's thread, so the refresh goes through
             // InvokeOnOtherThreadIfRequired instead of running directly.
-            this.InvokeOnOtherThreadIfRequired(printText);            
+            this.InvokeOnOtherThreadIfRequired(refreshItem);            
         }
 
 
@@ -396,7 +396,7 @@ namespace penDirector
         private LanguageManager _localizationManager;
 
         // Event
-        FormClosingEventHandler FormClosedHandler;
+        FormClosingEventHandler FormClosingHandler;
         StatusHandler UpdateStatusHandler;
         #endregion
         #region Definitions
