@@ -316,9 +316,9 @@ Partial Public Class Principal
             ' The descending sort on ID puts the highest ID first. Each named column must exist in
             ' the loaded table; a missing one jumps to the catch and skips the rest of the grid
             ' setup.
-            Dim Coldisplayindex As DataGridViewColumn = dgv.Columns("ID")
-            dgv.Sort(Coldisplayindex, sortDirection)
-            Coldisplayindex.HeaderCell.SortGlyphDirection = SortOrder.Descending
+            Dim columnaID As DataGridViewColumn = dgv.Columns("ID")
+            dgv.Sort(columnaID, sortDirection)
+            columnaID.HeaderCell.SortGlyphDirection = SortOrder.Descending
 
 
             dgv.Columns("FechaEnvio").HeaderText = "Fecha Envío"

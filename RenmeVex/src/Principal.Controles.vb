@@ -81,9 +81,9 @@ Partial Public Class Principal
 
     End Sub
 
-    Public Function comprobarStf2(ByRef strArr() As Byte) As Boolean
+    Public Function comprobarStf2(ByRef datos() As Byte) As Boolean
         Dim esStf2 As Boolean = False
-        If strArr(4) = Asc("A") And strArr(5) = Asc("n") And strArr(6) = Asc("o") And strArr(7) = Asc("t") And strArr(8) = Asc("o") And strArr(9) = Asc(" ") And strArr(10) = Asc("S") And strArr(11) = Asc("T") And strArr(12) = Asc("F") Then
+        If datos(4) = Asc("A") And datos(5) = Asc("n") And datos(6) = Asc("o") And datos(7) = Asc("t") And datos(8) = Asc("o") And datos(9) = Asc(" ") And datos(10) = Asc("S") And datos(11) = Asc("T") And datos(12) = Asc("F") Then
             esStf2 = True
 
         End If
@@ -114,10 +114,10 @@ Partial Public Class Principal
 
     Private Sub btnSeleccionarPDF_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles btnSeleccionarPDF.DragDrop
 
-        Dim triangles() As String = e.Data.GetData(DataFormats.FileDrop)
-        For Each th In triangles
-            If String.Compare(th, String.Empty) <> 0 Then
-                Dim arcFich As FileInfo = New FileInfo(th)
+        Dim ficherosArrastrados() As String = e.Data.GetData(DataFormats.FileDrop)
+        For Each ficheroArrastrado In ficherosArrastrados
+            If String.Compare(ficheroArrastrado, String.Empty) <> 0 Then
+                Dim arcFich As FileInfo = New FileInfo(ficheroArrastrado)
                 Try
                     arcFich.CopyTo(My.Settings.RutaEscucha & arcFich.Name, True)
                 Catch ex As Exception
@@ -230,13 +230,13 @@ Partial Public Class Principal
         If txtURLImpresion.Text.StartsWith("http") Then
 
             If String.Compare(cadenaCert, String.Empty) <> 0 Then
-                Dim cadComprimir As Byte() = System.Text.Encoding.UTF8.GetBytes(cadenaCert)
+                Dim bytesCertificados As Byte() = System.Text.Encoding.UTF8.GetBytes(cadenaCert)
                 Dim auth As Byte()
 
-                Dim comprimirAuth As String = txtUsuarioCert.Text & ";" & txtPasswordCert.Text
-                auth = System.Text.Encoding.UTF8.GetBytes(Encriptar3(comprimirAuth))
+                Dim credenciales As String = txtUsuarioCert.Text & ";" & txtPasswordCert.Text
+                auth = System.Text.Encoding.UTF8.GetBytes(Encriptar3(credenciales))
 
-                WebBrowserCert.Url = New Uri(My.Settings.URLImpresion.Substring(0, My.Settings.URLImpresion.LastIndexOf("/")) & "/firmadigital.aspx?cert=" & Convert.ToBase64String(cadComprimir) & "&usuario=" & Convert.ToBase64String(auth) & "&idpuesto=" & My.Settings.IDPuesto)
+                WebBrowserCert.Url = New Uri(My.Settings.URLImpresion.Substring(0, My.Settings.URLImpresion.LastIndexOf("/")) & "/firmadigital.aspx?cert=" & Convert.ToBase64String(bytesCertificados) & "&usuario=" & Convert.ToBase64String(auth) & "&idpuesto=" & My.Settings.IDPuesto)
                 WebBrowserCert.Update()
 
             Else
@@ -340,8 +340,8 @@ Partial Public Class Principal
         If txtURLImpresion.Text.StartsWith("http") Then
             Dim auth As Byte()
 
-            Dim comprimirAuth As String = txtUsuarioFirmaWacom.Text & ";" & txtPasswordFirmaWacom.Text
-            auth = System.Text.Encoding.UTF8.GetBytes(Encriptar3(comprimirAuth))
+            Dim credenciales As String = txtUsuarioFirmaWacom.Text & ";" & txtPasswordFirmaWacom.Text
+            auth = System.Text.Encoding.UTF8.GetBytes(Encriptar3(credenciales))
 
             WebBrowserFirmaWacom.Url = New Uri(My.Settings.URLImpresion.Substring(0, My.Settings.URLImpresion.LastIndexOf("/")) & "/FirmaWacom.aspx?&usuario=" & Convert.ToBase64String(auth) & "&idpuesto=" & My.Settings.IDPuesto)
             WebBrowserFirmaWacom.Update()

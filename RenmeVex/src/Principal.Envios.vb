@@ -511,13 +511,13 @@ Partial Public Class Principal
 
     Private Sub RenmeVex_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         ReleaseCapture()
-        SendMessage(Handle, WM_NCLBUTTONDOWN, 2, 0)
+        SendMessage(Handle, WM_NCLBUTTONDOWN, HTCAPTION, 0)
 
     End Sub
 
     Private Sub lblFondo_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         ReleaseCapture()
-        SendMessage(Handle, WM_NCLBUTTONDOWN, 2, 0)
+        SendMessage(Handle, WM_NCLBUTTONDOWN, HTCAPTION, 0)
 
     End Sub
 

@@ -271,20 +271,20 @@ Partial Public Class Principal
                 Else
 
 
-                    Dim stf2Proces As New System.Diagnostics.Process()
+                    Dim procesoVisor As New System.Diagnostics.Process()
 
-                    stf2Proces.StartInfo.UseShellExecute = False
-                    stf2Proces.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
-                    stf2Proces.StartInfo.FileName = My.Settings.VisorTrazos
-                    stf2Proces.StartInfo.Arguments = """" & e.FullPath & ""
-                    stf2Proces.StartInfo.RedirectStandardError = False
-                    stf2Proces.StartInfo.RedirectStandardOutput = False
-                    stf2Proces.StartInfo.UseShellExecute = False
+                    procesoVisor.StartInfo.UseShellExecute = False
+                    procesoVisor.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
+                    procesoVisor.StartInfo.FileName = My.Settings.VisorTrazos
+                    procesoVisor.StartInfo.Arguments = """" & e.FullPath & ""
+                    procesoVisor.StartInfo.RedirectStandardError = False
+                    procesoVisor.StartInfo.RedirectStandardOutput = False
+                    procesoVisor.StartInfo.UseShellExecute = False
 
-                    stf2Proces.StartInfo.CreateNoWindow = True
+                    procesoVisor.StartInfo.CreateNoWindow = True
 
-                    stf2Proces.StartInfo.Verb = "runas"
-                    stf2Proces.Start()
+                    procesoVisor.StartInfo.Verb = "runas"
+                    procesoVisor.Start()
 
 
                     lblProgreso.Text = "Enviando firma"
@@ -299,7 +299,7 @@ Partial Public Class Principal
                     Catch ex As Exception
                         ' Lo he borrado antes, no hay nada mas que hacer
                     End Try
-                    stf2Proces.Close()
+                    procesoVisor.Close()
                 End If
 
             End If
@@ -565,7 +565,7 @@ Partial Public Class Principal
             infoFichero = New System.IO.FileInfo(auxFile)
 
             'Mover el fichero a una carpeta para que no pueda ser sobreescrito por el servicio de archivos ( Recibe FTP o carpeta )
-            Dim maxReintentos As Integer = 0
+            Dim intentosCopia As Integer = 0
             Dim ficheroCopiado As Boolean = False
             ' The pgcOK folder must exist, because CopyTo does not create it.
             Dim ficheroDestino As String = PathAplicacion & "pgcOK\" & infoFichero.Name
@@ -574,17 +574,17 @@ Partial Public Class Principal
                     infoFichero.CopyTo(ficheroDestino)
                     ficheroCopiado = True
                 Catch ex As Exception
-                    maxReintentos += 1
+                    intentosCopia += 1
                     Threading.Thread.Sleep(2000)
                     ' CopyTo does not overwrite, so a same-named file already in pgcOK would make
                     ' every attempt fail. Deleting the destination lets the next attempt succeed.
                     ' Up to 30 attempts, 2 seconds apart, which is about one minute.
                     IO.File.Delete(ficheroDestino)
 
-                    EscribirLogFicheros(ficheroDestino, "No se ha podido copiar intento " & maxReintentos)
+                    EscribirLogFicheros(ficheroDestino, "No se ha podido copiar intento " & intentosCopia)
                 End Try
 
-            Loop Until ficheroCopiado = True Or maxReintentos >= 30
+            Loop Until ficheroCopiado = True Or intentosCopia >= 30
 
             EscribirLogFicheros(ficheroDestino, "Fichero Copiado")
 
@@ -593,13 +593,13 @@ Partial Public Class Principal
             SyncLock BloqueoPDF
 
                 EscribirLogFicheros(ficheroDestino, "Leer información para enviar a la web")
-                Dim arrayByteDatosPGP As Byte() = System.IO.File.ReadAllBytes(ficheroDestino)
+                Dim datosPdf As Byte() = System.IO.File.ReadAllBytes(ficheroDestino)
                 ' Set before the asynchronous Navigate call.
                 esperandoImprimir = True
 
                 EscribirLogFicheros(My.Settings.URLImpresion, "Llamada a la url de impresión")
 
-                WebBrowser1.Navigate(My.Settings.URLImpresion & "?pdf=1&idpuesto=" & My.Settings.IDPuesto & "&nombre=" & infoFichero.Name & "&metodoimpresion=" & My.Settings.MetodoImpresion, "", arrayByteDatosPGP, "Content-Type: multipart/form-data")
+                WebBrowser1.Navigate(My.Settings.URLImpresion & "?pdf=1&idpuesto=" & My.Settings.IDPuesto & "&nombre=" & infoFichero.Name & "&metodoimpresion=" & My.Settings.MetodoImpresion, "", datosPdf, "Content-Type: multipart/form-data")
 
                 EscribirLogFicheros(My.Settings.URLImpresion, "Llamada completada a la url de impresión")
 

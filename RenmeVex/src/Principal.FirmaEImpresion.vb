@@ -18,7 +18,7 @@ Partial Public Class Principal
 
         Dim d As Byte()
 
-        SyncLock DocumentoCompletoCertificado
+        SyncLock BloqueoCertificado
 
             Dim objetoDoc As HtmlDocument
             objetoDoc = WebBrowserCert.Document
@@ -58,7 +58,7 @@ Partial Public Class Principal
             Dim lblLogin2 As HtmlElement
             lblLogin2 = WebBrowserCert.Document.GetElementById("Maincontent_lblLogin2")
 
-            Dim yaRealizadoBackup As Boolean = False
+            Dim errorAlEscribirFirmado As Boolean = False
 
             ' When the page carries lblLogin2, its text takes precedence over lblLogin.
             If lblLogin2 IsNot Nothing Then
@@ -246,14 +246,14 @@ Partial Public Class Principal
                                             File.Delete(FicherosaFirmar)
                                         Catch ex As Exception
                                             EscribirLogFicheros("Error al escribir " & FicherosaFirmar.Replace(".pdf", "_fdo.pdf") & " " & ex.Message, "")
-                                            yaRealizadoBackup = True
+                                            errorAlEscribirFirmado = True
                                             MsgBox("Error al escribir " & FicherosaFirmar.Replace(".pdf", "_fdo.pdf"))
                                         End Try
 
-                                        ' yaRealizadoBackup is never reset inside the loop. After
+                                        ' errorAlEscribirFirmado is never reset inside the loop. After
                                         ' one write failure, the later files in the same batch are
                                         ' not sent or deleted here.
-                                        If yaRealizadoBackup = False Then
+                                        If errorAlEscribirFirmado = False Then
 
                                             '' ahora enviamos el certificado
                                             Try
@@ -470,7 +470,7 @@ Partial Public Class Principal
 
         Dim PathPrograma As String
         Dim stImpresora As String
-        Dim SSS As String
+        Dim argumentosDispositivo As String
         Dim Parametros As String
 
         PathPrograma = Application.StartupPath & "\"
@@ -522,15 +522,15 @@ Partial Public Class Principal
             If RadioWinPr2.Checked Then
                 ' cmbBPP must have a selected item. Otherwise SelectedItem.ToString throws outside
                 ' the Try.
-                SSS = "-sDEVICE=mswinpr2 -sOutputICCProfile=default_cmyk.icc -dBitsPerPixel=" & cmbBPP.SelectedItem.ToString
+                argumentosDispositivo = "-sDEVICE=mswinpr2 -sOutputICCProfile=default_cmyk.icc -dBitsPerPixel=" & cmbBPP.SelectedItem.ToString
                 ' The "%printer%" prefix sends Ghostscript output to the Windows printer with that
                 ' exact name. The quotes keep names that contain spaces in one argument.
-                Parametros = SSS & " -sOutputFile=""%printer%" & stImpresora & """  -dNOPAUSE -dNoCancel -dBATCH -dSAFER -q """ & ficheroSalida & """ "
+                Parametros = argumentosDispositivo & " -sOutputFile=""%printer%" & stImpresora & """  -dNOPAUSE -dNoCancel -dBATCH -dSAFER -q """ & ficheroSalida & """ "
             End If
 
             If RadioPs2Write.Checked Then
-                SSS = "-sDEVICE=ps2write -sOutputICCProfile=default_cmyk.icc -dBitsPerPixel=" & cmbBPP.SelectedItem.ToString
-                Parametros = SSS & " -sOutputFile=""%printer%" & stImpresora & """  -dNOPAUSE -dNoCancel -dBATCH -dSAFER -dNORANGEPAGESIZE -q """ & ficheroSalida & """ "
+                argumentosDispositivo = "-sDEVICE=ps2write -sOutputICCProfile=default_cmyk.icc -dBitsPerPixel=" & cmbBPP.SelectedItem.ToString
+                Parametros = argumentosDispositivo & " -sOutputFile=""%printer%" & stImpresora & """  -dNOPAUSE -dNoCancel -dBATCH -dSAFER -dNORANGEPAGESIZE -q """ & ficheroSalida & """ "
             End If
 
             If RadioDirecto.Checked Then

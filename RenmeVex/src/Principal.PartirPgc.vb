@@ -40,11 +40,11 @@ Partial Public Class Principal
                 PgcSplitter = CreateObject("EvmetixUtility.PgcSplitter")
                 Dim FileInfoOriginal As New System.IO.FileInfo(FileName)
 
-                Dim srr As Array
+                Dim direcciones As Array
                 Try
                     EscribirLogFicheros(FileName, "ANTES DE SPLITTER.LOAD")
 
-                    srr = CType(PgcSplitter.Load(PgcFileData), Array)
+                    direcciones = CType(PgcSplitter.Load(PgcFileData), Array)
 
                     EscribirLogFicheros(FileName, "DESPUES DE SPLITTER.LOAD")
                 Catch
@@ -61,13 +61,13 @@ Partial Public Class Principal
                 Dim i As Integer
                 Dim strLine As String
                 Dim l As New List(Of String)
-                Dim copiar As Object
+                Dim datosPgc As Object
                 Dim Guardar As Boolean = False
                 Dim BorrarOriginal As Boolean = False
                 Dim contador As Integer = 0
 
-                For i = 0 To srr.Length - 1
-                    strLine = srr(i)
+                For i = 0 To direcciones.Length - 1
+                    strLine = direcciones(i)
                     Dim cadena As String() = {strLine.Split(".")(0), ".", strLine.Split(".")(1), ".", strLine.Split(".")(2)}
                     sFichero = Join(cadena, "")
                     If My.Settings.bookscopiado.IndexOf(sFichero) <> -1 Then
@@ -79,10 +79,10 @@ Partial Public Class Principal
                     End If
                     If BorrarOriginal Then
                         Try
-                            copiar = New Object()
+                            datosPgc = New Object()
 
                             EscribirLogFicheros(FileName, "ANTES DE PARTIR")
-                            copiar = PgcSplitter.Save(strLine)
+                            datosPgc = PgcSplitter.Save(strLine)
 
                             Dim PgcFile3 As EvmetixUtility.File
                             Dim id3 As New Guid("4A1BAAB4-326C-40B2-A26E-BDB906657FD5")
@@ -94,7 +94,7 @@ Partial Public Class Principal
                             ' The GUID keeps names unique across repeated splits of the same
                             ' entry.
                             Dim sFichero3 As String = PathAplicacion + "pgcSplitter\" + FileInfoOriginal.Name.Substring(0, 14) + "-" + strLine + "-" + suid + ".pgc"
-                            PgcFile3.Write(sFichero3, copiar)
+                            PgcFile3.Write(sFichero3, datosPgc)
 
                             EscribirLogFicheros(Format(Now, "yyyyMMddhhmmssttt") & " " & sFichero3, "GENERADO")
                             miCola.Enqueue(sFichero3)
@@ -117,14 +117,14 @@ Partial Public Class Principal
                 ' again, all its entries match and it takes the SplitPGCCopiado path.
                 If Guardar And BorrarOriginal Then
                     Try
-                        copiar = New Object()
-                        copiar = PgcSplitter.Save(l.ToArray)
+                        datosPgc = New Object()
+                        datosPgc = PgcSplitter.Save(l.ToArray)
                         Dim PgcFile2pgc As EvmetixUtility.File
                         Dim id2 As New Guid("4A1BAAB4-326C-40B2-A26E-BDB906657FD5")
                         PgcFile2pgc = CreateObject("EvmetixUtility.File")
                         Dim id1 As Guid = Guid.NewGuid()
                         Dim suid As String = id1.ToString().ToUpper()
-                        PgcFile2pgc.Write(My.Settings.RutaEscucha & "BOOKS-" & suid & ".pgc", copiar)
+                        PgcFile2pgc.Write(My.Settings.RutaEscucha & "BOOKS-" & suid & ".pgc", datosPgc)
 
                     Catch ex As Exception
                         MsgBox("Error escribiendo fichero" & ex.Message)

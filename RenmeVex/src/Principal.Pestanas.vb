@@ -361,7 +361,7 @@ Partial Public Class Principal
         Dim pdf As Byte()
         Dim wacom As Byte()
 
-        SyncLock DocumentoCompletodeFirmaWacom
+        SyncLock BloqueoFirmaWacom
             i = WebBrowserFirmaWacom.Document
             ' The page has loaded, so the load timer is stopped and its counter reset.
             TimerWEBFirmaWacom.Stop()
@@ -453,14 +453,14 @@ Partial Public Class Principal
                                         End Try
 
                                         ' crearFicheroWacom combines the stored .wacom file with
-                                        ' the captured wacom.txt into the Base64 text that is
-                                        ' sent.
-                                        Dim firmaCodificadaEnBase64 As String = crearFicheroWacom(nombre & ".wacom", PathAplicacion & "wintab\wacom.txt")
+                                        ' the captured wacom.txt into a .twacom file, whose path
+                                        ' is sent.
+                                        Dim ficheroFirmaWacom As String = crearFicheroWacom(nombre & ".wacom", PathAplicacion & "wintab\wacom.txt")
 
                                         'Si se ha configurado url de enviar wacom en el fichero de configuración, la  utilizo 
                                         If String.Compare(My.Settings.URLWacom, String.Empty) <> 0 Then auxWacomURL = My.Settings.URLWacom.Substring(0, My.Settings.URLWacom.LastIndexOf("/")) + "/enviarwacomtablet.aspx"
                                         mostrarTextoFirmaWacom("Enviando")
-                                        If enviarWacom(firmaCodificadaEnBase64) Then
+                                        If enviarWacom(ficheroFirmaWacom) Then
                                             MsgBox("Firma Enviada", MsgBoxStyle.Information)
                                         Else
                                             MsgBox("Error al enviar firma", MsgBoxStyle.Critical)

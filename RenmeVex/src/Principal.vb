@@ -107,8 +107,8 @@ Partial Public Class Principal
     Private ReadOnly Bloqueo As New Object
     Private ReadOnly BloqueoSplitter As New Object
     Private ReadOnly BloqueoPDF As New Object
-    Private ReadOnly DocumentoCompletoCertificado As New Object
-    Private ReadOnly DocumentoCompletodeFirmaWacom As New Object
+    Private ReadOnly BloqueoCertificado As New Object
+    Private ReadOnly BloqueoFirmaWacom As New Object
 
     Dim bColor As Boolean = False
     Dim oArray As New ArrayList
