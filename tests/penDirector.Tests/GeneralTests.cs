@@ -24,7 +24,7 @@ namespace penDirector.Tests
         public void LanguageChosenOnTheGeneralTabIsAppliedAndSaved()
         {
             string languages = ((string)penDirectorSettings.Instance.GetProperty("InstallDir")).Replace('\\', '/') + "/Languages";
-            string german = Path.Combine(languages, "E2Test.dat");
+            string german = Path.Combine(languages, "German.dat");
             File.WriteAllLines(german, File.ReadAllLines(Path.Combine(languages, "English.dat"))
                 .Select(l => l.StartsWith("LOCALE_DESCRIPTION") ? "LOCALE_DESCRIPTION \"1031\"" : l.StartsWith("ID_GENERAL_TITLE ") ? "ID_GENERAL_TITLE \"Allgemein\"" : l));
             LanguageManager manager = penDirectorApp.LocalizationManager;
@@ -80,7 +80,7 @@ namespace penDirector.Tests
         [Fact]
         public void PenUpgraderDownloadsTheFirmwareToTheChosenPen()
         {
-            string serial = "E2UPG" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string serial = "PENUPG" + Guid.NewGuid().ToString("N").Substring(0, 6);
             string pen = Path.Combine(_fx.Store, serial), package = Path.Combine(_fx.Root, serial + ".dfu");
             File.WriteAllText(package, "EVMETIX-FIRMWARE 1\nPID 4660\nVID 1234\nVERSION 2.0\n");
             _fx.DockPen(serial, "type=NJI\npid=4660\nvid=1234\nfirmware=1.0\n", null);
@@ -113,13 +113,13 @@ namespace penDirector.Tests
             }
         }
 
-        /// <summary>A self-signed certificate made for the tests (CN=E2 pen, RSA 512).</summary>
+        /// <summary>A self-signed certificate made for the tests (RSA 512).</summary>
         private const string Cer = "MIIBezCCASWgAwIBAgIUCEGg5i9RWTJrqqmfBnIB4TQ5AlYwDQYJKoZIhvcNAQELBQAwETEPMA0GA1UEAwwGRTIgcGVuMCAXDTI2MTIxNTEyMjIyOFoYDzIxMjYxMTIxMTIyMjI4WjARMQ8wDQYDVQQDDAZFMiBwZW4wXDANBgkqhkiG9w0BAQEFAANLADBIAkEA0ScofqSsS5+/v+/X4hloefuWjT3S6JQpc1QQkmFClsTqsX7s2eEDsmGxd/OyNUQt+IQeUCsyxbcnVPG5tfC8HQIDAQABo1MwUTAdBgNVHQ4EFgQUwY53jDyuQ0wy5yP4xUtZm/vg8eowHwYDVR0jBBgwFoAUwY53jDyuQ0wy5yP4xUtZm/vg8eowDwYDVR0TAQH/BAUwAwEB/zANBgkqhkiG9w0BAQsFAANBABtkB36pqt/hrtWFzGnExP8HwIPHrpuDMzK8z0p3wcNaw88v1wiG6HyUDoRzlVC3JBFcpF6zudvSaJeAyDRS+bo=";
 
         [Fact]
         public void PenKeyLoaderInstallsACertificateWritesTheRegistrationFileAndRemovesIt()
         {
-            string serial = "E2KEY" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string serial = "PENKEY" + Guid.NewGuid().ToString("N").Substring(0, 6);
             string pen = Path.Combine(_fx.Store, serial), reg = Path.Combine(_fx.Root, serial + ".xml");
             _fx.DockPen(serial, "type=NovaPenLite\n", null);
             PagesSheet sheet = Ui.Open(_fx, "generalToolStripMenuItem");
@@ -176,7 +176,7 @@ namespace penDirector.Tests
         [Fact]
         public void ProAuthenticationModeMakesAKeyForANewKeyNameAndLoadsItIntoThePen()
         {
-            string serial = "E2AUT" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
+            string serial = "PENAUT" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
             _fx.DockPen(serial, "type=NovaPenLite\n", null);
             File.WriteAllText(Path.Combine(pen, "docked"), "bluetooth");
             penDirectorSettings.Instance.SetProperty("PenKeyLoaderProEnabled", true);
@@ -192,10 +192,10 @@ namespace penDirector.Tests
                     penKeyLoader.ModeItem auth = modes.Items.Cast<penKeyLoader.ModeItem>().First(m => m.Mode == penKeyLoader.ModeItem.ModeType.INSTALL_AUTHENT);
                     modes.SelectedItem = auth;
                     penKeyLoaderControl control = (penKeyLoaderControl)auth.ModeImplementation.GetControls();
-                    control.loadAuthControl.domainComboBox.Text = "E2 domain";
+                    control.loadAuthControl.domainComboBox.Text = "Test domain";
                     control.loadAuthControl.keyNameComboBox.Text = serial;
                     AppFixture.Field<Button>(loader, "applyButton").PerformClick();
-                    return AuthenticationKeyStore.Load().GetPuk("E2 domain", serial);
+                    return AuthenticationKeyStore.Load().GetPuk("Test domain", serial);
                 });
                 Assert.Equal(16, puk.Length);
                 string authenticator = Path.Combine(pen, "objects", "authenticator");
@@ -213,7 +213,7 @@ namespace penDirector.Tests
         [Fact]
         public void LicenceKeyForLicensedPagesIsRefusedByTheLicenceServerAndTheSyncCancelled()
         {
-            string serial = "E2LIC" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
+            string serial = "PENLIC" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
             _fx.DockPen(serial, "type=Livescribe\nlicensedpages=1.2.3.4\n", "STF 1\nSERIAL " + serial + "\nPAGE 1.2.3.4\nSTROKE 0 2\n0 10 10 100\n5 20 20 100\n");
             string exe = Path.Combine(Path.GetDirectoryName(typeof(GeneralTests).Assembly.Location), "HttpReceiver.exe");
             Process licenceServer = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" 8099 \"" + Path.Combine(_fx.Root, "licence") + "\"")
@@ -225,7 +225,7 @@ namespace penDirector.Tests
                 AppFixture.WaitFor(() => (docked = PenManager.Instance.GetDockedPens().FirstOrDefault(p => p.GetId() == serial)) != null, 20);
                 _fx.OnUi(() => _fx.Main.RunSynchronizationForPen(docked));
                 AddProlinkKeyDlg dlg = Ui.Wait<AddProlinkKeyDlg>(_fx);
-                _fx.OnUi(() => Ui.C<TextBox>(dlg, "keyTextBox").Text = "E2-KEY");
+                _fx.OnUi(() => Ui.C<TextBox>(dlg, "keyTextBox").Text = "TEST-KEY");
                 Ui.Post(_fx, () => Ui.C<Button>(dlg, "addButton").PerformClick());
                 Ui.Answer(_fx, "OK");
                 Assert.True(_fx.OnUi(() => dlg.Visible));

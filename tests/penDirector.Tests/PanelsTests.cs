@@ -49,7 +49,7 @@ namespace penDirector.Tests
         [Fact]
         public void TigerPanelShowsThePenAndWritesDiscoveryAndFactoryResetToIt()
         {
-            string serial = NewSerial("E3TG");
+            string serial = NewSerial("PENTG");
             PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
             try
             {
@@ -78,7 +78,7 @@ namespace penDirector.Tests
         [Fact]
         public void LivescribePanelShowsOwnerAndSavesItAndThePenClock()
         {
-            string serial = NewSerial("E3LS");
+            string serial = NewSerial("PENLS");
             PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
             try
             {
@@ -115,17 +115,17 @@ namespace penDirector.Tests
         [Fact]
         public void InteractivePanelListsAStreamingPenAndClearsItsStrokes()
         {
-            string serial = NewSerial("E3IP");
+            string serial = NewSerial("PENIP");
             string folder = Environment.GetEnvironmentVariable("EVMETIX_STREAMER_DIR"); // the streaming pen stand-in's events
             PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
             try
             {
-                Pev(folder, serial, "PEV 1\nCONNECT 1765800000000 " + serial + " PenType_DU100 7 E3 streaming pen\n" +
+                Pev(folder, serial, "PEV 1\nCONNECT 1765800000000 " + serial + " PenType_DU100 7 Test streaming pen\n" +
                     "DOWN 1765800000010 " + serial + "\nCOORD 1765800000020 " + serial + " 5.6.7.8 100 100 120\n" +
                     "COORD 1765800000030 " + serial + " 5.6.7.8 110 105 130\nUP 1765800000040 " + serial + "\n");
                 Button clear = null;
                 Select(sheet, serial, () => (clear = Ui.C<Button>(sheet, "buttonClear")).Enabled);
-                Assert.Equal("E3 streaming pen", _fx.OnUi(() => Ui.C<Label>(sheet, "productNameValue").Text));
+                Assert.Equal("Test streaming pen", _fx.OnUi(() => Ui.C<Label>(sheet, "productNameValue").Text));
 
                 _fx.OnUi(() => clear.PerformClick());
                 Assert.Equal(0, penDirectorApp.ISManager.GetStrokesSize(serial));
@@ -143,7 +143,7 @@ namespace penDirector.Tests
         [Fact]
         public void PenInErrorShowsTheWarningAndRecoverClearsTheError()
         {
-            string serial = NewSerial("E3ER"), pen = Path.Combine(_fx.Store, serial);
+            string serial = NewSerial("PENER"), pen = Path.Combine(_fx.Store, serial);
             _fx.DockPen(serial, "type=Teachy\n", null);
             AppFixture.WaitFor(() => PenManager.Instance.GetDockedPens().Any(p => p.GetId() == serial), 20);
             File.AppendAllText(Path.Combine(pen, "properties"), "error=3\n");
@@ -168,12 +168,12 @@ namespace penDirector.Tests
         [Fact]
         public void PenOfAnUnknownTypeShowsTheUnsupportedPenMessage()
         {
-            string serial = NewSerial("E3UN"), pen = Path.Combine(_fx.Store, serial);
+            string serial = NewSerial("PENUN"), pen = Path.Combine(_fx.Store, serial);
             try
             {
-                _fx.DockPen(serial, "type=E3Gadget\n", null);
+                _fx.DockPen(serial, "type=Gadget\n", null);
                 Form box = Ui.Wait<Form>(_fx, f => f.GetType().Name == "MessageBoxForm");
-                Assert.Equal("The pen is not supported: E3Gadget", _fx.OnUi(() => AppFixture.Field<string>(box, "msgbox_text")));
+                Assert.Equal("The pen is not supported: Gadget", _fx.OnUi(() => AppFixture.Field<string>(box, "msgbox_text")));
                 Ui.Answer(_fx, "OK");
             }
             finally

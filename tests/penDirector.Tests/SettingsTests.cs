@@ -85,25 +85,25 @@ namespace penDirector.Tests
                 ListView list = AppFixture.Field<ListView>(tab, "lbConfigurations");
 
                 Ui.Post(_fx, () => AppFixture.Field<Button>(tab, "btnAdd").PerformClick());
-                FillConfiguration("E2 test", "http://127.0.0.1:8099/e2", "1.2.3.*");
-                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Cast<ListViewItem>().Any(i => i.Text == "E2 test")), 10);
-                penDirectorConfiguration conf = ConfigurationManager.Instance.Configurations.Single(c => c.Name == "E2 test");
+                FillConfiguration("Test test", "http://127.0.0.1:8099/test", "1.2.3.*");
+                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Cast<ListViewItem>().Any(i => i.Text == "Test test")), 10);
+                penDirectorConfiguration conf = ConfigurationManager.Instance.Configurations.Single(c => c.Name == "Test test");
                 Assert.Equal(new[] { "1.2.3.*" }, conf.SubscribedAdressesData.StringAdresses);
-                Assert.Contains("http://127.0.0.1:8099/e2", File.ReadAllText(confFile));
+                Assert.Contains("http://127.0.0.1:8099/test", File.ReadAllText(confFile));
 
-                _fx.OnUi(() => list.Items.Cast<ListViewItem>().First(i => i.Text == "E2 test").Selected = true);
+                _fx.OnUi(() => list.Items.Cast<ListViewItem>().First(i => i.Text == "Test test").Selected = true);
                 Ui.Post(_fx, () => AppFixture.Field<Button>(tab, "btnEdit").PerformClick());
-                FillConfiguration("E2 edited", "http://127.0.0.1:8099/e2b", "1.2.3.*");
-                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Cast<ListViewItem>().Any(i => i.Text == "E2 edited")), 10);
-                Assert.Contains("http://127.0.0.1:8099/e2b", File.ReadAllText(confFile));
+                FillConfiguration("Test edited", "http://127.0.0.1:8099/testb", "1.2.3.*");
+                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Cast<ListViewItem>().Any(i => i.Text == "Test edited")), 10);
+                Assert.Contains("http://127.0.0.1:8099/testb", File.ReadAllText(confFile));
 
                 _fx.OnUi(() =>
                 {
-                    list.Items.Cast<ListViewItem>().First(i => i.Text == "E2 edited").Selected = true;
+                    list.Items.Cast<ListViewItem>().First(i => i.Text == "Test edited").Selected = true;
                     AppFixture.Field<Button>(tab, "btnDelete").PerformClick();
                 });
-                Assert.DoesNotContain("E2 edited", File.ReadAllText(confFile));
-                Assert.DoesNotContain(ConfigurationManager.Instance.Configurations, c => c.Name == "E2 edited");
+                Assert.DoesNotContain("Test edited", File.ReadAllText(confFile));
+                Assert.DoesNotContain(ConfigurationManager.Instance.Configurations, c => c.Name == "Test edited");
             }
             finally
             {
@@ -119,12 +119,12 @@ namespace penDirector.Tests
             {
                 penDispatcherTab tab = _fx.OnUi(() => (penDispatcherTab)sheet.SelectedPage);
                 Ui.Post(_fx, () => AppFixture.Field<Button>(tab, "btnAdd").PerformClick());
-                FillConfiguration("E2 wrong", "", "1.2.x.4");
+                FillConfiguration("Test wrong", "", "1.2.x.4");
                 Ui.Answer(_fx, "OK");
                 ConfigurationDialog dlg = Ui.Wait<ConfigurationDialog>(_fx);
                 _fx.OnUi(() => Ui.C<Button>(dlg, "cancelButton").PerformClick());
                 AppFixture.WaitFor(() => _fx.OnUi(() => !dlg.Visible), 10);
-                Assert.DoesNotContain(ConfigurationManager.Instance.ModifiedConfigurations, c => c.Name == "E2 wrong");
+                Assert.DoesNotContain(ConfigurationManager.Instance.ModifiedConfigurations, c => c.Name == "Test wrong");
             }
             finally
             {
@@ -135,7 +135,7 @@ namespace penDirector.Tests
         [Fact]
         public void PinAndPasswordSetOnTheUsbPenPanelAreWrittenToThePen()
         {
-            string serial = "E2PIN" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string serial = "PENPIN" + Guid.NewGuid().ToString("N").Substring(0, 6);
             string pen = Path.Combine(_fx.Store, serial);
             PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
             try
@@ -161,11 +161,11 @@ namespace penDirector.Tests
                 _fx.OnUi(() =>
                 {
                     Ui.C<TextBox>(set, "edtNewPassword").Text = Ui.C<TextBox>(set, "edtConformPassword").Text = "secret";
-                    Ui.C<TextBox>(set, "edtPasswordHint").Text = "e2 hint";
+                    Ui.C<TextBox>(set, "edtPasswordHint").Text = "test hint";
                 });
                 Ui.Post(_fx, () => Ui.C<Button>(set, "btnOK").PerformClick());
                 AppFixture.WaitFor(() => File.ReadAllText(Path.Combine(pen, "properties")).Contains("password=secret"), 10);
-                Assert.Contains("passwordhint=e2 hint", File.ReadAllText(Path.Combine(pen, "properties")));
+                Assert.Contains("passwordhint=test hint", File.ReadAllText(Path.Combine(pen, "properties")));
             }
             finally
             {
@@ -178,29 +178,29 @@ namespace penDirector.Tests
         [Fact]
         public void PairedPenIsRenamedAndRemovedOnTheBluetoothTab()
         {
-            string serial = "E2BT" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string serial = "PENBT" + Guid.NewGuid().ToString("N").Substring(0, 6);
             string pen = Path.Combine(_fx.Store, serial), paired = Path.Combine(_fx.Store, ".bluetooth-paired");
             Directory.CreateDirectory(pen);
-            File.WriteAllText(Path.Combine(pen, "properties"), "serial=" + serial + "\nname=E2 pen\nbtaddress=00:11:22:E2:44:55\n");
-            File.AppendAllText(paired, "00:11:22:E2:44:55 " + serial + " E2 pen\n");
+            File.WriteAllText(Path.Combine(pen, "properties"), "serial=" + serial + "\nname=Test pen\nbtaddress=00:11:22:E2:44:55\n");
+            File.AppendAllText(paired, "00:11:22:E2:44:55 " + serial + " Test pen\n");
             PagesSheet sheet = Ui.Open(_fx, "bluetoothToolStripMenuItem");
             try
             {
                 BluetoothTab tab = _fx.OnUi(() => (BluetoothTab)sheet.SelectedPage);
                 ListBox list = AppFixture.Field<ListBox>(tab, "m_pairedPensListBox");
-                _fx.OnUi(() => { tab.RefreshList(); list.SelectedItem = "E2 pen"; });
+                _fx.OnUi(() => { tab.RefreshList(); list.SelectedItem = "Test pen"; });
 
                 Ui.Post(_fx, () => AppFixture.Field<Button>(tab, "renameBtn").PerformClick());
                 RenameDevice dlg = Ui.Wait<RenameDevice>(_fx);
-                _fx.OnUi(() => Ui.C<TextBox>(dlg, "nameTextBox").Text = "E2 renamed");
+                _fx.OnUi(() => Ui.C<TextBox>(dlg, "nameTextBox").Text = "Test renamed");
                 Ui.Post(_fx, () => Ui.C<Button>(dlg, "okButton").PerformClick());
-                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Contains("E2 renamed")), 10);
-                Assert.Contains("E2 renamed", File.ReadAllText(Path.Combine(_fx.Root, "data", "Evmetix", "penDirector", "obexNames.xml")));
+                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Contains("Test renamed")), 10);
+                Assert.Contains("Test renamed", File.ReadAllText(Path.Combine(_fx.Root, "data", "Evmetix", "penDirector", "obexNames.xml")));
 
-                _fx.OnUi(() => list.SelectedItem = "E2 renamed");
+                _fx.OnUi(() => list.SelectedItem = "Test renamed");
                 Ui.Post(_fx, () => AppFixture.Field<Button>(tab, "removeBtn").PerformClick());
                 Ui.Answer(_fx, "Yes");
-                AppFixture.WaitFor(() => _fx.OnUi(() => !list.Items.Contains("E2 renamed")), 10);
+                AppFixture.WaitFor(() => _fx.OnUi(() => !list.Items.Contains("Test renamed")), 10);
                 Assert.DoesNotContain(serial, File.ReadAllText(paired));
             }
             finally
@@ -214,7 +214,7 @@ namespace penDirector.Tests
         [Fact]
         public void PairingWizardFindsADiscoverablePenAndPairsItWithItsPinInTheSecondTry()
         {
-            string serial = "E2PAIR" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string serial = "PENPAIR" + Guid.NewGuid().ToString("N").Substring(0, 6);
             string pen = Path.Combine(_fx.Store, serial), paired = Path.Combine(_fx.Store, ".bluetooth-paired");
             Directory.CreateDirectory(pen);
             File.WriteAllText(Path.Combine(pen, "properties"), "serial=" + serial + "\nname=" + serial + "\nbtaddress=00:11:22:E2:55:66\ndiscoverable=1\npin=1234\n");
@@ -238,10 +238,10 @@ namespace penDirector.Tests
                 Assert.Equal("Wrong PIN", _fx.OnUi(() => status.Text));
                 _fx.OnUi(() => { pin.Text = "1234"; Ui.C<Button>(finish, "buttonNext").PerformClick(); });
                 Assert.Contains(serial, File.ReadAllText(paired));
-                _fx.OnUi(() => pin.Text = "E2 paired pen");
+                _fx.OnUi(() => pin.Text = "Test paired pen");
                 Ui.Post(_fx, () => Ui.C<Button>(finish, "buttonCancel").PerformClick());
                 ListBox list = AppFixture.Field<ListBox>(tab, "m_pairedPensListBox");
-                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Contains("E2 paired pen")), 10);
+                AppFixture.WaitFor(() => _fx.OnUi(() => list.Items.Contains("Test paired pen")), 10);
             }
             finally
             {
@@ -255,7 +255,7 @@ namespace penDirector.Tests
         [Fact]
         public void LivePen2PanelSavesNameAndLeftHandToThePenOnApply()
         {
-            string serial = "E2LP2" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
+            string serial = "PENLP2" + Guid.NewGuid().ToString("N").Substring(0, 6), pen = Path.Combine(_fx.Store, serial);
             PagesSheet sheet = Ui.Open(_fx, "penSettingsStripMenuItem");
             try
             {
@@ -267,12 +267,12 @@ namespace penDirector.Tests
                 AppFixture.WaitFor(() => _fx.OnUi(() => name.Enabled && name.Text == "old"), 20);
                 _fx.OnUi(() =>
                 {
-                    name.Text = "E2 owner";
+                    name.Text = "Test owner";
                     Ui.C<CheckBox>(sheet, "LeftHandCheckBox").Checked = true;
                     AppFixture.Field<Button>(sheet, "applyBtn").PerformClick();
                 });
                 AppFixture.WaitFor(() => File.ReadAllText(Path.Combine(pen, "properties")).Contains("lefthand=1"), 10);
-                Assert.Contains("owner=E2 owner", File.ReadAllText(Path.Combine(pen, "properties")));
+                Assert.Contains("owner=Test owner", File.ReadAllText(Path.Combine(pen, "properties")));
             }
             finally
             {
