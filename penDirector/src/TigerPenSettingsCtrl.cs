@@ -87,7 +87,7 @@ namespace penDirector
                                       // result still counts as success.
                                       if ((penSecurity != null) && penSecurity.IsLocked())
                                       {
-                                          _bindedUserCtrl.Invoke(new MethodInvoker(_bindedUserCtrl.ClearValues));
+                                          _bindedUserCtrl.InvokeOnOtherThreadIfRequired(new MethodInvoker(_bindedUserCtrl.ClearValues));
                                       }
                                       else
                                       {
