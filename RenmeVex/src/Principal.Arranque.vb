@@ -46,41 +46,41 @@ Partial Public Class Principal
 
         config = System.Configuration.ConfigurationManager.OpenExeConfiguration(Application.ExecutablePath)
         EscribirLogFicheros("Config", config.FilePath)
-        ' All keys are read in one Try, so the first missing key (Item returns Nothing) or
-        ' unconvertible value stops the chain. Every later setting then keeps its previous
-        ' My.Settings value, and only a log line records it.
+        ' Each key is read on its own, so a missing key (Item returns Nothing) or an
+        ' unconvertible value keeps only that setting at its previous My.Settings value,
+        ' and a log line records the key.
         Try
-            My.Settings.TiempoAlmacen = config.AppSettings.Settings.Item("TiempoAlmacen").Value
-            My.Settings.Impresora = config.AppSettings.Settings.Item("Impresora").Value
-            My.Settings.IDPuesto = config.AppSettings.Settings.Item("IDPuesto").Value
+            My.Settings.TiempoAlmacen = LeerAjuste(config, "TiempoAlmacen", My.Settings.TiempoAlmacen)
+            My.Settings.Impresora = LeerAjuste(config, "Impresora", My.Settings.Impresora)
+            My.Settings.IDPuesto = LeerAjuste(config, "IDPuesto", My.Settings.IDPuesto)
 
-            My.Settings.MetodoImpresion = config.AppSettings.Settings.Item("MetodoImpresion").Value
-            My.Settings.verConfiguracion = config.AppSettings.Settings.Item("verConfiguracion").Value
-            My.Settings.verCertificado = config.AppSettings.Settings.Item("verCertificado").Value
-            My.Settings.RutaEscucha = config.AppSettings.Settings.Item("RutaEscucha").Value
-            My.Settings.Reintentos = config.AppSettings.Settings.Item("Reintentos").Value
-            My.Settings.bookscopiado = config.AppSettings.Settings.Item("bookscopiado").Value
-            My.Settings.URL = config.AppSettings.Settings.Item("URL").Value
-            My.Settings.URLImpresion = config.AppSettings.Settings.Item("URLImpresion").Value
-            My.Settings.URLWacom = config.AppSettings.Settings.Item("URLWacom").Value
+            My.Settings.MetodoImpresion = LeerAjuste(config, "MetodoImpresion", My.Settings.MetodoImpresion)
+            My.Settings.verConfiguracion = LeerAjuste(config, "verConfiguracion", My.Settings.verConfiguracion)
+            My.Settings.verCertificado = LeerAjuste(config, "verCertificado", My.Settings.verCertificado)
+            My.Settings.RutaEscucha = LeerAjuste(config, "RutaEscucha", My.Settings.RutaEscucha)
+            My.Settings.Reintentos = LeerAjuste(config, "Reintentos", My.Settings.Reintentos)
+            My.Settings.bookscopiado = LeerAjuste(config, "bookscopiado", My.Settings.bookscopiado)
+            My.Settings.URL = LeerAjuste(config, "URL", My.Settings.URL)
+            My.Settings.URLImpresion = LeerAjuste(config, "URLImpresion", My.Settings.URLImpresion)
+            My.Settings.URLWacom = LeerAjuste(config, "URLWacom", My.Settings.URLWacom)
 
-            My.Settings.verImprimir = config.AppSettings.Settings.Item("verImprimir").Value
-            My.Settings.verFirmaWacom = config.AppSettings.Settings.Item("verFirmaWacom").Value
-            My.Settings.configurarPenDirector = config.AppSettings.Settings.Item("configurarPenDirector").Value
-            My.Settings.limpiar = config.AppSettings.Settings.Item("limpiar").Value
-            My.Settings.penStrokes = config.AppSettings.Settings.Item("penStrokes").Value
+            My.Settings.verImprimir = LeerAjuste(config, "verImprimir", My.Settings.verImprimir)
+            My.Settings.verFirmaWacom = LeerAjuste(config, "verFirmaWacom", My.Settings.verFirmaWacom)
+            My.Settings.configurarPenDirector = LeerAjuste(config, "configurarPenDirector", My.Settings.configurarPenDirector)
+            My.Settings.limpiar = LeerAjuste(config, "limpiar", My.Settings.limpiar)
+            My.Settings.penStrokes = LeerAjuste(config, "penStrokes", My.Settings.penStrokes)
 
 
-            My.Settings.ap701c = config.AppSettings.Settings.Item("ap701c").Value
-            My.Settings.URLProxy = config.AppSettings.Settings.Item("URLProxy").Value
-            My.Settings.UsuarioProxy = config.AppSettings.Settings.Item("UsuarioProxy").Value
-            My.Settings.PasswordProxy = config.AppSettings.Settings.Item("PasswordProxy").Value
+            My.Settings.ap701c = LeerAjuste(config, "ap701c", My.Settings.ap701c)
+            My.Settings.URLProxy = LeerAjuste(config, "URLProxy", My.Settings.URLProxy)
+            My.Settings.UsuarioProxy = LeerAjuste(config, "UsuarioProxy", My.Settings.UsuarioProxy)
+            My.Settings.PasswordProxy = LeerAjuste(config, "PasswordProxy", My.Settings.PasswordProxy)
 
-            My.Settings.BPP = config.AppSettings.Settings.Item("BPP").Value
-            My.Settings.IniciarMinimizado = config.AppSettings.Settings.Item("IniciarMinimizado").Value
-            My.Settings.Multiinstancia = config.AppSettings.Settings.Item("Multiinstancia").Value
+            My.Settings.BPP = LeerAjuste(config, "BPP", My.Settings.BPP)
+            My.Settings.IniciarMinimizado = LeerAjuste(config, "IniciarMinimizado", My.Settings.IniciarMinimizado)
+            My.Settings.Multiinstancia = LeerAjuste(config, "Multiinstancia", My.Settings.Multiinstancia)
 
-            My.Settings.RutaAdobe = config.AppSettings.Settings.Item("RutaAdobe").Value
+            My.Settings.RutaAdobe = LeerAjuste(config, "RutaAdobe", My.Settings.RutaAdobe)
         Catch ex As Exception
             EscribirLogFicheros("Error al cargar configuración", "")
         End Try
@@ -252,7 +252,7 @@ Partial Public Class Principal
         End If
 
         ' Setting Path to a missing folder throws ArgumentException. The catch then creates the
-        ' listening folder and pgcSplitter\, and if that fails the process ends.
+        ' listening folder and pgcSplitter\ and sets the paths again; if that fails the process ends.
         Try
             ' The watchers take the path with the system's separator (Mono's watchers do not map "\").
             FSWSplit.Path = My.Settings.RutaEscucha.Replace("\", IO.Path.DirectorySeparatorChar)
@@ -265,6 +265,9 @@ Partial Public Class Principal
 
                 CreateDirectory(My.Settings.RutaEscucha)
                 CreateDirectory(PathAplicacion + "pgcSplitter\")
+                FSWSplit.Path = My.Settings.RutaEscucha.Replace("\", IO.Path.DirectorySeparatorChar)
+                FSW.Path = (PathAplicacion + "pgcSplitter\").Replace("\", IO.Path.DirectorySeparatorChar)
+                FSWGetstrokes.Path = PathAplicacion.Replace("\", IO.Path.DirectorySeparatorChar)
             Catch ex As Exception
                 MsgBox("No existe la carpeta tmp o pgcSplitter")
                 End
@@ -294,13 +297,13 @@ Partial Public Class Principal
 
 
         Try
-            ' The relative name resolves against the current directory. On a read failure,
+            ' The name resolves against the startup folder. On a read failure,
             ' Envios.bak overwrites Envios.xml and the read is retried once.
-            dt.ReadXml("Envios.xml")
+            dt.ReadXml(PathAplicacion & "Envios.xml")
         Catch
             File.Copy(PathAplicacion & "Envios.bak", PathAplicacion & "Envios.xml", True)
             Try
-                dt.ReadXml("Envios.xml")
+                dt.ReadXml(PathAplicacion & "Envios.xml")
             Catch ex As Exception
                 EscribirLogFicheros("La carpeta " & PathAplicacion & " no tiene permisos de escritura, por favor asigneselos para un correcto funcionamiento", "")
                 MsgBox("La carpeta " & PathAplicacion & " no tiene permisos de escritura, por favor asigneselos para un correcto funcionamiento")
@@ -432,7 +435,7 @@ Partial Public Class Principal
 
         BorrarDT()
         BorrarToolStripStatusLabel1()
-        Me.WindowState = FormWindowState.Normal
+        If My.Settings.IniciarMinimizado <> 1 Then Me.WindowState = FormWindowState.Normal
         EscribirLogFicheros("Lanzar PGCs Recibidos", "")
 
         LanzarPgcsRecibidos()
@@ -470,6 +473,16 @@ Partial Public Class Principal
 
         End If
     End Sub
+
+    Private Function LeerAjuste(ByVal config As System.Configuration.Configuration, ByVal clave As String, ByVal actual As Object) As Object
+        Try
+            If actual Is Nothing Then Return config.AppSettings.Settings.Item(clave).Value
+            Return Microsoft.VisualBasic.CompilerServices.Conversions.ChangeType(config.AppSettings.Settings.Item(clave).Value, actual.GetType())
+        Catch ex As Exception
+            EscribirLogFicheros("Error al cargar configuración", clave)
+            Return actual
+        End Try
+    End Function
 
 
     ''' <summary>
