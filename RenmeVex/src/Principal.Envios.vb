@@ -69,6 +69,7 @@ Partial Public Class Principal
         Respuesta = ""
         Reintento = False
         fichero = ""
+        iteracion_foto = ""
         Dim newEnvio As String = ""
         Dim reader As StreamReader
 
@@ -87,6 +88,7 @@ Partial Public Class Principal
                 sender.ReportProgress((iJob * 100) / (iJobs * 2))
 
                 fichero = CStr(miCola.Dequeue)
+                Reintento = False
 
                 If fichero.EndsWith(".pgc.Reintento") Then
                     fichero = fichero.Replace(".pgc.Reintento", ".pgc")
@@ -141,7 +143,7 @@ Partial Public Class Principal
 
                 'Obteniendo el Stream_response
                 EscribirLogFicheros(fichero, "OBTENIENDO RESPUESTA")
-                Dim http_response As WebResponse
+                Dim http_response As WebResponse = Nothing
                 Try
                     Dim NewWebRequest As HttpWebRequest
 
@@ -245,6 +247,8 @@ Partial Public Class Principal
                     End If
 
                 Catch ex As Exception
+                    If reader IsNot Nothing Then reader.Close()
+                    If http_response IsNot Nothing Then http_response.Close()
                     Respuesta = "001" & ex.Message
                 End Try
 
@@ -303,8 +307,8 @@ Partial Public Class Principal
                 End If
             Catch ex As Exception
                 Dim sw As New StreamWriter("RenmeVex.log", True)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-Error borrando fichero " & fichero)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero " & fichero)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
                 sw.Close()
             End Try
@@ -322,8 +326,8 @@ Partial Public Class Principal
                 End If
             Catch ex As Exception
                 Dim sw As New StreamWriter("RenmeVex.log", True)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-Error borrando fichero pdf: " & fichero)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero pdf: " & fichero)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
                 sw.Close()
             End Try
@@ -338,8 +342,8 @@ Partial Public Class Principal
                 End If
             Catch ex As Exception
                 Dim sw As New StreamWriter("RenmeVex.log", True)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-Error borrando fichero pdf: " & fichero)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero pdf: " & fichero)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
                 sw.Close()
             End Try
@@ -362,8 +366,8 @@ Partial Public Class Principal
                 End If
             Catch ex As Exception
                 Dim sw As New StreamWriter("RenmeVex.log", True)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-Error borrando fichero " & carpetaPGC & ": " & fichero)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero " & carpetaPGC & ": " & fichero)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
                 sw.Close()
             End Try
@@ -380,8 +384,8 @@ Partial Public Class Principal
                 End If
             Catch ex As Exception
                 Dim sw As New StreamWriter("RenmeVex.log", True)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-Error borrando fichero pgcOriginal: " & fichero)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero pgcOriginal: " & fichero)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
                 sw.Close()
             End Try
@@ -401,7 +405,7 @@ Partial Public Class Principal
 
     Private Sub LanzarPgcsRecibidos()
 
-        Dim ficheros() As String = {"*.pgc", "*.twacom", ".stf2cifrado"}
+        Dim ficheros() As String = {"*.pgc", "*.twacom", "*.stf2cifrado"}
         For Each fichero As String In My.Computer.FileSystem.GetFiles((PathAplicacion & "pgcKO"), FileIO.SearchOption.SearchTopLevelOnly, ficheros)
             Dim fic As FileInfo
             fic = New FileInfo(fichero)
@@ -409,8 +413,8 @@ Partial Public Class Principal
                 fic.MoveTo(PathAplicacion & "pgcSplitter\" & fic.Name)
             Catch ex As Exception
                 Dim sw As New StreamWriter("RenmeVex.log", True)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-Error borrando fichero pgcOriginal: " & fichero)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero pgcOriginal: " & fichero)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
                 sw.Close()
             End Try
@@ -440,7 +444,7 @@ Partial Public Class Principal
 
                 Dim sw As New StreamWriter("RenmeVex.log", True)
 
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
                 sw.Close()
 
@@ -455,8 +459,8 @@ Partial Public Class Principal
                 SplitPGC(fic.FullName)
             Catch ex As Exception
                 Dim sw As New StreamWriter("RenmeVex.log", True)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-Error en SplitPGC: " & fic.FullName)
-                sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error en SplitPGC: " & fic.FullName)
+                sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
                 sw.Close()
             End Try
@@ -479,8 +483,8 @@ Partial Public Class Principal
         Catch x As Exception
             MsgBox(x.Message.ToString, MsgBoxStyle.Critical)
             Dim sw As New StreamWriter("RenmeVex.log", True)
-            sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-Error en BuscarFilaDGW")
-            sw.WriteLine(String.Format(Now, "yyyy/MM/dd-HH:mm") & "-excepcion: " & x.Message)
+            sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error en BuscarFilaDGW")
+            sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & x.Message)
             sw.Flush()
             sw.Close()
             Exit Try
@@ -494,11 +498,13 @@ Partial Public Class Principal
             iNumPGCs = CInt(Me.Invoke(New VerSiHayPGCsEnPgcKOD(AddressOf VerSiHayPGCsEnPgcKO)))
         Else
             iNumPGCs = My.Computer.FileSystem.GetFiles((PathAplicacion & "pgcKO\"), FileIO.SearchOption.SearchTopLevelOnly, "*.pgc").Count
+            Dim iconoAnterior As Icon = oNotifyIcon.Icon
             If iNumPGCs > 0 Then
                 oNotifyIcon.Icon = New Icon(PathAplicacion & "imagenes\red.ico")
             Else
                 oNotifyIcon.Icon = New Icon(PathAplicacion & "imagenes\negro.ico")
             End If
+            If iconoAnterior IsNot Nothing Then iconoAnterior.Dispose()
         End If
 
         Return (iNumPGCs)
