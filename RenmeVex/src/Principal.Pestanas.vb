@@ -44,15 +44,15 @@ Partial Public Class Principal
         Dim Config As Configuration = ConfigurationManager.OpenExeConfiguration(Application.ExecutablePath)
 
         ' The pen director is reconfigured, and the user told to restart it, only when the listen
-        ' path really changed.
-        If String.Compare(My.Settings.RutaEscucha, txtRutaEscucha.Text) <> 0 Then
+        ' path really changed and names an existing directory.
+        If Directory.Exists(txtRutaEscucha.Text) AndAlso String.Compare(My.Settings.RutaEscucha, txtRutaEscucha.Text) <> 0 Then
             My.Settings.RutaEscucha = txtRutaEscucha.Text
             configurarPenDirector()
             MessageBox.Show("Se ha cambiado la configuración del penDirector, por favor reinícielo")
         End If
-        ' FileSystemWatcher.Path needs an existing directory, so the listen path box must hold one
-        ' when this runs.
-        FSWSplit.Path = txtRutaEscucha.Text.Replace("\", IO.Path.DirectorySeparatorChar)
+        ' FileSystemWatcher.Path needs an existing directory, so it is only set when the listen
+        ' path box holds one.
+        If Directory.Exists(txtRutaEscucha.Text) Then FSWSplit.Path = txtRutaEscucha.Text.Replace("\", IO.Path.DirectorySeparatorChar)
         My.Settings.URL = txtUrlEnvio.Text
         My.Settings.IDPuesto = txtIDPuesto.Text
         My.Settings.URLImpresion = txtURLImpresion.Text
@@ -274,9 +274,9 @@ Partial Public Class Principal
         If e.RowIndex <> -1 Then
             ' The response is lower-cased, so any link opened from it is lower-case too.
             Dim respuestaOK As String = dgv.Rows(e.RowIndex).Cells("RespuestaCompleta").Value.ToLower
-            ' Only the text before the first CRLF is searched for a link. The response is expected
-            ' to contain a CRLF.
-            respuestaOK = respuestaOK.Substring(0, respuestaOK.IndexOf(Chr(13) & Chr(10)))
+            ' Only the text before the first CRLF is searched for a link. A response without a
+            ' CRLF is searched whole.
+            If respuestaOK.IndexOf(Chr(13) & Chr(10)) >= 0 Then respuestaOK = respuestaOK.Substring(0, respuestaOK.IndexOf(Chr(13) & Chr(10)))
             Dim enlace As Uri = Nothing
             ' Only an absolute http or https address is opened in the browser. Any other response
             ' is shown in full in the error window.
@@ -387,7 +387,7 @@ Partial Public Class Principal
 
 
                         'Si existe el elemento wacom
-                        If Not elementoWacom Is Nothing And elementoPdf.InnerText Is Nothing Then
+                        If Not elementoWacom Is Nothing AndAlso (elementoPdf Is Nothing OrElse elementoPdf.InnerText Is Nothing) Then
 
                             If Not elementoWacom.InnerText Is Nothing Then
                                 ficherosfirmarwecom = elementoWacom.InnerText().Split(";")
@@ -410,9 +410,9 @@ Partial Public Class Principal
                                     New FileStream(nombreficherowacom, FileMode.Create)
                                 If Base64decode(archivo, wacom) Then
                                     DestFile.Write(wacom, 0, wacom.Length - 1)
-                                    DestFile.Close()
                                     EscribirLogFicheros("Fichero a firmar almacenado ", nombreficherowacom)
                                 End If
+                                DestFile.Close()
                             End If
                         End If
                         ' Page with both a wacom file and a PDF: this is the full signing flow.
@@ -426,15 +426,15 @@ Partial Public Class Principal
                                     New FileStream(nombre & ".wacom", FileMode.Create)
                                 If Base64decode(elementoWacom.InnerText, wacom) Then
                                     DestFile.Write(wacom, 0, wacom.Length - 1)
-                                    DestFile.Close()
                                     EscribirLogFicheros("Fichero a firmar almacenado ", nombre & ".wacom")
                                 End If
+                                DestFile.Close()
                                 DestFile = New FileStream(nombre & ".pdf", FileMode.Create)
                                 If Base64decode(elementoPdf.InnerText, pdf) Then
                                     DestFile.Write(pdf, 0, pdf.Length - 1)
-                                    DestFile.Close()
                                     EscribirLogFicheros("Fichero a firmar almacenado ", nombre & ".pdf")
                                 End If
+                                DestFile.Close()
 
                                 ' Remembers the form's top-left corner. The mouse cursor is moved
                                 ' there once the signing program exits.
@@ -519,6 +519,8 @@ Partial Public Class Principal
         Lanzar.Start()
         'esperamos a que acabe
         Lanzar.WaitForExit()
+        Lanzar.Dispose()
+        Descargar.Dispose()
     End Sub
 
 End Class
