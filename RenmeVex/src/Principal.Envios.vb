@@ -306,7 +306,7 @@ Partial Public Class Principal
                     EscribirLogFicheros("Fichero Borrado", "")
                 End If
             Catch ex As Exception
-                Dim sw As New StreamWriter("RenmeVex.log", True)
+                Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero " & fichero)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
@@ -325,7 +325,7 @@ Partial Public Class Principal
                     EscribirLogFicheros("Fichero Borrado", "")
                 End If
             Catch ex As Exception
-                Dim sw As New StreamWriter("RenmeVex.log", True)
+                Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero pdf: " & fichero)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
@@ -341,7 +341,7 @@ Partial Public Class Principal
                     fic.Delete()
                 End If
             Catch ex As Exception
-                Dim sw As New StreamWriter("RenmeVex.log", True)
+                Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero pdf: " & fichero)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
@@ -365,7 +365,7 @@ Partial Public Class Principal
                     fic.Delete()
                 End If
             Catch ex As Exception
-                Dim sw As New StreamWriter("RenmeVex.log", True)
+                Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero " & carpetaPGC & ": " & fichero)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
@@ -383,7 +383,7 @@ Partial Public Class Principal
                     fic.Delete()
                 End If
             Catch ex As Exception
-                Dim sw As New StreamWriter("RenmeVex.log", True)
+                Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero pgcOriginal: " & fichero)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
@@ -394,7 +394,7 @@ Partial Public Class Principal
 
     Private Sub BorrarDT()
         dt.Clear()
-        dt.WriteXml("Envios.xml", XmlWriteMode.WriteSchema)
+        dt.WriteXml(PathAplicacion & "Envios.xml", XmlWriteMode.WriteSchema)
         Me.dgv.DataSource = dt
     End Sub
 
@@ -412,7 +412,7 @@ Partial Public Class Principal
             Try
                 fic.MoveTo(PathAplicacion & "pgcSplitter\" & fic.Name)
             Catch ex As Exception
-                Dim sw As New StreamWriter("RenmeVex.log", True)
+                Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error borrando fichero pgcOriginal: " & fichero)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
@@ -442,7 +442,7 @@ Partial Public Class Principal
                 miCola.Enqueue(PathAplicacion & "pgcSplitter\" & fic.Name)
             Catch ex As Exception
 
-                Dim sw As New StreamWriter("RenmeVex.log", True)
+                Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
 
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
@@ -458,7 +458,7 @@ Partial Public Class Principal
                 EscribirLogFicheros(fic.FullName, "PENDIENTE")
                 SplitPGC(fic.FullName)
             Catch ex As Exception
-                Dim sw As New StreamWriter("RenmeVex.log", True)
+                Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error en SplitPGC: " & fic.FullName)
                 sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & ex.Message)
                 sw.Flush()
@@ -482,7 +482,7 @@ Partial Public Class Principal
             Return PosicionFila
         Catch x As Exception
             MsgBox(x.Message.ToString, MsgBoxStyle.Critical)
-            Dim sw As New StreamWriter("RenmeVex.log", True)
+            Dim sw As New StreamWriter(PathAplicacion & "RenmeVex.log", True)
             sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-Error en BuscarFilaDGW")
             sw.WriteLine(Now.ToString("yyyy/MM/dd-HH:mm") & "-excepcion: " & x.Message)
             sw.Flush()

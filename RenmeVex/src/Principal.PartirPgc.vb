@@ -575,8 +575,8 @@ Partial Public Class Principal
 
 
         ' The whole table is rewritten with its schema after every send, as Envios.xml in the
-        ' current working directory.
-        dt.WriteXml("Envios.xml", XmlWriteMode.WriteSchema)
+        ' startup folder.
+        dt.WriteXml(PathAplicacion & "Envios.xml", XmlWriteMode.WriteSchema)
 
         BindingSource1.DataSource = dt
 

@@ -13,13 +13,12 @@ Partial Public Class Principal
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Appends to RenmeVex.log, a relative path, so the file lands in the process's current
-    ''' directory. Any error is swallowed, so logging never stops the caller.
+    ''' Appends to RenmeVex.log in the startup folder. Any error is swallowed, so logging never stops the caller.
     ''' </summary>
     Private Sub EscribirLogFicheros(ByVal nombreFichero As String, ByVal sSentido As String)
         Try
             Dim fs_Log As StreamWriter
-            fs_Log = New StreamWriter("RenmeVex.log", True)
+            fs_Log = New StreamWriter(PathAplicacion & "RenmeVex.log", True)
             fs_Log.WriteLine(Now().ToString("yyyy/MM/dd-HH:mm:ss") + " " + sSentido + "  " + nombreFichero)
             fs_Log.Flush()
             fs_Log.Close()
