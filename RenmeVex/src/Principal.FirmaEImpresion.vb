@@ -283,6 +283,7 @@ Partial Public Class Principal
                                         End If
 
                                     Else
+                                        fs.Close()
                                         MsgBox("Error en la recepción del fichero a firmar, no se ha podido recomponer base64", MsgBoxStyle.Critical)
                                         EscribirLogFicheros("Error en la recepción del fichero a firmar, no se ha podido recomponer base64 ", FicherosaFirmar)
 
@@ -411,6 +412,7 @@ Partial Public Class Principal
                     oTimer.Stop()
 
                 Else
+                    fs.Close()
                     MsgBox("Error en la recepción del fichero a imprimir", MsgBoxStyle.Critical)
                 End If
             Else
