@@ -13,6 +13,10 @@ Public Class ArranqueTests
             Assert.Contains("<StoragePath readonly=""0"">" & p.Dir & "\tmp\</StoragePath>", conf)
             Assert.Contains("<add key=""configurarPenDirector"" value=""0"" />", p.Leer("RenmeVex.exe.config"))
         End Using
+        ' A value that cannot be read keeps its default, and the keys after it are still read.
+        Using p As New Programa(Programa.Ajustes("TiempoAlmacen", "x", "Reintentos", "5"))
+            Assert.Contains("<add key=""Reintentos"" value=""5"" />", p.Leer("RenmeVex.exe.config"))
+        End Using
     End Sub
 
     <Fact>
@@ -87,6 +91,10 @@ Public Class ArranqueTests
             Xdotool("mousemove --window " & ventana & " 366 297 click 1")
             Programa.Esperar(Function() p.Leer("RenmeVex.exe.config").Contains("<add key=""IniciarMinimizado"" value=""1"" />") AndAlso p.Leer("RenmeVex.exe.config").Contains("<add key=""Multiinstancia"" value=""1"" />"))
         End Using
+        ' Started so, the window is shown minimized (iconic; Xvfb has no window manager to hide it).
+        Using p As New Programa(Programa.Ajustes("IniciarMinimizado", "1"))
+            Programa.Esperar(Function() Xdotool("search --onlyvisible --name ^RenmeVex$").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Any(Function(v) Xprop(v).Contains("Iconic")))
+        End Using
     End Sub
 
     <Fact>
@@ -107,6 +115,14 @@ Public Class ArranqueTests
         Assert.Contains("http://127.0.0.1:1/x", lineas(5))
         Directory.Delete(datos, True)
     End Sub
+
+    Private Shared Function Xprop(ventana As String) As String
+        Dim psi As New ProcessStartInfo("xprop", "-id " & ventana & " WM_HINTS") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using x As Process = Process.Start(psi)
+            Xprop = x.StandardOutput.ReadToEnd()
+            x.WaitForExit()
+        End Using
+    End Function
 
     Private Shared Function Xdotool(argumentos As String) As String
         Dim psi As New ProcessStartInfo("xdotool", argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True}

@@ -70,6 +70,24 @@ Public Class EnviosTests
     End Sub
 
     <Fact>
+    Public Sub ReintentoYNuevoEnLaMismaCola_CadaUnoSeEnviaYSeAnota()
+        Using p As New Programa(Programa.Ajustes(), False), f As Principal = Formulario(p)
+            Dim reintento As String = p.Dir & "\pgcSplitter\boli05-1.128.0.3(00).pgc"
+            Dim dt As DataTable = Campo(f, "dt")
+            dt.Rows.Add(1, "15/12/2026 10:00:00", "Envío pendiente", "001", False, 0, reintento)
+            File.WriteAllText(Path.Combine(p.Dir, "pgcSplitter/boli05-1.128.0.3(00).pgc"), DosPaginas)
+            File.WriteAllText(Path.Combine(p.Dir, "pgcSplitter/boli06-1.128.0.3.pgc"), DosPaginas)
+            ' The worker reaches the form through Invoke, which needs its handle.
+            Dim ventana As IntPtr = f.Handle
+            CType(Campo(f, "miCola"), Queue).Enqueue(reintento & ".Reintento")
+            CType(Campo(f, "miCola"), Queue).Enqueue(p.Dir & "\pgcSplitter\boli06-1.128.0.3.pgc")
+            Llamar(f, "productor")
+            Programa.Esperar(Function() p.Ficheros("pgcOK").Length = 2 AndAlso Not f.BackgroundWorker2.IsBusy)
+            Assert.Equal(2, dt.Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LimpiarLista_BorraLosEnviadosYVaciaLaLista()
         Using p As New Programa(Programa.Ajustes(), False), f As Principal = Formulario(p)
             Dim dt As DataTable = Campo(f, "dt")
