@@ -93,7 +93,7 @@ Public Class ArranqueTests
         End Using
         ' Started so, the window is shown minimized (iconic; Xvfb has no window manager to hide it).
         Using p As New Programa(Programa.Ajustes("IniciarMinimizado", "1"))
-            Programa.Esperar(Function() Xdotool("search --onlyvisible --name ^RenmeVex$").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Any(Function(v) Xprop(v).Contains("Iconic")))
+            Programa.Esperar(Function() Xdotool("search --onlyvisible --name ^RenmeVex$").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Any(Function(v) Salida("xprop", "-id " & v & " WM_HINTS").Contains("Iconic")))
         End Using
     End Sub
 
@@ -116,18 +116,14 @@ Public Class ArranqueTests
         Directory.Delete(datos, True)
     End Sub
 
-    Private Shared Function Xprop(ventana As String) As String
-        Dim psi As New ProcessStartInfo("xprop", "-id " & ventana & " WM_HINTS") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using x As Process = Process.Start(psi)
-            Xprop = x.StandardOutput.ReadToEnd()
-            x.WaitForExit()
-        End Using
+    Private Shared Function Xdotool(argumentos As String) As String
+        Return Salida("xdotool", argumentos)
     End Function
 
-    Private Shared Function Xdotool(argumentos As String) As String
-        Dim psi As New ProcessStartInfo("xdotool", argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+    Private Shared Function Salida(programa As String, argumentos As String) As String
+        Dim psi As New ProcessStartInfo(programa, argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using x As Process = Process.Start(psi)
-            Xdotool = x.StandardOutput.ReadToEnd()
+            Salida = x.StandardOutput.ReadToEnd()
             x.WaitForExit()
         End Using
     End Function
