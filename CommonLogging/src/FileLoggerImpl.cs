@@ -254,16 +254,15 @@ namespace CommonLogging
         {
             if (_detailedMode)
             {
-                // The inner Format puts the message into the template and turns {{0}} into {0},
-                // which the outer Format fills with the exception; braces inside message are read
-                // as format items and can throw FormatException.
-                error(string.Format(string.Format("{0}, \nException details: \n {{0}}", message), exception));
+                // The message is an argument, not part of the template, so braces in it are
+                // written as they are.
+                error(string.Format("{0}, \nException details: \n {1}", message, exception));
             }
             else
             {
                 // Only the exception message is logged in normal mode; detailed mode logs the
                 // whole exception text, including its stack trace.
-                error(string.Format(string.Format("{0}, Exception message: {{0}}", message), exception.Message));
+                error(string.Format("{0}, Exception message: {1}", message, exception.Message));
             }
         }
 

@@ -14,9 +14,11 @@ public class LoggingTests
         logger.info("first entry");
         Assert.True(logger.init(file, false));
         logger.error("failed", new InvalidOperationException("boom"));
+        logger.error("page {1} failed", new InvalidOperationException("boom"));
         string text = logger.logText();
         Assert.Contains("INFO: first entry", text);
         Assert.Contains("ERROR: failed, Exception message: boom", text);
+        Assert.Contains("ERROR: page {1} failed, Exception message: boom", text);
 
         for (int i = 0; i < 1200; i++) logger.info(new string('x', 60) + i);
         file.Refresh();
