@@ -143,7 +143,8 @@ namespace penDirectorLogic
     }
 
     /// <summary>
-    /// Blocks the caller until this job has been processed. Calling it from the processor thread
+    /// Blocks the caller until this job has been processed, or dropped unprocessed as a duplicate
+    /// of a waiting job or by CancelJobs. Calling it from the processor thread
     /// would never return.
     /// </summary>
     public ITransaction EnqueueJobAndWait(penDirectorJob job)

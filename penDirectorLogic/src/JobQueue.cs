@@ -48,6 +48,11 @@ namespace penDirectorLogic
           _jobsList.Add(job);
           _jobsList.Count();
         }
+        else
+        {
+          // The dropped job is never processed, so a caller waiting on it is released here.
+          job._jobThreadEvent.Set();
+        }
 
       }      
       //Signal the processor that there is a job to process
@@ -86,8 +91,9 @@ namespace penDirectorLogic
       int jobsRemoved = 0;
       lock (_jobsList)
       {
-        // Returns the number of waiting jobs removed.
+        // Returns the number of waiting jobs removed. Callers waiting on them are released.
         jobsRemoved = _jobsList.Count;
+        _jobsList.ForEach(j => j._jobThreadEvent.Set());
         _jobsList.Clear();
       }
       return jobsRemoved;

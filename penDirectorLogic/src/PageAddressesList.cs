@@ -27,7 +27,8 @@ namespace penDirectorLogic
     }
     
     /// <summary>
-    /// Holds domain, shelf, book and page in slots 0 to 3, with -1 for "*".
+    /// Holds the five parts in slots 0 to 4, with -1 for "*". Four-part text (D.S.B.P) gets a 0
+    /// in front, so domain, shelf, book and page are always in slots 1 to 4.
     /// </summary>
     public class PageAddress
     {
@@ -42,7 +43,6 @@ namespace penDirectorLogic
         /// <param name="address"></param>
         public PageAddress(string address)
         {
-            // Five slots are allocated but only four are ever filled, so slot 4 stays 0.
             _address = new int[5];
             string[] strNumbers = address.Split('.');
             int index = 0;
@@ -117,7 +117,7 @@ namespace penDirectorLogic
 
         public override string ToString()
         {
-            // The domain in slot 0 is left out of the text form.
+            // Slot 0, in front of the domain, is left out of the text form.
             return string.Format("{0}.{1}.{2}.{3}",
                 _address[1], _address[2], _address[3], _address[4]);
         }
@@ -141,18 +141,6 @@ namespace penDirectorLogic
         {
             get
             {
-                return _address[1];
-            }
-            set
-            {
-                _address[1] = value;
-            }
-        }
-
-        public int Book
-        {
-            get
-            {
                 return _address[2];
             }
             set
@@ -161,7 +149,7 @@ namespace penDirectorLogic
             }
         }
 
-        public int Page
+        public int Book
         {
             get
             {
@@ -170,6 +158,18 @@ namespace penDirectorLogic
             set
             {
                 _address[3] = value;
+            }
+        }
+
+        public int Page
+        {
+            get
+            {
+                return _address[4];
+            }
+            set
+            {
+                _address[4] = value;
             }
         }
     }

@@ -386,6 +386,8 @@ namespace penDirectorLogic
                             catch (Exception ex)
                             {
                                 _logger.error(String.Format("usbSynchronizationJob.UpdateLocalStrokes failed to extract data."), ex);
+                                // Rethrown so that the local strokes and the pen buffer are kept.
+                                throw;
                             }
                         }
                     }

@@ -22,6 +22,8 @@ namespace penDirectorLogic.Tests
             ConfigurationManager cm = ConfigurationManager.Instance;
             Assert.Equal(Env.Url, Env.Configuration("Post").TransferData.Url.StringValue);
             Assert.Equal(new[] { "1.128.0.*" }, Env.Configuration("Store").SubscribedAdressesData.StringAdresses);
+            PageAddress page = new PageAddress("1.128.0.3");
+            Assert.Equal(new[] { 128, 0, 3 }, new[] { page.Shelf, page.Book, page.Page });
 
             penDirectorConfiguration conf = new penDirectorConfiguration(FileLoggerImpl.Instance) { Name = "Extra" };
             conf.TransferData.StorageFolder.StringValue = Env.Root;
