@@ -385,8 +385,10 @@ namespace penDirector
             /// </summary>
             public override void UnbindUserControls()
             {
-                _pagesOwner = null;
+                // The handlers are detached while the owner is still set, because
+                // UnbindThoseThatModify does nothing without one.
                 UnbindControls();
+                _pagesOwner = null;
                 _bindedUserCtrl.PenInfo = null;
             }
 

@@ -482,8 +482,10 @@ namespace penDirector
 
 			public override void UnbindUserControls()
 			{
-				_pagesOwner = null;
+				// The handlers are detached while the owner is still set, because
+				// UnbindThoseThatModify does nothing without one.
 				UnbindControls();
+				_pagesOwner = null;
 				_bindedUserCtrl.PenInfo = null;
 			}
 
@@ -714,7 +716,7 @@ namespace penDirector
 
 			void SaveAutoPowerOff(AutoPowerItem item)
 			{
-				if (_pen != null)
+				if (_pen != null && item != null)
 				{
 					var autoPower = _pen as IPenAutoPower;
 					if (autoPower != null)

@@ -668,9 +668,9 @@ namespace penDirector
 			/// </summary>
 			public override void UnbindUserControls()
 			{
-				//clear  parent and unbind controls 
-				_pagesOwner = null;
+				//unbind controls while the parent is set (UnbindThoseThatModify needs it), then clear it
 				UnbindControls();
+				_pagesOwner = null;
 				_bindedUserCtrl.PenInfo = null;
 			}
 			

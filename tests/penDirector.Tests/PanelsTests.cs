@@ -94,6 +94,15 @@ namespace penDirector.Tests
                 });
                 // autopower is the last key the save writes; the clock is set after it.
                 AppFixture.WaitFor(() => Props(serial).Contains("owner=Bea,Lee") && Props(serial).Contains("autopower="), 10);
+                // Saved with no auto-power item selected, the save still ends by reading the pen's value back.
+                ComboBox power = _fx.OnUi(() => Ui.C<ComboBox>(sheet, "cmbAutoPowerOff"));
+                _fx.OnUi(() =>
+                {
+                    power.SelectedIndex = -1;
+                    first.Text = "Cy";
+                    AppFixture.Field<Button>(sheet, "applyBtn").PerformClick();
+                });
+                AppFixture.WaitFor(() => Props(serial).Contains("owner=Cy,Lee") && _fx.OnUi(() => power.SelectedIndex) >= 0, 10);
 
                 _fx.OnUi(() => Ui.C<Button>(sheet, "btnSetPenClock").PerformClick());
                 AppFixture.WaitFor(() => !Props(serial).Contains("lastsession=0\n"), 10);
