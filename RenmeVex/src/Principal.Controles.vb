@@ -236,7 +236,7 @@ Partial Public Class Principal
                 Dim credenciales As String = txtUsuarioCert.Text & ";" & txtPasswordCert.Text
                 auth = System.Text.Encoding.UTF8.GetBytes(Encriptar3(credenciales))
 
-                WebBrowserCert.Url = New Uri(My.Settings.URLImpresion.Substring(0, My.Settings.URLImpresion.LastIndexOf("/")) & "/firmadigital.aspx?cert=" & Convert.ToBase64String(bytesCertificados) & "&usuario=" & Convert.ToBase64String(auth) & "&idpuesto=" & My.Settings.IDPuesto)
+                WebBrowserCert.Url = New Uri(My.Settings.URLImpresion.Substring(0, My.Settings.URLImpresion.LastIndexOf("/")) & "/firmadigital.aspx?cert=" & Uri.EscapeDataString(Convert.ToBase64String(bytesCertificados)) & "&usuario=" & Uri.EscapeDataString(Convert.ToBase64String(auth)) & "&idpuesto=" & My.Settings.IDPuesto)
                 WebBrowserCert.Update()
 
             Else
@@ -343,7 +343,7 @@ Partial Public Class Principal
             Dim credenciales As String = txtUsuarioFirmaWacom.Text & ";" & txtPasswordFirmaWacom.Text
             auth = System.Text.Encoding.UTF8.GetBytes(Encriptar3(credenciales))
 
-            WebBrowserFirmaWacom.Url = New Uri(My.Settings.URLImpresion.Substring(0, My.Settings.URLImpresion.LastIndexOf("/")) & "/FirmaWacom.aspx?&usuario=" & Convert.ToBase64String(auth) & "&idpuesto=" & My.Settings.IDPuesto)
+            WebBrowserFirmaWacom.Url = New Uri(My.Settings.URLImpresion.Substring(0, My.Settings.URLImpresion.LastIndexOf("/")) & "/FirmaWacom.aspx?&usuario=" & Uri.EscapeDataString(Convert.ToBase64String(auth)) & "&idpuesto=" & My.Settings.IDPuesto)
             WebBrowserFirmaWacom.Update()
 
         Else
@@ -498,6 +498,8 @@ Partial Public Class Principal
 
                             Dim sr As New IO.StreamReader(baseResponse.GetResponseStream(), enc)
                             line = sr.ReadLine
+                            sr.Close()
+                            baseResponse.Close()
                             If confirmation Then
 
                                 If MessageBox.Show(respuesta, "Iteración", MessageBoxButtons.YesNo) = DialogResult.Yes Then

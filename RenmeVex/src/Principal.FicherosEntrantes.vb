@@ -515,6 +515,8 @@ Partial Public Class Principal
                 Dim ansi As Encoding = Encoding.GetEncoding(1252)
                 Dim reader As New StreamReader(response.GetResponseStream, ansi)
                 html = reader.ReadToEnd()
+                reader.Close()
+                response.Close()
                 ActualizarFormularioEnviado(html, ficheroOrigen, False)
 
 
@@ -586,6 +588,13 @@ Partial Public Class Principal
 
             Loop Until ficheroCopiado = True Or intentosCopia >= 30
 
+            ' A file that could not be copied stays where it is, and the next one in the queue is
+            ' printed.
+            If Not ficheroCopiado Then
+                EscribirLogFicheros(ficheroDestino, "No se ha podido copiar")
+                lanzarimprimirPDF()
+                Return
+            End If
             EscribirLogFicheros(ficheroDestino, "Fichero Copiado")
 
             ' APARTADO SIN CONCURRENCIA, USO SYNLOCK CREANDO UN HILO DE PROCESO PRIVADO, CON OBJETO 

@@ -97,13 +97,14 @@ Partial Public Class Principal
 
                                     Dim FicherosaFirmar As String
                                     CertificadoEncontrado = False
+                                    errorAlEscribirFirmado = False
 
                                     '' primero grabamos en fichero real 
                                     FicherosaFirmar = PathAplicacion & "ps\" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & Now.Hour.ToString & Now.Minute.ToString & Now.Second.ToString & Now.Millisecond.ToString & ".pdf"
                                     Dim fs As New FileStream(FicherosaFirmar, FileMode.Create)
 
                                     If Base64decode(oFichero, d) Then
-                                        fs.Write(d, 0, d.Length - 1)
+                                        fs.Write(d, 0, d.Length)
                                         fs.Close()
 
                                         EscribirLogFicheros("Fichero a firmar almacenado ", FicherosaFirmar)
@@ -250,9 +251,8 @@ Partial Public Class Principal
                                             MsgBox("Error al escribir " & FicherosaFirmar.Replace(".pdf", "_fdo.pdf"))
                                         End Try
 
-                                        ' errorAlEscribirFirmado is never reset inside the loop. After
-                                        ' one write failure, the later files in the same batch are
-                                        ' not sent or deleted here.
+                                        ' errorAlEscribirFirmado is reset for each file, so a write
+                                        ' failure skips only the upload of that file.
                                         If errorAlEscribirFirmado = False Then
 
                                             '' ahora enviamos el certificado
@@ -393,7 +393,7 @@ Partial Public Class Principal
 
                 EscribirLogFicheros("Decodificando fichero a imprimir", "")
                 If Base64decode(Finalizado.InnerText, d) Then
-                    fs.Write(d, 0, d.Length - 1)
+                    fs.Write(d, 0, d.Length)
                     fs.Close()
                     EscribirLogFicheros("Fichero a imprimir almacenado ", FicherosaImprimir)
                     lblProgreso.Text = "Imprimiendo"

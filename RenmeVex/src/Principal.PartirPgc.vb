@@ -77,7 +77,9 @@ Partial Public Class Principal
                     Else
                         BorrarOriginal = True
                     End If
-                    If BorrarOriginal Then
+                    ' Only the entries that are not books are split out one by one. The book
+                    ' entries go together into the BOOKS file below.
+                    If My.Settings.bookscopiado.IndexOf(sFichero) = -1 Then
                         Try
                             datosPgc = New Object()
 
@@ -89,11 +91,9 @@ Partial Public Class Principal
                             PgcFile3 = CreateObject("EvmetixUtility.File")
                             Dim id1 As Guid = Guid.NewGuid()
                             Dim suid As String = id1.ToString().ToUpper()
-                            ' The original name must have at least 14 characters, or Substring
-                            ' throws. That error only shows a message box, and the loop continues.
-                            ' The GUID keeps names unique across repeated splits of the same
-                            ' entry.
-                            Dim sFichero3 As String = PathAplicacion + "pgcSplitter\" + FileInfoOriginal.Name.Substring(0, 14) + "-" + strLine + "-" + suid + ".pgc"
+                            ' Up to the first 14 characters of the original name are kept. The
+                            ' GUID keeps names unique across repeated splits of the same entry.
+                            Dim sFichero3 As String = PathAplicacion + "pgcSplitter\" + FileInfoOriginal.Name.Substring(0, Math.Min(14, FileInfoOriginal.Name.Length)) + "-" + strLine + "-" + suid + ".pgc"
                             PgcFile3.Write(sFichero3, datosPgc)
 
                             EscribirLogFicheros(Format(Now, "yyyyMMddhhmmssttt") & " " & sFichero3, "GENERADO")
@@ -328,11 +328,10 @@ Partial Public Class Principal
         For Each FileName As String In My.Computer.FileSystem.GetFiles(PathAplicacion & "pgcKO", FileIO.SearchOption.SearchTopLevelOnly, "*.pgc", "*.twacom", "*.stf2cifrado")
             Dim fic As New FileInfo(FileName)
             If fic.Name.IndexOf("(") > -1 And fic.Name.IndexOf(")") > -1 Then
-                ' The first "(" in the name must open the two-digit counter, e.g. "(03)" reads as
-                ' 3. Other text there makes CInt throw, and nothing here catches it. Files whose
-                ' counter has reached Reintentos stay in pgcKO.
-                ReintentosActual = CInt(fic.Name.Substring(fic.Name.IndexOf("(") + 1, 2))
-                If ReintentosActual < My.Settings.Reintentos Then
+                ' The last "(" in the name opens the two-digit counter, e.g. "(03)" reads as 3. A
+                ' name without such a counter is left in pgcKO, as are files whose counter has
+                ' reached Reintentos.
+                If Integer.TryParse(fic.Name.Substring(fic.Name.LastIndexOf("(") + 1, 2), ReintentosActual) AndAlso ReintentosActual < My.Settings.Reintentos Then
                     fic.MoveTo(PathAplicacion & "pgcSplitter\" & fic.Name)
                     ' The queued entry carries a ".Reintento" suffix that the moved file does not
                     ' have.
@@ -485,9 +484,9 @@ Partial Public Class Principal
                 row("EnvioOK") = False
                 Try
 
-                    If oFichero.Name.IndexOf("(") > -1 And oFichero.Name.IndexOf(")") > -1 Then
+                    If oFichero.Name.EndsWith(")" & oFichero.Extension) Then
 
-                        ReintentosActual = CInt(oFichero.Name.Substring(oFichero.Name.IndexOf("(") + 1, 2))
+                        ReintentosActual = CInt(oFichero.Name.Substring(oFichero.Name.LastIndexOf("(") + 1, 2))
                         ReintentosNuevo = ReintentosActual + 1
 
                         ' The retry counter is the two digits inside the parentheses just before

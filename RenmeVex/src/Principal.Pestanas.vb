@@ -408,7 +408,7 @@ Partial Public Class Principal
                                 Dim DestFile As FileStream = _
                                     New FileStream(nombreficherowacom, FileMode.Create)
                                 If Base64decode(archivo, wacom) Then
-                                    DestFile.Write(wacom, 0, wacom.Length - 1)
+                                    DestFile.Write(wacom, 0, wacom.Length)
                                     EscribirLogFicheros("Fichero a firmar almacenado ", nombreficherowacom)
                                 End If
                                 DestFile.Close()
@@ -424,13 +424,13 @@ Partial Public Class Principal
                                 Dim DestFile As FileStream = _
                                     New FileStream(nombre & ".wacom", FileMode.Create)
                                 If Base64decode(elementoWacom.InnerText, wacom) Then
-                                    DestFile.Write(wacom, 0, wacom.Length - 1)
+                                    DestFile.Write(wacom, 0, wacom.Length)
                                     EscribirLogFicheros("Fichero a firmar almacenado ", nombre & ".wacom")
                                 End If
                                 DestFile.Close()
                                 DestFile = New FileStream(nombre & ".pdf", FileMode.Create)
                                 If Base64decode(elementoPdf.InnerText, pdf) Then
-                                    DestFile.Write(pdf, 0, pdf.Length - 1)
+                                    DestFile.Write(pdf, 0, pdf.Length)
                                     EscribirLogFicheros("Fichero a firmar almacenado ", nombre & ".pdf")
                                 End If
                                 DestFile.Close()

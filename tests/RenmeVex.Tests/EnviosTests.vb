@@ -20,14 +20,28 @@ Public Class EnviosTests
         End Using
     End Sub
 
+    ''' <summary>With 1.129.0 in the books list, a page of another book before it is split out alone, and the
+    ''' book's page goes only into the BOOKS file (a name under 14 characters is kept whole in the split's name).</summary>
+    <Fact>
+    Public Sub PgcConPaginasDeLibroYOtras_SoloLasOtrasSeEnvianSueltas()
+        Using p As New Programa(Programa.Ajustes("bookscopiado", "1.129.0"))
+            File.WriteAllText(Path.Combine(p.Dir, "tmp/mixto.pgc"), DosPaginas.Replace("PAGE 1.128.0.4", "PAGE 1.129.0.1"))
+            Programa.Esperar(Function() p.Ficheros("pgcOriginal").Length = 2 AndAlso p.Ficheros("pgcSplitter").Length = 0 AndAlso p.Ficheros("pgcOK").Length > 0)
+            Assert.Equal({"mixto.pgc-1.128.0.3"}, p.Ficheros("pgcOK").Where(Function(f) f.StartsWith("mixto")).Select(Function(f) f.Substring(0, 19)))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub EnvioFallido_SeReintentaHastaReintentosYQuedaEnPgcKO()
         Using p As New Programa(Programa.Ajustes("Reintentos", "2"))
             File.WriteAllText(Path.Combine(p.Almacen, "FAIL"), "Servidor caido")
+            ' A name with a parenthesis of its own gets its counter after it, and is retried as well.
+            File.WriteAllText(Path.Combine(p.Dir, "tmp/boli (2) de hoy.pgc"), DosPaginas.Substring(0, DosPaginas.IndexOf("PAGE 1.128.0.4")))
             File.WriteAllText(Path.Combine(p.Dir, "tmp/20261215_boli02.pgc"), DosPaginas.Substring(0, DosPaginas.IndexOf("PAGE 1.128.0.4")))
-            Programa.Esperar(Function() p.Ficheros("pgcKO").Any(Function(f) f.EndsWith("(02).pgc")))
-            Assert.Equal(3, p.Recibidos().Length)
+            Programa.Esperar(Function() p.Ficheros("pgcKO").Count(Function(f) f.EndsWith("(02).pgc")) = 2)
+            Assert.Equal(6, p.Recibidos().Length)
             Assert.Contains("<Reintentos>2</Reintentos>", p.Leer("Envios.xml"))
+            Assert.Contains(p.Ficheros("pgcKO"), Function(f) f.StartsWith("boli (2) de ho-1.128.0.3-") AndAlso f.EndsWith("(02).pgc"))
         End Using
     End Sub
 
